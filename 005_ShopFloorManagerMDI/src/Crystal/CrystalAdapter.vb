@@ -1,0 +1,5 @@
+Namespace Crystal
+Public Class CrystalAdapter
+
+End Class
+End Namespace
