@@ -1,0 +1,6 @@
+Public Class SwitchesTests
+    <Fact>
+    Public Sub Placeholder()
+        Assert.True(True)
+    End Sub
+End Class
