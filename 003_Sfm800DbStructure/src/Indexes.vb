@@ -1,0 +1,45 @@
+''' <summary>
+''' The indexes of one table, created in list order after the table.
+''' </summary>
+Public Class Indexes
+    Inherits List(Of Index)
+
+    Private _parent As Table = Nothing
+
+    Private Sub New()
+
+    End Sub
+
+    Private Sub New(ByVal parent As Table)
+        Me.Parent = parent
+    End Sub
+
+    Public Property Parent() As Table
+        Get
+            Return _parent
+        End Get
+        Private Set(ByVal value As Table)
+            _parent = value
+        End Set
+    End Property
+
+    ''' <summary>
+    ''' parent must not be Nothing. The list starts empty.
+    ''' </summary>
+    Public Shared Function Create(ByVal parent As Table) As Indexes
+        If parent Is Nothing Then Throw New ArgumentNullException("parent")
+
+        Return New Indexes(parent)
+    End Function
+
+    ''' <summary>
+    ''' Always returns True. Invalid arguments throw from the Index factory before anything is
+    ''' added.
+    ''' </summary>
+    Public Function CreateAndAdd(ByVal name As String, ByVal columns() As String) As Boolean
+        Dim newIndex As Index = Index.Create(Me.Parent, name, columns)
+        Me.Add(newIndex)
+        Return True
+    End Function
+
+End Class
