@@ -13,6 +13,15 @@ Public Class DateTimePickerForm
         Private _latest As Date
         Private _initialValue As Date
 
+        Public Sub New(ByVal title As String, ByVal lowerRight As System.Windows.Point, ByVal earliest As Date,
+                       ByVal latest As Date, ByVal initialValue As Date)
+            Me.Title = title
+            Me.LowerRight = lowerRight
+            Me.Earliest = earliest
+            Me.Latest = latest
+            Me.InitialValue = initialValue
+        End Sub
+
         Public Property Title As String
             Get
                 Return _title

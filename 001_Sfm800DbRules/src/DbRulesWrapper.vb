@@ -318,16 +318,22 @@ Public Class DbRulesWrapper
         End If
     End Function
 
+    ''' <summary>
+    ''' DEBUG opens a level (a "begin" line), a message without a level closes it (the "end" line),
+    ''' ERROR writes at the current level.
+    ''' </summary>
     Public Enum EMessageLevel
         Decrease
         Even
         Increase
+        DEBUG = Increase
+        [ERROR] = Even
     End Enum
 
     ''' <summary>
     ''' Any value outside the enum is treated like Even and goes to LogOutput.
     ''' </summary>
-    Public Sub LogMessage(ByVal strMessage As String, ByVal enmLevel As EMessageLevel)
+    Public Sub LogMessage(ByVal strMessage As String, Optional ByVal enmLevel As EMessageLevel = EMessageLevel.Decrease)
         Select Case enmLevel
             Case EMessageLevel.Increase
                 Adapter.LogPush(strMessage)
@@ -488,6 +494,11 @@ Public Class DbRulesWrapper
         VarNumeric = &H8B          ' 139 //  see DbDataTypeEnumConstants enum.
         VarWChar = &HCA              ' 202  //  see DbDataTypeEnumConstants enum.
         WChar = &H82                    '  130 //  see DbDataTypeEnumConstants enum.
+        cciDataTypeBoolean = [Boolean]
+        cciDataTypeInteger = SmallInt
+        cciDataTypeLong = [Integer]
+        cciDataTypeString = BSTR
+        cciDataTypeTimeStamp = DBTimeStamp
     End Enum
 
 End Class

@@ -24,6 +24,27 @@ Public Interface FormInfoClientInterface
     SizePointer = 14
     SizeWE = 15
     UpArrow = 16
+    vbDefault = [Default]
+    vbArrow = Arrow
+    vbArrowHourglass = ArrowHourglass
+    vbArrowQuestion = ArrowQuestion
+    vbCrosshair = Crosshair
+    vbCustom = Custom
+    vbHourglass = Hourglass
+    vbIbeam = Ibeam
+    vbNoDrop = NoDrop
+    vbSizeAll = SizeAll
+    vbSizeNortheast = SizeNESW
+    vbSizeSW = SizeNESW
+    vbSizeNorth = SizeNS
+    vbSizeS = SizeNS
+    vbSizeNS = SizeNS
+    vbSizeNorthwest = SizeNWSE
+    vbSizeSE = SizeNWSE
+    vbSizeWest = SizeWE
+    vbSizeE = SizeWE
+    vbSizeWE = SizeWE
+    vbUpArrow = UpArrow
   End Enum
 
   ''' <summary>
@@ -33,6 +54,9 @@ Public Interface FormInfoClientInterface
     Normal = 0
     Minimized = 1
     Maximized = 2
+    vbNormal = Normal
+    vbMinimized = Minimized
+    vbMaximized = Maximized
   End Enum
 
   Property Enabled As Boolean

@@ -9,11 +9,14 @@ Public Interface IRulesClientInfo
   Enum EProcessId
     Unknown = 0
     MDI
+    Real = MDI
   End Enum
 
   Enum EAppStartConstants
     Standalone
     Automation
+    vbAppUserStart = Standalone
+    vbAppAutoStart = Automation
   End Enum
 
   ReadOnly Property AppName As String

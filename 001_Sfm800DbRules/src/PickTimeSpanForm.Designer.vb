@@ -186,6 +186,7 @@ Partial Class PickTimeSpanForm
         Me.Controls.Add(Me.ShortestTimeSpanTextBox)
         Me.Controls.Add(Me.ShortestTimeSpanLabel)
         Me.Name = "PickTimeSpanForm"
+        Me.StartPosition = System.Windows.Forms.FormStartPosition.Manual
         Me.Text = "PickTimeSpanForm"
         CType(Me.DaysNumericUpDown, System.ComponentModel.ISupportInitialize).EndInit()
         CType(Me.HoursNumericUpDown, System.ComponentModel.ISupportInitialize).EndInit()

@@ -12,7 +12,20 @@ Public Class PickTimeSpanForm
             Hours = 1
             Minutes = 2
             Seconds = 3
+            Day = Days
+            Hour = Hours
+            Minute = Minutes
         End Enum
+
+        Public Sub New(ByVal title As String, ByVal lowerRight As Windows.Point, ByVal precision As ETimeUnits,
+                       ByVal shortest As TimeSpan, ByVal longest As TimeSpan, ByVal initialValue As TimeSpan)
+            Me.Title = title
+            Me.LowerRight = lowerRight
+            Me.Precision = precision
+            Me.Shortest = shortest
+            Me.Longest = longest
+            Me.InitialValue = initialValue
+        End Sub
 
         Public Property Title As String
             Get
@@ -177,6 +190,7 @@ Public Class PickTimeSpanForm
         Set(value As TimeSpan)
             Me._longest = value
             Me.LongestTimeSpanTextBox.Text = value.ToString
+            Me.DaysNumericUpDown.Maximum = value.Days
             'we only show days, hours, minutes, and seconds...a shortest with
             'milliseconds can possibly have no other readout
             Me.HandleValueChanged()
@@ -219,7 +233,7 @@ Public Class PickTimeSpanForm
                             PickerRules.ETimeUnits.Minutes,
                             PickerRules.ETimeUnits.Seconds
                             ' NumericUpDown throws when Value falls outside its Minimum and
-                            ' Maximum, so value.Days must fit the Days control's range, which also
+                            ' Maximum. Maximum follows Longest, so value.Days fits; Minimum 0
                             ' rules out negative spans.
                             Me.DaysNumericUpDown.Value = value.Days
 
@@ -381,7 +395,8 @@ Public Class PickTimeSpanForm
         Me.Close()
     End Sub
 
-    Private Sub MinutesNumericUpDown_ValueChanged(sender As Object, e As System.EventArgs) Handles MinutesNumericUpDown.ValueChanged
+    Private Sub MinutesNumericUpDown_ValueChanged(sender As Object, e As System.EventArgs) Handles MinutesNumericUpDown.ValueChanged,
+            DaysNumericUpDown.ValueChanged, HoursNumericUpDown.ValueChanged, SecondsNumericUpDown.ValueChanged
         Me.HandleValueChanged()
     End Sub
 

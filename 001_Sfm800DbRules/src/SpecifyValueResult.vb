@@ -40,6 +40,11 @@ Public MustInherit Class SpecifyValueResult
   Enum StatusCode
     Invalid
     Valid
+    Success = Valid
+    NewValue = Valid
+    Cancelled = Invalid
+    Unspecified = Invalid
+    ENoChange = Invalid
   End Enum
 
   Public Property Status As StatusCode

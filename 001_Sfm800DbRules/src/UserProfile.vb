@@ -132,11 +132,11 @@ Public Class UserProfile
     End If
   End Sub
 
-  Private Property BaseProfile() As ZenletixSfm800DDbAdapter.CUserProfileAdapter
+  Private Property BaseProfile() As CciSfm800DDbAdapter.CUserProfileAdapter
     Get
       Return (_baseProfile)
     End Get
-    Set(ByVal value As ZenletixSfm800DDbAdapter.CUserProfileAdapter)
+    Set(ByVal value As CciSfm800DDbAdapter.CUserProfileAdapter)
       _baseProfile = value
     End Set
   End Property
@@ -159,9 +159,9 @@ Public Class UserProfile
   ''' <summary>
   ''' oProfile may be Nothing, in which case every call falls back to defaults.
   ''' </summary>
-  Friend Sub New(ByVal oProfile As ZenletixSfm800DDbAdapter.CUserProfileAdapter)
+  Friend Sub New(ByVal oProfile As CciSfm800DDbAdapter.CUserProfileAdapter)
     BaseProfile = oProfile
   End Sub
-  Private _baseProfile As ZenletixSfm800DDbAdapter.CUserProfileAdapter
+  Private _baseProfile As CciSfm800DDbAdapter.CUserProfileAdapter
 
 End Class
