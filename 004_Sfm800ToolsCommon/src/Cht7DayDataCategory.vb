@@ -6,7 +6,7 @@ Imports System.Windows.Forms.DataVisualization.Charting
 ''' </summary>
 ''' <remarks></remarks>
 ''' **************************************************************************************
-Public Class Cht7DayDataCategory
+Partial Public Class Cht7DayDataCategory
 
     ''' <summary>
     ''' In this class its only effect on appearance is the Base no-data colour: NamedCategory gives
