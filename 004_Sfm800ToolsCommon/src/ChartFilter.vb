@@ -889,7 +889,7 @@ Public Class ChartFilter
 
 	Public ReadOnly Property MachineSelectionDescription() As String
 		Get
-			Dim ms As Sfm800DbStructure.MachineTool
+			Dim ms As MachineTool
 			' Multi-machine chart types describe the whole selection, while single-machine types
 			' describe only the first entry.
 			Select Case Parameters.ChartType
@@ -1038,7 +1038,7 @@ Public Class ChartFilter
 
 #Region "Event methods"
 
-	Public Function GetEventDataItemObject() As Sfm800DbStructure.MEvDataItem
+	Public Function GetEventDataItemObject() As MEvDataItem
 		Return MyData.MachineEventHandler.DataItems.ItemByKey(EventDataItemObjectKey)
 	End Function
 
@@ -1047,8 +1047,8 @@ Public Class ChartFilter
 	''' same ItemId as the primary are skipped, but duplicates among the secondaries are not
 	''' removed. If the primary is not found the list is empty.
 	''' </summary>
-	Public Function GetFilteredEventDataItemList() As Generic.List(Of Sfm800DbStructure.MEvDataItem)
-		Dim lst As New Generic.List(Of Sfm800DbStructure.MEvDataItem)
+	Public Function GetFilteredEventDataItemList() As Generic.List(Of MEvDataItem)
+		Dim lst As New Generic.List(Of MEvDataItem)
 		Dim deis As MEvDataItems = MyData.MachineEventHandler.DataItems
 		Dim deiOfInterest As MEvDataItem = Me.GetEventDataItemObject
 		If deiOfInterest Is Nothing = True Then Return lst

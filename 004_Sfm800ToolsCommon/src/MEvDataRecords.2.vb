@@ -245,7 +245,7 @@ Partial Public Class MEvDataRecords
 
 
         row = rows.GetStandardRow(MEvStatusRow.EStandardRowId.OEE)
-        row.SaveOEEData(uf, updateTime, machineTool, oPointsSets)
+        Return row.SaveOEEData(uf, updateTime, machineTool, oPointsSets)
 
     End Function
 

@@ -192,7 +192,7 @@ Partial Public Class MEvDataRecords
                 Return marks
         End Select
 
-        Dim sql = "SELECT * FROM " & Common.SQLDelimit(TableName) & "WHERE " &
+        Dim sql = "SELECT * FROM " & Common.SQLDelimit(TableName) & " WHERE " &
                     Common.SQLDelimit(MEvDataRecord.EFieldId.StartSerialNumber.ToString) & " = " & Common.SQLQuote(serialNumber) & vbCrLf &
                     "AND " & Common.SQLDelimit(MEvDataRecord.EFieldId.ValueRoleId.ToString) & " = " & MEvConstants.EMEvValueRoleId.Mark & vbCrLf &
                     "AND " & Common.SQLDelimit(MEvDataRecord.EFieldId.EditStatusId.ToString) & " = " & MEvConstants.EMEvEditStatusId.Current.ToString("d") & vbCrLf &

@@ -6,6 +6,11 @@ Partial Public Class MEvDataRecords
         StartRecord
         MarkRecord
         EndRecord
+        Start = StartRecord
+        Marker = MarkRecord
+        EditMark = MarkRecord
+        Ended = EndRecord
+        Edit = EndRecord
     End Enum
 
     Public Enum BuildSummaryChartType
@@ -13,6 +18,8 @@ Partial Public Class MEvDataRecords
         PrimaryOnly
         ''' <summary>in addition to the Primary counts also show Secondary counts</summary>
         PrimaryPlusSecondary
+        Primary = PrimaryOnly
+        Primary_plus_Secondary = PrimaryPlusSecondary
     End Enum
 
     Private Enum EGetSessionFilterByRoleFromWhereModeId
@@ -24,6 +31,8 @@ Partial Public Class MEvDataRecords
         CurrentAll
         CurrentEdited
         CurrentOriginal
+        EditedRecords = CurrentEdited
+        NonEditedRecords = CurrentOriginal
     End Enum
 
     ''' <summary>
@@ -595,9 +604,7 @@ Partial Public Class MEvDataRecords
             Dim sNewValue As String = ""
             Select Case enmField
                 Case MEvDataRecord.EFieldId.EditStatusId
-                    ' EditStatusId takes the quoted enum name, while ReplacesEditStatusId
-                    ' takes its numeric value.
-                    sNewValue = Common.SQLQuote(MEvConstants.EMEvEditStatusId.Replaced.ToString)
+                    sNewValue = MEvConstants.EMEvEditStatusId.Replaced.ToString("d")
                 Case MEvDataRecord.EFieldId.ReplacesEditStatusId
                     sNewValue = MEvConstants.EMEvEditStatusId.Replaced.ToString("d")
                 Case MEvDataRecord.EFieldId.DateTimeClientEdit

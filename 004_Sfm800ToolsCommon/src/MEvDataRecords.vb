@@ -289,7 +289,7 @@ Partial Public Class MEvDataRecords
 
 		strOrderBy = " ORDER BY " + Common.SQLDelimit(MEvDataRecord.EFieldId.Id.ToString)
 
-		Dim oLastRecord As MEvDataRecords.MEvDataRecord = Nothing
+		Dim oLastRecord As MEvDataRecord = Nothing
 
 		'--- get start and end time for shift and shift
 		Dim dtmShiftStart As DateTime = Now
@@ -423,7 +423,7 @@ Partial Public Class MEvDataRecords
 	End Function
 
 	Private Sub GetMachineUtilizationRecordProcessQuery(ByVal di As MEvDataItem, ByVal oCnn As OleDbConnection, _
-	 ByVal strQuery As String, ByVal oShift As Shift, ByRef intIdleTime As Integer, ByRef intCycleTime As Integer, ByRef intCycleCount As Integer, ByRef lastRecord As MEvDataRecords.MEvDataRecord)
+	 ByVal strQuery As String, ByVal oShift As Shift, ByRef intIdleTime As Integer, ByRef intCycleTime As Integer, ByRef intCycleCount As Integer, ByRef lastRecord As MEvDataRecord)
 
 		If di Is Nothing Then Return
 		If oCnn Is Nothing Then Return

@@ -173,14 +173,14 @@ Public Class MEvSessionMarkItem
   ' ValueStatus
   Public ReadOnly Property ValueStatus() As String
     Get
-      Dim enmStatusId As EMEvValueStatusId = MarkRecord.Value.StatusId()
+      Dim enmStatusId As EMEvValueStatusId = MarkRecord.Value.StatusId
       Select Case enmStatusId
         ' Normal status shows blank, so only non-normal statuses appear in the column.
         Case EMEvValueStatusId.Normal
           Return ""
 
         Case Else
-          Return MarkRecord.Value.StatusDescription()
+          Return MarkRecord.Value.StatusDescription
       End Select
     End Get
   End Property

@@ -83,7 +83,7 @@ Partial Public Class MEvSessionValues
         Return m_aDefaultValue(enmRole)
       End If
     End Get
-    Private Set(value As MEvSessionValue)
+    Set(value As MEvSessionValue)
 
       ' Roles that are not defined in the enum are ignored.
       If Not [Enum].IsDefined(GetType(EMEvSessionRoleId), enmRole) Then

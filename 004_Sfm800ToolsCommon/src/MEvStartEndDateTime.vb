@@ -1,6 +1,6 @@
 Imports Sfm800DbStructure
-Imports Sfm800DbStructure.MEvDataRecord
-Imports Sfm800DbStructure.MEvConstants
+Imports Sfm800ToolsCommon.MEvDataRecord
+Imports Sfm800ToolsCommon.MEvConstants
 
 ''' <summary>
 ''' A start or end bound for event queries. Exists is False only for CreateNone, and the query

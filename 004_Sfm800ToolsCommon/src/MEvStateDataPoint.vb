@@ -1,5 +1,5 @@
-Imports Sfm800DbStructure.MEvDataRecord
-Imports Sfm800DbStructure.MEvConstants
+Imports Sfm800ToolsCommon.MEvDataRecord
+Imports Sfm800ToolsCommon.MEvConstants
 
 ''' <summary>
 ''' Chart point for one logged state event. Its span runs from StateStart to StateEnd, both taken

@@ -1,5 +1,5 @@
-Imports Sfm800DbStructure.MEvDataRecord
-Imports Sfm800DbStructure.MEvConstants
+Imports Sfm800ToolsCommon.MEvDataRecord
+Imports Sfm800ToolsCommon.MEvConstants
 Imports Sfm800ToolsCommon.Cht7DayDataCategory
 
 ''' <summary>

@@ -1,4 +1,4 @@
-Imports Sfm800DbStructure.MEvConstants
+Imports Sfm800ToolsCommon.MEvConstants
 ''' <summary>
 ''' A named list of state values, identified by RecordId. Both KeyedItemId and ContainerId return
 ''' it.

@@ -1,4 +1,4 @@
-Imports MEvDataRecords
+Imports Sfm800ToolsCommon.MEvDataRecords
 Imports MEvDataRecords.DBCommon
 
 ''' <summary>
