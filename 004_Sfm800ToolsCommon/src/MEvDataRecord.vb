@@ -288,7 +288,7 @@ Public Class MEvDataRecord
     ''' Reads a record like the overload below and also links the preceding session mark, so the
     ''' record can refer back to it.
     ''' </summary>
-    Public Shared Function ReadFromDataRecord(ByVal d As OleDb.OleDbDataReader, _
+    Public Shared Function ReadFromDataRecord(ByVal d As IDataRecord, _
                                               ByVal di As MEvDataItem, _
                                               ByVal previousMark As MEvDataRecord, _
                                               ByVal recordNumber As Integer) _
@@ -313,7 +313,7 @@ Public Class MEvDataRecord
     ''' row. Returns Nothing when no reader is given. Any property whose column is absent, unknown
     ''' or null keeps its default from the field declarations.
     ''' </summary>
-    Public Shared Function ReadFromDataRecord(ByVal d As OleDb.OleDbDataReader, _
+    Public Shared Function ReadFromDataRecord(ByVal d As IDataRecord, _
                                               ByVal di As MEvDataItem, _
                                               ByVal recordNumber As Integer) _
                                               As MEvDataRecord

@@ -21,11 +21,11 @@ Public Class MEvSessionHistoryItem
   End Sub
 
   ''' <summary>
-  ''' Returns Nothing when the factory or the session record is missing. The start record may be
-  ''' Nothing; the run start then comes from the session record alone.
+  ''' Returns Nothing when the session record is missing. The start record may be Nothing; the run
+  ''' start then comes from the session record alone.
   ''' </summary>
   Public Shared Function Create(ByVal factory As MEvSessionHistoryListViewData.ColumnDefinitionsFactory, ByVal sessionRecord As MEvDataRecord, ByVal startRecord As MEvDataRecord, ByVal dataItem As MEvDataItem, ByVal machineTool As MachineToolBase) As MEvSessionHistoryItem
-    If (factory Is Nothing) Or (sessionRecord Is Nothing) Then
+    If sessionRecord Is Nothing Then
       Return Nothing
     End If
     Return New MEvSessionHistoryItem(factory, sessionRecord, startRecord, dataItem, machineTool)
