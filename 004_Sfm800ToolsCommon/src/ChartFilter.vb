@@ -333,21 +333,18 @@ Public Class ChartFilter
 
 			If [Enum].IsDefined(GetType(ChartFilterTimeSpan.ETimeSpanChoice), spec.TimeSpanChoice) = True Then
 				Select Case spec.TimeSpanChoice
-					Case ChartFilterTimeSpan.ETimeSpanChoice.OverrideAllAux_RelativeLimit
+					Case ChartFilterTimeSpan.ETimeSpanChoice.All
 					Case ChartFilterTimeSpan.ETimeSpanChoice.Today,
 								 ChartFilterTimeSpan.ETimeSpanChoice.LastFull7DaysIncludingToday,
-								 ChartFilterTimeSpan.ETimeSpanChoice.LastFull30DaysIncludingToday,
-								 ChartFilterTimeSpan.ETimeSpanChoice.LastFull60DaysIncludingToday,
-								 ChartFilterTimeSpan.ETimeSpanChoice.LastFull90DaysIncludingToday,
-								 ChartFilterTimeSpan.ETimeSpanChoice.LastFull180DaysIncludingToday,
-								 ChartFilterTimeSpan.ETimeSpanChoice.LastFull365DaysIncludingToday,
 								 ChartFilterTimeSpan.ETimeSpanChoice.Yesterday,
 								 ChartFilterTimeSpan.ETimeSpanChoice.LastFull7DaysExcludingToday,
-								 ChartFilterTimeSpan.ETimeSpanChoice.LastFull30DaysExcludingToday,
-								 ChartFilterTimeSpan.ETimeSpanChoice.LastFull60DaysExcludingToday,
-								 ChartFilterTimeSpan.ETimeSpanChoice.LastFull90DaysExcludingToday,
-								 ChartFilterTimeSpan.ETimeSpanChoice.LastFull180DaysExcludingToday,
-								 ChartFilterTimeSpan.ETimeSpanChoice.LastFull365DaysExcludingToday,
+								 ChartFilterTimeSpan.ETimeSpanChoice.ThisWeek,
+								 ChartFilterTimeSpan.ETimeSpanChoice.LastWeek,
+								 ChartFilterTimeSpan.ETimeSpanChoice.Last4Weeks,
+								 ChartFilterTimeSpan.ETimeSpanChoice.Last13Weeks,
+								 ChartFilterTimeSpan.ETimeSpanChoice.Last52_53Weeks,
+								 ChartFilterTimeSpan.ETimeSpanChoice.Last3Months,
+								 ChartFilterTimeSpan.ETimeSpanChoice.Last12Months,
 								 ChartFilterTimeSpan.ETimeSpanChoice.MonthCalendarCurrentMonth,
 								 ChartFilterTimeSpan.ETimeSpanChoice.MonthCalendarCurrentQuarter,
 								 ChartFilterTimeSpan.ETimeSpanChoice.MonthCalendarCurrentYear,
@@ -356,9 +353,8 @@ Public Class ChartFilter
 								 ChartFilterTimeSpan.ETimeSpanChoice.MonthCalendarPreviousYear
 
 						' Only the relative choices compute dates here. WholeTimeSpan copies the
-						' stored values, while OverrideAllAux_RelativeLimit and Invalid_NotDefined
-						' leave every TimeSpan field as it was. No Enabled flag is ever reset to
-						' False, so values from an earlier call remain.
+						' stored values, while All leaves every TimeSpan field as it was. No Enabled
+						' flag is ever reset to False, so values from an earlier call remain.
 						If GetTimeSpanRelativeLimit(dtmUpdateTime, spec.TimeSpanChoice, spec.TimeSpanChooseStartOfDayTimeStyle, spec.TimeSpanChooseYearQuarterMonthStyle, dtmActualStart, blnUseActualEndDate, dtmActualEnd) = True Then
 
 							Me.EnabledTimeSpanStartDate = True
@@ -405,7 +401,6 @@ Public Class ChartFilter
 						Me.EnabledTimeSpanEndTime = spec.EnabledTimeSpanEndTime
 						Me.TimeSpanEndTime = spec.TimeSpanEndTime
 
-					Case ChartFilterTimeSpan.ETimeSpanChoice.Invalid_NotDefined
 				End Select
 			End If
 
@@ -893,9 +888,8 @@ Public Class ChartFilter
 			' Multi-machine chart types describe the whole selection, while single-machine types
 			' describe only the first entry.
 			Select Case Parameters.ChartType
-				Case ChartParameters.EChartType.MultiMachineMultiResource,
-							 ChartParameters.EChartType.MultiMachineSingleResource,
-							 ChartParameters.EChartType.ReportingData  ' INTENTIONALLY NOT ReportingDataMultiMachineSingleReportingDataItem
+				Case ChartParameters.EChartType.MachineUtilization,
+							 ChartParameters.EChartType.Machine1DaySummary
 
 					Dim lngCnt As Integer = Me.MachineSelection.Count
 					If lngCnt > 1 Then
@@ -924,10 +918,11 @@ Public Class ChartFilter
 						Return "For all machines"
 					End If
 
-				Case ChartParameters.EChartType.SingleMachineMultiResource,
-							 ChartParameters.EChartType.SingleMachineSingleResource,
-							 ChartParameters.EChartType.ReportingDataSingleMachineSingleReportingDataItem,
-							 ChartParameters.EChartType.TimeStudy
+				Case ChartParameters.EChartType.Machine7Day,
+							 ChartParameters.EChartType.Machine1DayDetails,
+							 ChartParameters.EChartType.DncFileDownload,
+							 ChartParameters.EChartType.DncFileUpload,
+							 ChartParameters.EChartType.DncFileTransfer
 
 					Dim lngCount As Integer = Me.MachineSelection.Count
 					If lngCount > 0 Then

@@ -73,6 +73,20 @@ Public Class ChartFilterTimeSpan
         Last52_53Weeks = 16
         Last7DaysEndingToday = 17 ' For "Last 7 days".
         Last7DaysEndingYesterday = 18
+        ' Other names of the same choices.
+        Today = Today2
+        Last7Days = Last7DaysEndingToday
+        LastFull7DaysIncludingToday = Last7DaysEndingToday
+        Previous7Days = Last7DaysEndingYesterday
+        LastFull7DaysExcludingToday = Last7DaysEndingYesterday
+        Last52Weeks = Last52_53Weeks
+        MonthCalendarCurrentMonth = ThisMonth
+        MonthCalendarPreviousMonth = LastMonth
+        MonthCalendarCurrentQuarter = ThisQuarter
+        MonthCalendarPreviousQuarter = LastQuarter
+        MonthCalendarCurrentYear = ThisYear
+        MonthCalendarPreviousYear = LastYear
+        WholeTimeSpan = Custom
     End Enum
 
 
@@ -226,13 +240,13 @@ Public Class ChartFilterTimeSpan
         ' configuration when read.
         cfts = New ChartFilterTimeSpan
         Select Case enmEST
-            Case ChartParameters.EExportStatusTimespan.Today
+            Case ChartParameters.EExportStatusTimespan.Today2
                 cfts.TimeSpanChoice = ETimeSpanChoice.Today2
             Case ChartParameters.EExportStatusTimespan.Yesterday
                 cfts.TimeSpanChoice = ETimeSpanChoice.Yesterday
-            Case ChartParameters.EExportStatusTimespan.Last7DaysEndingToday
+            Case ChartParameters.EExportStatusTimespan.SevenDaysEndingToday
                 cfts.TimeSpanChoice = ETimeSpanChoice.Last7DaysEndingToday
-            Case ChartParameters.EExportStatusTimespan.LastFullMonth
+            Case ChartParameters.EExportStatusTimespan.LastMonth
                 cfts.TimeSpanChoice = ETimeSpanChoice.LastMonth
             Case Else
                 Return False

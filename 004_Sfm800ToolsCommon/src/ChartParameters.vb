@@ -1213,6 +1213,9 @@ Partial Public Class ChartParameters
         DncFileTransfer     ' 5
         Machine1DaySummary ' 6
         Machine1DayDetails ' 7
+        CellTotal = DncFileDownload
+        MachineTotal = DncFileUpload
+        NcWorkTotal = DncFileTransfer
     End Enum
 
     ''' <summary>
@@ -1222,6 +1225,8 @@ Partial Public Class ChartParameters
         Undefined
         OverallOEE
         Performance
+        OeeReport = OverallOEE
+        PerformanceReport = Performance
     End Enum
     Private _chartType As EChartType = EChartType.Undefined
     Public Property ChartType As EChartType
@@ -2371,5 +2376,6 @@ Partial Public Class ChartParameters
     Public Enum EInstanceSemaphoreModeId
         XML
         Database
+        SemaphoreXml = XML
     End Enum
 End Class

@@ -77,6 +77,7 @@ Public MustInherit Class ChtByDaysDataPointsSet
     ''' Used to calculate averages for performance
     ''' </summary>
     PreprocessPerformanceReport = 7
+    By1DaySummaryOneMachine = By1DaySummaryNMachines
   End Enum
 
 #Region " Property BeginTime "

@@ -13,7 +13,7 @@ Public MustInherit Class MEvDataPoints
     ''' <remarks>These values are keys to the dictionary that maintains each category.</remarks>
     Public Enum ESeriesCategory
         ''' <summary>
-        ''' The values run 0 to 5 in declaration order and serve as dictionary keys. Inserting or
+        ''' The values run 0 to 7 in declaration order and serve as dictionary keys. Inserting or
         ''' reordering members changes the key of every category after the change.
         ''' </summary>
         NoData
@@ -22,6 +22,17 @@ Public MustInherit Class MEvDataPoints
         OutsideOfShiftActive
         NotScheduledForWork
         Active
+        StandbyTime
+        StateEnd
+        ' Other names of the same categories.
+        Paused = Idle
+        IdleTime = Idle
+        OutOfShift = OutsideOfShiftIdleNoData
+        OutOfNonFutureShift = OutsideOfShiftActive
+        Run = Active
+        ExceptionRun = Active
+        ScheduledDowntime = NotScheduledForWork
+        ExceptionScheduledDowntime = NotScheduledForWork
     End Enum 'ESeriesCategory
 
 
@@ -39,6 +50,9 @@ Public MustInherit Class MEvDataPoints
         MatchingIdentifierException
         OtherIdentifierException
         NotScheduledForWork
+        IsASessionStartException = NoIdentifierException
+        IsASessionEndException = MatchingIdentifierException
+        IsASessionStartAndSessionEndException = OtherIdentifierException
     End Enum 'ESeriesSubcategory
 
 
@@ -52,6 +66,10 @@ Public MustInherit Class MEvDataPoints
         Utilization
         OneDay
         Preprocess
+        s7Day = SevenDay
+        s1Day = OneDay
+        s30Day = Utilization
+        s24Hour = Preprocess
     End Enum
 
 

@@ -23,6 +23,11 @@ Public Class SfConstants
         StartWithNamedMonthFirstFullWeek
         EndWithNamedMonthLastWeekDay
         EndWithNamedMonthNearestWeekDay
+        ' The 52/53-week names of the same styles.
+        _5253_week_year = StartWithNamedMonthFirstFullWeek
+        _5053_week_year = StartWithNamedMonthFirstWeekContaining4Days
+        _5253_week_year_Jan_in_4th_quarter = EndWithNamedMonthLastWeekDay
+        _5253_week_year_Jan_in_4th_quarter_52_week_nearest = EndWithNamedMonthNearestWeekDay
     End Enum
 
     Public Enum EReportFilterFiscalYearPeriodId
@@ -44,12 +49,16 @@ Public Class SfConstants
         ML_4_4_5
         ML_4_5_4
         ML_5_4_4
+        starts_4_5_4_weeks = ML_4_5_4
+        starts_5_4_4_weeks = ML_5_4_4
     End Enum
 
     Public Enum EReportFilterLongFiscal4thQuarterMonthLengthsId
         ML_4_5_5
         ML_5_4_5
         ML_5_5_4
+        starts_4_4_6_5_weeks = ML_5_4_5
+        starts_4_5_5_4_weeks = ML_5_5_4
     End Enum
 
     ''' <summary>
