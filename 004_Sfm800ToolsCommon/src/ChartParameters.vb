@@ -2079,6 +2079,22 @@ Partial Public Class ChartParameters
 
     End Function
 
+    Private Function GetArchiveDataSupportTableCommandSqlServer(targetDataSource As String) As String
+        ' SELECT INTO writes a copy of the support table into the archive database, named by the
+        ' Database of the targetDataSource connection string, as <database>.dbo.<support table>.
+        ' Brackets in the names are doubled, and Nothing is treated as "".
+        Dim csb As New System.Data.Common.DbConnectionStringBuilder()
+        Dim database As Object = Nothing
+        csb.ConnectionString = If(targetDataSource, "")
+        If Not csb.TryGetValue("Initial Catalog", database) Then
+            csb.TryGetValue("Database", database)
+        End If
+        Return String.Format("SELECT * INTO [{0}].dbo.[{1}] FROM [{1}]",
+                                  If(database, "").ToString().Replace("]", "]]"),
+                                  Me.SupportTableName.Replace("]", "]]"))
+
+    End Function
+
     Private ReadOnly Property CreateIndexKeyQuerySets As CreateIndexKeyQuerySets
         Get
             Return Me._createIndexKeyQuerySets

@@ -245,7 +245,7 @@ Partial Public Class MEvDataRecords
 
 
         row = rows.GetStandardRow(MEvStatusRow.EStandardRowId.OEE)
-        row.SaveOEEData(uf, updateTime, machineTool, oPointsSets)
+        Return row.SaveOEEData(uf, updateTime, machineTool, oPointsSets)
 
     End Function
 
@@ -513,6 +513,115 @@ Partial Public Class MEvDataRecords
             ' returns False after reporting it.
             Return .FileExists(strDataSource)
         End With
+
+    End Function
+
+    ''' <summary>
+    ''' Saves the performance data of an evaluation run: one row per session and, for each, a row
+    ''' in the machine event table that marks the session as processed.
+    ''' </summary>
+    Private Function BuildPreprocessPerformanceDataSaveData(ByVal cps As ChartParameters, _
+                                                            ByVal uf As UserFeedback, _
+                                                            ByVal o7DDS As ChtByDaysDataPointsSet, _
+                                                            ByVal oInterval As OEEDataPerformanceDataInterval) As Boolean
+
+        Return BuildPreprocessPerformanceSaveData(uf, BuildPreprocessPerformanceSaveDataCommands(cps, uf, o7DDS, oInterval, True), oInterval, True)
+
+    End Function
+
+    ''' <summary>
+    ''' Saves the performance data of a report run: one row per session.
+    ''' </summary>
+    Private Function BuildPreprocessPerformanceReportSaveData(ByVal uf As UserFeedback, _
+                                                              ByVal o7DDS As ChtByDaysDataPointsSet) As Boolean
+
+        Return BuildPreprocessPerformanceSaveData(uf, BuildPreprocessPerformanceSaveDataCommands(Nothing, uf, o7DDS, Nothing, False), Nothing, False)
+
+    End Function
+
+    ''' <summary>
+    ''' Builds the INSERT commands machine by machine: one list per session found among the base
+    ''' points of the points to be saved. A session spanning several points is saved once, with
+    ''' the first of them.
+    ''' </summary>
+    Friend Function BuildPreprocessPerformanceSaveDataCommands(ByVal cps As ChartParameters, _
+                                                               ByVal uf As UserFeedback, _
+                                                               ByVal o7DDS As ChtByDaysDataPointsSet, _
+                                                               ByVal oInterval As OEEDataPerformanceDataInterval, _
+                                                               ByVal bWithBasePoints As Boolean) As List(Of SaveDataMachineCommands)
+
+        Dim lstRv As New List(Of SaveDataMachineCommands)
+
+        For Each oDPs As ChtByDaysDataPoints In o7DDS.DataPointsSet
+            If Not oDPs.HasAssociatedMachineTool Then Continue For
+            Dim oMC As SaveDataMachineCommands = SaveDataMachineCommands.Create(oDPs.AssociatedMachineTool)
+            Dim lstSaved As New List(Of MEvSessionDataPoint)
+            For Each dp As ChtByDaysDataPoint In oDPs.Points
+                If Not BuildPreprocessPerformanceDataSaveData_SaveThisDp(uf, oMC.MachineTool, dp, oInterval) Then Continue For
+                For Each bdp As ChtDataPoint In dp.BaseDataPoints.Points
+                    Dim sdp As MEvSessionDataPoint = TryCast(bdp, MEvSessionDataPoint)
+                    If sdp Is Nothing OrElse sdp.EvDataRecord Is Nothing OrElse lstSaved.Contains(sdp) Then Continue For
+                    lstSaved.Add(sdp)
+                    Dim lstCommands As New List(Of String)
+                    lstCommands.Add(BuildPreprocessPerformanceSaveDataCommand(oMC.MachineTool, dp, sdp, dp.ProductionData))
+                    If bWithBasePoints Then
+                        lstCommands.Add(BuildPreprocessPerformanceSaveDataBasePointCommand(cps, oMC.MachineTool, dp, sdp))
+                    End If
+                    oMC.Add(dp, lstCommands)
+                Next
+            Next
+            If oMC.Points.Count > 0 Then lstRv.Add(oMC)
+        Next
+
+        Return lstRv
+
+    End Function
+
+    ''' <summary>
+    ''' Verifies or creates the target database, cleans the stale rows of each machine and runs the
+    ''' commands, reporting the saved points.
+    ''' </summary>
+    Private Function BuildPreprocessPerformanceSaveData(ByVal uf As UserFeedback, _
+                                                        ByVal lstMachines As List(Of SaveDataMachineCommands), _
+                                                        ByVal oInterval As OEEDataPerformanceDataInterval, _
+                                                        ByVal bWithBasePoints As Boolean) As Boolean
+
+        Dim strConnectionString As String
+        Dim bCreated As Boolean
+        Dim iSaved As Integer = 0
+        Dim iTotal As Integer = SaveDataMachineCommands.CountPoints(lstMachines)
+
+        uf.StatusId = UserFeedback.EStatus.SaveData
+        uf.UpdateSavedPoints(iSaved, iTotal)
+
+        Try
+            strConnectionString = DbConfig.ConnectionString(Sfm800DbStructure.DbConfiguration.EDbType.Performance)
+            Using oConnection As New OleDbConnection(strConnectionString)
+                bCreated = False
+                If Not BuildPreprocessPerformanceSaveDataVerifyDb(uf, strConnectionString, oConnection) Then
+                    If Not BuildPreprocessPerformanceSaveDataCreateDb(uf, strConnectionString, oConnection) Then
+                        Return False
+                    End If
+                    bCreated = True
+                End If
+                oConnection.Open()
+                ' A new database gets the machine event table too, when its rows are saved.
+                If bCreated AndAlso bWithBasePoints Then
+                    MyStructurePerformanceDataMachEv.CreateTable(oConnection)
+                End If
+                For Each oMC As SaveDataMachineCommands In lstMachines
+                    BuildPreprocessPerformanceDataSaveData_CleanStaleData(uf, oMC.MachineTool, oMC.FirstDataPoint, oInterval)
+                    If Not SaveDataExecuteCommands(uf, oConnection, oMC, iSaved, iTotal) Then
+                        Return False
+                    End If
+                Next
+            End Using
+        Catch ex As Exception
+            uf.Message(FormatMessage(ex), "")
+            Return False
+        End Try
+
+        Return True
 
     End Function
 

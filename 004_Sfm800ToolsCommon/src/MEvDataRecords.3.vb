@@ -247,6 +247,168 @@ Partial Public Class MEvDataRecords
         Return My.Computer.FileSystem.FileExists(strTarget)
         '
     End Function
+
+    '
+    '   Save the OEE data of an evaluation run: one OEE row per data point and, for each session
+    '   behind the point, a row in the machine event table that marks the session as processed
+    '
+    Private Function BuildPreprocessOEEDataSaveData(cps As ChartParameters,
+                                                    uf As UserFeedback,
+                                                    o7DDS As ChtByDaysDataPointsSet,
+                                                    oInterval As OEEDataPerformanceDataInterval) As Boolean
+        '
+        Return BuildPreprocessOEESaveData(cps, uf, BuildPreprocessOEESaveDataCommands(cps, uf, o7DDS, oInterval, True), True)
+        '
+    End Function
+
+    '
+    '   Save the OEE data of a report run: one OEE row per data point
+    '
+    Private Function BuildPreprocessOEEReportSaveData(cps As ChartParameters,
+                                                      uf As UserFeedback,
+                                                      o7DDS As ChtByDaysDataPointsSet) As Boolean
+        '
+        Return BuildPreprocessOEESaveData(cps, uf, BuildPreprocessOEESaveDataCommands(cps, uf, o7DDS, Nothing, False), False)
+        '
+    End Function
+
+    '
+    '   Build the INSERT commands for the points to be saved, machine by machine
+    '
+    Friend Function BuildPreprocessOEESaveDataCommands(cps As ChartParameters,
+                                                       uf As UserFeedback,
+                                                       o7DDS As ChtByDaysDataPointsSet,
+                                                       oInterval As OEEDataPerformanceDataInterval,
+                                                       bWithBasePoints As Boolean) As List(Of SaveDataMachineCommands)
+        '
+        Dim lstRv As New List(Of SaveDataMachineCommands)
+        '
+        For Each oDPs As ChtByDaysDataPoints In o7DDS.DataPointsSet
+            If Not oDPs.HasAssociatedMachineTool Then Continue For
+            Dim oMC As SaveDataMachineCommands = SaveDataMachineCommands.Create(oDPs.AssociatedMachineTool)
+            For Each dp As ChtByDaysDataPoint In oDPs.Points
+                If Not BuildPreprocessOEEDataSaveData_SaveThisDp(dp, cps, uf, o7DDS, oInterval) Then Continue For
+                Dim lstCommands As New List(Of String)
+                lstCommands.Add(BuildPreprocessOEESaveDataCommand(cps, oMC.MachineTool, dp))
+                If bWithBasePoints Then
+                    For Each bdp As ChtDataPoint In dp.BaseDataPoints.Points
+                        Dim oSDP As MEvSessionDataPoint = TryCast(bdp, MEvSessionDataPoint)
+                        If oSDP IsNot Nothing AndAlso oSDP.EvDataRecord IsNot Nothing Then
+                            lstCommands.Add(BuildPreprocessOEESaveDataBasePointCommand(cps, oMC.MachineTool, dp, bdp))
+                        End If
+                    Next
+                End If
+                oMC.Add(dp, lstCommands)
+            Next
+            If oMC.Points.Count > 0 Then lstRv.Add(oMC)
+        Next
+        '
+        Return lstRv
+        '
+    End Function
+
+    '
+    '   Verify or create the target database, clean the stale rows of each machine and run the
+    '   commands, reporting the saved points
+    '
+    Private Function BuildPreprocessOEESaveData(cps As ChartParameters,
+                                                uf As UserFeedback,
+                                                lstMachines As List(Of SaveDataMachineCommands),
+                                                bWithBasePoints As Boolean) As Boolean
+        '
+        Dim strConnectionString As String
+        Dim bCreated As Boolean
+        Dim iSaved As Integer
+        Dim iTotal As Integer
+        '
+        uf.StatusId = UserFeedback.EStatus.SaveData
+        iTotal = SaveDataMachineCommands.CountPoints(lstMachines)
+        iSaved = 0
+        uf.UpdateSavedPoints(iSaved, iTotal)
+        '
+        Try
+            strConnectionString = cps.ConnectionString(DbConfiguration.EDbType.Oee)
+            Using oDbCnn As New OleDbConnection(strConnectionString)
+                bCreated = False
+                If Not BuildPreprocessOEESaveDataVerifyDb(uf, strConnectionString, oDbCnn) Then
+                    If Not BuildPreprocessOEESaveDataCreateDb(uf, strConnectionString, oDbCnn) Then Return False
+                    bCreated = True
+                End If
+                oDbCnn.Open()
+                ' A new database gets the machine event table too, when its rows are saved.
+                If bCreated AndAlso bWithBasePoints Then MyStructureOEEDataMachEv.CreateTable(oDbCnn)
+                For Each oMC As SaveDataMachineCommands In lstMachines
+                    BuildPreprocessOEEDataSaveData_CleanStaleData(uf, oMC.MachineTool, oMC.FirstDataPoint)
+                    If Not SaveDataExecuteCommands(uf, oDbCnn, oMC, iSaved, iTotal) Then Return False
+                Next
+            End Using
+        Catch ex As Exception
+            uf.Message(Common.FormatMessage(ex), "")
+            Return False
+        End Try
+        '
+        Return True
+        '
+    End Function
+
+    '
+    '   Run the commands of one machine, point by point; False when the run was finished
+    '   (aborted) meanwhile
+    '
+    Private Function SaveDataExecuteCommands(uf As UserFeedback,
+                                             oDbCnn As OleDbConnection,
+                                             oMC As SaveDataMachineCommands,
+                                             ByRef iSaved As Integer,
+                                             iTotal As Integer) As Boolean
+        '
+        Dim oCMD As OleDbCommand = oDbCnn.CreateCommand
+        '
+        For Each lstCommands As List(Of String) In oMC.Points
+            For Each strSQL As String In lstCommands
+                oCMD.CommandText = strSQL
+                oCMD.ExecuteNonQuery()
+            Next
+            iSaved += 1
+            uf.UpdateSavedPoints(iSaved, iTotal)
+            If uf.IsFinished Then Return False
+        Next
+        '
+        Return True
+        '
+    End Function
+
+    '
+    '   The commands that save the points of one machine: one list per point. Stale rows are
+    '   cleaned from the start of the first point.
+    '
+    Friend Class SaveDataMachineCommands
+        '
+        Private Sub New(mt As MachineTool)
+            MachineTool = mt
+        End Sub
+        '
+        Public Shared Function Create(mt As MachineTool) As SaveDataMachineCommands
+            Return New SaveDataMachineCommands(mt)
+        End Function
+        '
+        Public ReadOnly Property MachineTool As MachineTool
+        Public Property FirstDataPoint As ChtByDaysDataPoint
+        Public ReadOnly Property Points As New List(Of List(Of String))
+        '
+        Public Sub Add(dp As ChtByDaysDataPoint, lstCommands As List(Of String))
+            If FirstDataPoint Is Nothing Then FirstDataPoint = dp
+            Points.Add(lstCommands)
+        End Sub
+        '
+        Public Shared Function CountPoints(lstMachines As List(Of SaveDataMachineCommands)) As Integer
+            Dim iCount As Integer = 0
+            For Each oMC As SaveDataMachineCommands In lstMachines
+                iCount += oMC.Points.Count
+            Next
+            Return iCount
+        End Function
+        '
+    End Class
     '
     '   OEE Data table structure
     '

@@ -284,7 +284,8 @@ Partial Public Class MEvDataRecords
     End Function
 
     ''' <summary>
-    ''' All six preprocess chart types share one builder. An unlisted type returns Nothing, which
+    ''' The preprocess types share the machine preprocess builders; the OEE and performance data
+    ''' of an evaluation run take the machines from cps. An unlisted type returns Nothing, which
     ''' the caller reports as no data.
     ''' </summary>
     Private Function BuildByDaysDataPointsSet(
@@ -303,6 +304,14 @@ Partial Public Class MEvDataRecords
 
             Case ChtByDaysDataPointsSet.EChtByDaysDataPointsSetTypeId.By1DayDetailsOneMachine
                 Return BuildMachineDayDetailsDataPointsSet(uf, cps, dtmUpdateTime, oShift, oInterval)
+
+            Case ChtByDaysDataPointsSet.EChtByDaysDataPointsSetTypeId.PreprocessOEEData, _
+                 ChtByDaysDataPointsSet.EChtByDaysDataPointsSetTypeId.PreprocessPerformanceData
+                Return BuildMachinePreprocessOEEData(uf, cps, dtmUpdateTime, oShift, oInterval)
+            Case ChtByDaysDataPointsSet.EChtByDaysDataPointsSetTypeId.PreprocessGeneral, _
+                 ChtByDaysDataPointsSet.EChtByDaysDataPointsSetTypeId.PreprocessOEEReport, _
+                 ChtByDaysDataPointsSet.EChtByDaysDataPointsSetTypeId.PreprocessPerformanceReport
+                Return BuildMachinePreprocess(uf, cps, dtmUpdateTime, oShift, oInterval)
 
             Case ChtByDaysDataPointsSet.EChtByDaysDataPointsSetTypeId.ByMachinePreprocess
                 Return BuildMachinePreprocess(uf, cps, dtmUpdateTime, oShift, oInterval)

@@ -577,6 +577,32 @@ Public Class MEvStatusRow
         Me.StandardRowId = standardRowId
     End Sub
     '
+    'Saves the OEE status of one machine (table StatusMachine): the row of this
+    'machine and payload type is updated, or inserted when there is none.
+    '
+    Public Function SaveOEEData(ByVal uf As UserFeedback, ByVal updateTime As Date, ByVal machineTool As MachineTool, ByVal oPointsSets As ChtByDaysDataPointsSets) As Boolean
+        Try
+            Dim queries As String() = SaveOEEDataQueries(updateTime, machineTool, oPointsSets)
+            If queries Is Nothing Then Return False
+            Return StatusPayload.SaveRow(queries(0), queries(1), queries(2))
+        Catch ex As Exception
+            uf.Message(Sfm800DbStructure.Common.FormatMessage(ex))
+            Return False
+        End Try
+    End Function
+    '
+    'The exists, insert and update queries for the OEE status of one machine;
+    'Nothing when they cannot be made.
+    '
+    Friend Function SaveOEEDataQueries(ByVal updateTime As Date, ByVal machineTool As MachineTool, ByVal oPointsSets As ChtByDaysDataPointsSets) As String()
+        Dim payload As MachineStatusPayload = MachineStatusPayload.CreateOOEPayload(updateTime, machineTool, oPointsSets, EOEEPayloadType.baserecord, Columns)
+        Dim queryExists As String = ""
+        Dim queryInsert As String = ""
+        Dim queryUpdate As String = ""
+        If Not SaveOEEDataMakeQueryStrings(payload, queryExists, queryInsert, queryUpdate) Then Return Nothing
+        Return New String() {queryExists, queryInsert, queryUpdate}
+    End Function
+    '
     'Generates a query string for verification of whether this record exists.
     'Generates the query for insertion of a new record and for update of an 
     'existing record.  

@@ -70,6 +70,27 @@ Partial Public Class WorkstationStatus
         Return success
     End Function
 
+    ''' <summary>
+    ''' Saves the program states of one workstation (table StatusWorkstation): its row is updated,
+    ''' or inserted when there is none.
+    ''' </summary>
+    Public Function SaveInstances(w As Workstation, updateTime As DateTime) As Boolean
+        Dim queries As String() = SaveInstancesQueries(w, updateTime)
+        If queries Is Nothing Then Return False
+        Return StatusPayload.SaveRow(queries(0), queries(1), queries(2))
+    End Function
+
+    ''' <summary>
+    ''' The exists, insert and update queries for one workstation; Nothing when they cannot be made.
+    ''' </summary>
+    Friend Function SaveInstancesQueries(w As Workstation, updateTime As DateTime) As String()
+        Dim queryExists As String = ""
+        Dim queryInsert As String = ""
+        Dim queryUpdate As String = ""
+        If Not SaveInstancesMakeQueryStrings(CreatePayload(w, updateTime), queryExists, queryInsert, queryUpdate) Then Return Nothing
+        Return New String() {queryExists, queryInsert, queryUpdate}
+    End Function
+
     Private Function CreatePayload(w As Workstation, updateTime As DateTime) As WorkstationStatusPayload
         Return WorkstationStatusPayload.Create(w, updateTime)
     End Function

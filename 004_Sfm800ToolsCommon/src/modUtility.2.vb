@@ -655,6 +655,24 @@ Public MustInherit Class StatusPayload
         Return """" & text & """"
     End Function
 
+    ''' <summary>
+    ''' Writes one status row to the primary database: the update when queryExists finds the row,
+    ''' the insert otherwise. True when a row was written.
+    ''' </summary>
+    Friend Shared Function SaveRow(ByVal queryExists As String, ByVal queryInsert As String, ByVal queryUpdate As String) As Boolean
+        Using cnn As New System.Data.OleDb.OleDbConnection(Sfm800DbStructure.Common.DbConfig.ConnectionString(Sfm800DbStructure.DbConfiguration.EDbType.Primary))
+            cnn.Open()
+            Dim cmd As System.Data.OleDb.OleDbCommand = cnn.CreateCommand
+            Dim exists As Boolean
+            cmd.CommandText = queryExists
+            Using dr As System.Data.OleDb.OleDbDataReader = cmd.ExecuteReader
+                exists = dr.Read
+            End Using
+            cmd.CommandText = If(exists, queryUpdate, queryInsert)
+            Return cmd.ExecuteNonQuery() > 0
+        End Using
+    End Function
+
 #End Region
 
     Private Sub GeneratePayload()
