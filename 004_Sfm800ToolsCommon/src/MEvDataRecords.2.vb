@@ -784,15 +784,15 @@ Partial Public Class MEvDataRecords
                         strValue = mt.Id.ToString()
                     Case PerformanceTableStructure.ColumnId.EColumnId.MachineName
                         strValue = SQLQuote(mt.Name)
-                    Case PerformanceTableStructure.ColumnId.EColumnId.SessionStart
+                    Case PerformanceTableStructure.ColumnId.EColumnId.Start
                         strValue = SQLDateTime(sdp.SessionStart)
-                    Case PerformanceTableStructure.ColumnId.EColumnId.SessionEnd
+                    Case PerformanceTableStructure.ColumnId.EColumnId.Finish
                         strValue = SQLDateTime(sdp.SessionEnd)
                     Case PerformanceTableStructure.ColumnId.EColumnId.TotalParts
                         strValue = pd.TotalParts.ToString()
                     Case PerformanceTableStructure.ColumnId.EColumnId.BadParts
                         strValue = pd.BadParts.ToString()
-                    Case PerformanceTableStructure.ColumnId.EColumnId.HasNcFile
+                    Case PerformanceTableStructure.ColumnId.EColumnId.HasNcFileReference
                         strValue = SQLBoolean(pd.NcFile.HasReference)
                     Case PerformanceTableStructure.ColumnId.EColumnId.NcFileId
                         ' The NC file id, name and version columns are omitted when there is no
@@ -805,47 +805,47 @@ Partial Public Class MEvDataRecords
                     Case PerformanceTableStructure.ColumnId.EColumnId.NcFileVersion
                         bInclude = pd.NcFile.HasReference
                         strValue = pd.NcFile.Version.ToString()
-                    Case PerformanceTableStructure.ColumnId.EColumnId.NominalCycleTime
+                    Case PerformanceTableStructure.ColumnId.EColumnId.NominalCycleTimeInSeconds
                         strValue = iNominalCycleTimeSeconds.ToString()
-                    Case PerformanceTableStructure.ColumnId.EColumnId.ActualProductionTime
+                    Case PerformanceTableStructure.ColumnId.EColumnId.ActualCycleTimeInSeconds
                         strValue = dblActualProductionSeconds.ToString()
-                    Case PerformanceTableStructure.ColumnId.EColumnId.ElapsedTime
+                    Case PerformanceTableStructure.ColumnId.EColumnId.TotalCycleTimeInSeconds
                         strValue = sdp.EvDataRecord.ElapsedTime.Span.TotalSeconds.ToString()
-                    Case PerformanceTableStructure.ColumnId.EColumnId.NonProductionTime
+                    Case PerformanceTableStructure.ColumnId.EColumnId.NonProductionCycleTimeInSeconds
                         strValue = sdp.NonProductionSecondsReported.ToString()
                     Case PerformanceTableStructure.ColumnId.EColumnId.Performance
                         ' Keeps one to four decimals: 80 becomes "80.0" and 83.333333 becomes
                         ' "83.3333".
                         strValue = dblPerformance.ToString("0.0###")
-                    Case PerformanceTableStructure.ColumnId.EColumnId.NcFileKey
+                    Case PerformanceTableStructure.ColumnId.EColumnId.NcFileNameVersion
                         ' Composite keys join the parts with ':'. File "P100" version 3 on machine
                         ' "M1" gives 'P100:3', 'M1:P100:3' and 'P100:3:M1' for the three key
                         ' columns.
                         strValue = SQLQuote(pd.NcFile.Name & ":" & pd.NcFile.Version.ToString())
-                    Case PerformanceTableStructure.ColumnId.EColumnId.MachineNcFileKey
+                    Case PerformanceTableStructure.ColumnId.EColumnId.MachineNameNcFileNameVersion
                         strValue = SQLQuote(mt.Name & ":" & pd.NcFile.Name & ":" & pd.NcFile.Version.ToString())
-                    Case PerformanceTableStructure.ColumnId.EColumnId.NcFileMachineKey
+                    Case PerformanceTableStructure.ColumnId.EColumnId.NcFileNameVersionMachineName
                         strValue = SQLQuote(pd.NcFile.Name & ":" & pd.NcFile.Version.ToString() & ":" & mt.Name)
                     Case PerformanceTableStructure.ColumnId.EColumnId.JobNumber
                         strValue = SQLQuote(strSessionJobNumber)
                     Case PerformanceTableStructure.ColumnId.EColumnId.StartDate
                         strValue = SQLDateOnly(dp.DisplayedStartTime)
-                    Case PerformanceTableStructure.ColumnId.EColumnId.StartTime
+                    Case PerformanceTableStructure.ColumnId.EColumnId.StartTimeOfDay
                         strValue = SQLTimeOnly(dp.DisplayedStartTime)
-                    Case PerformanceTableStructure.ColumnId.EColumnId.EndDate
+                    Case PerformanceTableStructure.ColumnId.EColumnId.FinishDate
                         strValue = SQLDateOnly(dp.EndTime)
-                    Case PerformanceTableStructure.ColumnId.EColumnId.EndTime
+                    Case PerformanceTableStructure.ColumnId.EColumnId.FinishTimeOfDay
                         strValue = SQLTimeOnly(dp.EndTime)
-                    Case PerformanceTableStructure.ColumnId.EColumnId.HasUser
+                    Case PerformanceTableStructure.ColumnId.EColumnId.IsUserLoggedIn
                         strValue = SQLBoolean(bHasUser)
-                    Case PerformanceTableStructure.ColumnId.EColumnId.UserId
+                    Case PerformanceTableStructure.ColumnId.EColumnId.UserLoginId
                         ' oUser is read only when a logged-in user was found. Otherwise both user
                         ' columns are omitted.
                         bInclude = bHasUser
                         If bInclude Then
                             strValue = oUser.Id.ToString()
                         End If
-                    Case PerformanceTableStructure.ColumnId.EColumnId.UserName
+                    Case PerformanceTableStructure.ColumnId.EColumnId.UserLoginName
                         bInclude = bHasUser
                         If bInclude Then
                             strValue = SQLQuote(oUser.Name)
@@ -969,13 +969,13 @@ Partial Public Class MEvDataRecords
                 strFormat = ""
                 bQuoted = False
                 Select Case oColumnId.Id
-                    Case OEEMachEvTableStructure.ColumnId.EColumnId.RecordId
+                    Case OEEMachEvTableStructure.ColumnId.EColumnId.DataRecordId
                         strValue = oRecord.Id.ToString()
                     Case OEEMachEvTableStructure.ColumnId.EColumnId.MachineId
                         strValue = mt.Id.ToString()
-                    Case OEEMachEvTableStructure.ColumnId.EColumnId.EndTime
+                    Case OEEMachEvTableStructure.ColumnId.EColumnId.Finish
                         strValue = SQLDateTime(dp.EndTime)
-                    Case OEEMachEvTableStructure.ColumnId.EColumnId.StartTime
+                    Case OEEMachEvTableStructure.ColumnId.EColumnId.Start
                         strValue = SQLDateTime(dp.DisplayedStartTime)
                 End Select
 

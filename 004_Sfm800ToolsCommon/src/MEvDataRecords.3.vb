@@ -635,63 +635,63 @@ Partial Public Class MEvDataRecords
             Dim iV As Integer
             If 1 = 1 Then
                 Select Case oTSC.Id
-                    Case OEETableStructure.ColumnId.EColumnId.MTCOEEMachineId
+                    Case OEETableStructure.ColumnId.EColumnId.MachineId
                         iV = mt.Id : strv = iV.ToString
-                    Case OEETableStructure.ColumnId.EColumnId.MTCOEEMachineName
+                    Case OEETableStructure.ColumnId.EColumnId.MachineName
                         strv = Common.SQLQuote(mt.Name)
-                    Case OEETableStructure.ColumnId.EColumnId.MTCOEEChartDataPointCount
+                    Case OEETableStructure.ColumnId.EColumnId.ActiveSessionCount
                         strv = iCount.ToString
-                    Case OEETableStructure.ColumnId.EColumnId.MTCOEEChartPeriodLengthSeconds
+                    Case OEETableStructure.ColumnId.EColumnId.ElapsedSeconds
                         strv = iDurX2.ToString
-                    Case OEETableStructure.ColumnId.EColumnId.MTCOEEProductionCount
+                    Case OEETableStructure.ColumnId.EColumnId.TotalParts
                         iV = oPD.TotalParts : strv = iV.ToString
                         If eUtilizationRole = MEvConstants.EMEvUtilizationRoleId.Production Then
                             Debug.Print("Recorded parts = " & oPD.TotalParts.ToString)
                         End If
-                    Case OEETableStructure.ColumnId.EColumnId.MTCOEEBadPartCount
+                    Case OEETableStructure.ColumnId.EColumnId.BadParts
                         iV = oPD.BadParts : strv = iV.ToString
                         If eUtilizationRole = MEvConstants.EMEvUtilizationRoleId.Production Then
                             Debug.Print("Recorded bad parts = " & oPD.BadParts.ToString)
                         End If
-                    Case OEETableStructure.ColumnId.EColumnId.MTCOEEJobIsPart
+                    Case OEETableStructure.ColumnId.EColumnId.HasIdentifier
                         strv = Common.SQLBoolean(oPD.Identifier.HasIdentifier)
-                    Case OEETableStructure.ColumnId.EColumnId.MTCOEEJobNumber
+                    Case OEETableStructure.ColumnId.EColumnId.IdentifierRawText
                         bBoolean = oPD.Identifier.HasIdentifier
                         If bBoolean Then strv = Common.SQLQuote(oPD.Identifier.RawText)
-                    Case OEETableStructure.ColumnId.EColumnId.MTCOEEJobTypeId
+                    Case OEETableStructure.ColumnId.EColumnId.IdentifierTypeId
                         bBoolean = oPD.Identifier.HasIdentifier
                         If bBoolean Then strv = oPD.Identifier.TypeId.ToString("D")
-                    Case OEETableStructure.ColumnId.EColumnId.MTCOEEJobTypeName
+                    Case OEETableStructure.ColumnId.EColumnId.IdentifierTypeName
                         bBoolean = oPD.Identifier.HasIdentifier
                         If bBoolean Then strv = Common.SQLQuote(oPD.Identifier.TypeName)
-                    Case OEETableStructure.ColumnId.EColumnId.MTCOEEJobTypeDescr
+                    Case OEETableStructure.ColumnId.EColumnId.IdentifierDescription
                         bBoolean = oPD.Identifier.HasIdentifier
                         If bBoolean Then strv = Common.SQLQuote(oPD.Identifier.Description)
-                    Case OEETableStructure.ColumnId.EColumnId.MTCOEEJobName
+                    Case OEETableStructure.ColumnId.EColumnId.IdentifierText
                         bBoolean = oPD.Identifier.HasIdentifier
                         If bBoolean Then strv = Common.SQLQuote(oPD.Identifier.Text)
-                    Case OEETableStructure.ColumnId.EColumnId.MTCOEEJobVersion
+                    Case OEETableStructure.ColumnId.EColumnId.IdentifierVersion
                         bBoolean = oPD.Identifier.HasIdentifier And oPD.Identifier.HasVersion
                         ' In a single-line If, every statement after Then, colons included,
                         ' belongs to the Then part, so iV and strv are both set only when bBoolean
                         ' is True.
                         If bBoolean Then iV = oPD.Identifier.Version : strv = iV.ToString
-                    Case OEETableStructure.ColumnId.EColumnId.MTCOEEGoalCycleTime
+                    Case OEETableStructure.ColumnId.EColumnId.NominalCycleTimeInSeconds
                         strv = iNCTX.ToString
                         '
-                    Case OEETableStructure.ColumnId.EColumnId.MTCOEEDataItemId
+                    Case OEETableStructure.ColumnId.EColumnId.NewestSessionItemId
                         If odi Is Nothing Then
                             strv = "0"
                         Else
                             iV = odi.BaseDataItemNumber : strv = iV.ToString
                         End If
-                    Case OEETableStructure.ColumnId.EColumnId.MTCOEEDataItemName
+                    Case OEETableStructure.ColumnId.EColumnId.NewestSessionItemName
                         If odi Is Nothing Then
                             strv = Common.SQLQuote("")
                         Else
                             strv = Common.SQLQuote(odi.BaseDataItemName)
                         End If
-                    Case OEETableStructure.ColumnId.EColumnId.MTCOEEJobIsRequested
+                    Case OEETableStructure.ColumnId.EColumnId.NewestSessionHasJobNumber
                         If odi Is Nothing Then
                             bRequested = False
                         Else
@@ -700,14 +700,14 @@ Partial Public Class MEvDataRecords
                         strv = Common.SQLBoolean(bRequested)
                     ' The operator-entered job number is used only when the data item asks for one
                     ' and a record exists; otherwise an empty quoted string is written.
-                    Case OEETableStructure.ColumnId.EColumnId.MTCOEEJobNumberOperatorCell
+                    Case OEETableStructure.ColumnId.EColumnId.NewestSessionJobNumber
                         strv = Common.SQLQuote("")
                         If (odi IsNot Nothing) AndAlso
                        (odi.Properties.RequiresJobNumber) AndAlso
                        (o52DR IsNot Nothing) Then
                             strv = Common.SQLQuote(o52DR.JobNumber)
                         End If
-                    Case OEETableStructure.ColumnId.EColumnId.MTCOEECTIsRequested ' Cycle time is requested in this MTC for this job
+                    Case OEETableStructure.ColumnId.EColumnId.NewestSessionHasEstimatedCycleTime ' Cycle time is requested in this MTC for this job
                         If odi Is Nothing Then
                             bRequested = False
                         Else
@@ -716,61 +716,61 @@ Partial Public Class MEvDataRecords
                         strv = Common.SQLBoolean(bRequested)
                     ' The estimated cycle time is written only when the data item asks for it and
                     ' a record exists; otherwise 0.
-                    Case OEETableStructure.ColumnId.EColumnId.MTCOEECycleTime ' Cycle time for this job, when requested
+                    Case OEETableStructure.ColumnId.EColumnId.NewestSessionEstimatedCycleTimeSeconds ' Cycle time for this job, when requested
                         strv = "0"
                         If (odi IsNot Nothing) AndAlso
                         (odi.Properties.RequiresCycleTime) AndAlso
                         (o52DR IsNot Nothing) Then
                             iV = o52DR.EstimatedCycleTimeSeconds : strv = iV.ToString
                         End If
-                    Case OEETableStructure.ColumnId.EColumnId.MTCOEEBasePeriodEndTime
+                    Case OEETableStructure.ColumnId.EColumnId.Finish
                         strv = Common.SQLDateTime(dp.EndTime)
-                    Case OEETableStructure.ColumnId.EColumnId.MTCOEEBasePeriodStartTime
+                    Case OEETableStructure.ColumnId.EColumnId.Start
                         strv = Common.SQLDateTime(dp.DisplayedStartTime)
-                    Case OEETableStructure.ColumnId.EColumnId.MTCOEEUtilizationRoleId
+                    Case OEETableStructure.ColumnId.EColumnId.RoleId
                         ' Format "d" writes the numeric value of the role; the name columns below
                         ' use the member name instead.
                         strv = eUtilizationRole.ToString("d")
-                    Case OEETableStructure.ColumnId.EColumnId.MTCOEEUtilizationRoleName
+                    Case OEETableStructure.ColumnId.EColumnId.RoleName
                         strv = Common.SQLQuote(MakeColumnAndValueListsGetOEERoleName(eUtilizationRole))
                         '
                         '   MTC Machine Event data
                         '
-                    Case OEETableStructure.ColumnId.EColumnId.MTCOEEMachEvName
+                    Case OEETableStructure.ColumnId.EColumnId.MachineNameRoleName
                         ' Machine name and role member name joined by a colon, e.g. "M1:Overrun".
                         strv = Common.SQLQuote(mt.Name & ":" & eUtilizationRole.ToString)
-                    Case OEETableStructure.ColumnId.EColumnId.MTCOEEBasePeriodStartDate
+                    Case OEETableStructure.ColumnId.EColumnId.StartDate
                         strv = Common.SQLDateOnly(dp.DisplayedStartTime)
-                    Case OEETableStructure.ColumnId.EColumnId.MTCOEEBasePeriodStartTimeOnly
+                    Case OEETableStructure.ColumnId.EColumnId.StartTimeOfDay
                         strv = Common.SQLTimeOnly(dp.DisplayedStartTime)
-                    Case OEETableStructure.ColumnId.EColumnId.MTCOEEBasePeriodEndDate
+                    Case OEETableStructure.ColumnId.EColumnId.FinishDate
                         strv = Common.SQLDateOnly(dp.EndTime)
-                    Case OEETableStructure.ColumnId.EColumnId.MTCOEEBasePeriodEndTimeOnly
+                    Case OEETableStructure.ColumnId.EColumnId.FinishTimeOfDay
                         strv = Common.SQLTimeOnly(dp.EndTime)
-                    Case OEETableStructure.ColumnId.EColumnId.MTCOEEOperatorIsLoggedIn
+                    Case OEETableStructure.ColumnId.EColumnId.IsUserLoggedIn
                         strv = Common.SQLBoolean(bUserLoggedIn)
-                    Case OEETableStructure.ColumnId.EColumnId.MTCOEEOperatorId
+                    Case OEETableStructure.ColumnId.EColumnId.UserLoginId
                         bBoolean = bUserLoggedIn
                         ' LoggedInUser is read only when TryGetLoggedInUser succeeded; both
                         ' assignments sit inside the single-line If.
                         If bBoolean Then iV = LoggedInUser.Id : strv = iV.ToString
-                    Case OEETableStructure.ColumnId.EColumnId.MTCOEEOperatorName
+                    Case OEETableStructure.ColumnId.EColumnId.UserLoginName
                         bBoolean = bUserLoggedIn
                         If bBoolean Then strv = Common.SQLQuote(LoggedInUser.Name)
-                    Case OEETableStructure.ColumnId.EColumnId.MTCOEEJobIsSpecified
+                    Case OEETableStructure.ColumnId.EColumnId.HasJobNumber
                         strv = Common.SQLBoolean(bHasJobNumber)
-                    Case OEETableStructure.ColumnId.EColumnId.MTCOEEJobNumberMachine
+                    Case OEETableStructure.ColumnId.EColumnId.JobNumber
                         bBoolean = bHasJobNumber
                         If bBoolean Then strv = Common.SQLQuote(strJobNumber)
                         '
                         '   Display name and overrun information texts
                         '
-                    Case OEETableStructure.ColumnId.EColumnId.MTCOEEDisplayName
+                    Case OEETableStructure.ColumnId.EColumnId.MachineNameRoleNameSessionItemName
                         ' strDisplayName is reset for each column, so this column and the overrun
                         ' info each read the data item name again.
                         If Not (odi Is Nothing) Then strDisplayName = odi.BaseDataItemName
                         strv = Common.SQLQuote(mt.Name & ":" & eUtilizationRole.ToString & ":" & strDisplayName)
-                    Case OEETableStructure.ColumnId.EColumnId.MTCOEEOverrunInfo
+                    Case OEETableStructure.ColumnId.EColumnId.MachineRoleSessionIdTextVersion
                         If Not (odi Is Nothing) Then strDisplayName = odi.BaseDataItemName
                         If oPD.Identifier.HasIdentifier Then
                             strOverrunInfoText = oPD.Identifier.Text
@@ -785,9 +785,9 @@ Partial Public Class MEvDataRecords
                         '
                         '   Overrun columns, only filled in for the overrun roles
                         '
-                    Case OEETableStructure.ColumnId.EColumnId.MTCOEEOverrunIsActive,
-                     OEETableStructure.ColumnId.EColumnId.MTCOEEOverrunCount,
-                     OEETableStructure.ColumnId.EColumnId.MTCOEEOverrunSeconds
+                    Case OEETableStructure.ColumnId.EColumnId.ExceedsNominalTime,
+                     OEETableStructure.ColumnId.EColumnId.ExceedsNominalTimeCount,
+                     OEETableStructure.ColumnId.EColumnId.ExcessTimeSeconds
                         ' The overrun columns are included only when the role is Overrun.
                         ' Information gives bActive = False, so for Information and every other
                         ' role the columns are omitted from the INSERT, not written as zero.
@@ -799,15 +799,15 @@ Partial Public Class MEvDataRecords
                         End Select
                         If bBoolean Then
                             Select Case oTSC.Id
-                                Case OEETableStructure.ColumnId.EColumnId.MTCOEEOverrunIsActive
+                                Case OEETableStructure.ColumnId.EColumnId.ExceedsNominalTime
                                     strv = Common.SQLBoolean(bActive)
-                                Case OEETableStructure.ColumnId.EColumnId.MTCOEEOverrunSeconds
+                                Case OEETableStructure.ColumnId.EColumnId.ExcessTimeSeconds
                                     Dim dX As Double
                                     ' Unlike the whole seconds used elsewhere, this keeps the
                                     ' fraction, e.g. 95.5, formatted with the current culture.
                                     dX = ts2X.TotalSeconds
                                     strv = dX.ToString
-                                Case OEETableStructure.ColumnId.EColumnId.MTCOEEOverrunCount
+                                Case OEETableStructure.ColumnId.EColumnId.ExceedsNominalTimeCount
                                     ' Points not flagged for the overrun count leave the column
                                     ' out altogether rather than writing 0.
                                     If dp.IncludeInOverrunCount Then
@@ -822,72 +822,74 @@ Partial Public Class MEvDataRecords
                         '
                         '   Duration columns
                         '
-                    Case OEETableStructure.ColumnId.EColumnId.MTCOEELongStop,
-                             OEETableStructure.ColumnId.EColumnId.MTCOEELongStopLE,
-                             OEETableStructure.ColumnId.EColumnId.MTCOEELongStopGT,
-                             OEETableStructure.ColumnId.EColumnId.MTCOEENotScheduled,
-                             OEETableStructure.ColumnId.EColumnId.MTCOEENotSchedBreak,
-                             OEETableStructure.ColumnId.EColumnId.MTCOEEIdle,
-                             OEETableStructure.ColumnId.EColumnId.MTCOEEOverrun,
-                             OEETableStructure.ColumnId.EColumnId.MTCOEENotSchedInterrupted,
-                             OEETableStructure.ColumnId.EColumnId.MTCOEENotSchedPlannedDowntime,
-                             OEETableStructure.ColumnId.EColumnId.MTCOEENotSchedIdle
+                    Case OEETableStructure.ColumnId.EColumnId.IdleElapsedSeconds,
+                             OEETableStructure.ColumnId.EColumnId.IdleSmallStopElapsedSeconds,
+                             OEETableStructure.ColumnId.EColumnId.IdleLongStopElapsedSeconds,
+                             OEETableStructure.ColumnId.EColumnId.InformationElapsedSeconds,
+                             OEETableStructure.ColumnId.EColumnId.ProductionElapsedSeconds,
+                             OEETableStructure.ColumnId.EColumnId.ProductionElapsedOverrunSeconds,
+                             OEETableStructure.ColumnId.EColumnId.ProductionElapsedNominalSeconds,
+                             OEETableStructure.ColumnId.EColumnId.InterruptedProductionElapsedSeconds,
+                             OEETableStructure.ColumnId.EColumnId.PlannedDowntimeElapsedSeconds,
+                             OEETableStructure.ColumnId.EColumnId.NotScheduledForWorkElapsedSeconds
                         ' Duration columns are always written, never omitted; a column the role
                         ' does not map to gets "0".
                         strv = "0"
                         ' With no base points the whole period counts as a long stop, split by the
-                        ' small stop limit. With a 300 s limit and a 180 s period, LongStop = 180,
-                        ' LongStopLE = 180 and LongStopGT = 0. A period of exactly 300 s goes to
-                        ' LE.
+                        ' small stop limit. With a 300 s limit and a 180 s period, IdleElapsedSeconds
+                        ' = 180, IdleSmallStopElapsedSeconds = 180 and IdleLongStopElapsedSeconds =
+                        ' 0. A period of exactly 300 s goes to the small stop.
                         If iCount = 0 Then
                             Select Case oTSC.Id
-                                Case OEETableStructure.ColumnId.EColumnId.MTCOEELongStop
+                                Case OEETableStructure.ColumnId.EColumnId.IdleElapsedSeconds
                                     strv = iDurX2.ToString
-                                Case OEETableStructure.ColumnId.EColumnId.MTCOEELongStopLE
+                                Case OEETableStructure.ColumnId.EColumnId.IdleSmallStopElapsedSeconds
                                     If ts2 <= ts2SmallStopLimit Then strv = iDurX2.ToString Else strv = "0"
-                                Case OEETableStructure.ColumnId.EColumnId.MTCOEELongStopGT
+                                Case OEETableStructure.ColumnId.EColumnId.IdleLongStopElapsedSeconds
                                     If ts2 > ts2SmallStopLimit Then strv = iDurX2.ToString Else strv = "0"
                             End Select
                         Else
                             ' With base points, the period's seconds go to the columns picked by
-                            ' the role. Information fills NotScheduled and NotSchedBreak, Overrun
-                            ' fills NotSchedBreak and Idle, Production fills the Overrun column,
+                            ' the role. Information fills InformationElapsedSeconds and
+                            ' ProductionElapsedSeconds, Overrun fills ProductionElapsedSeconds and
+                            ' ProductionElapsedOverrunSeconds, Production fills
+                            ' ProductionElapsedNominalSeconds,
                             ' and the other listed roles fill their own column. Every other
                             ' duration column stays "0".
                             Select Case oTSC.Id
-                                Case OEETableStructure.ColumnId.EColumnId.MTCOEENotScheduled
+                                Case OEETableStructure.ColumnId.EColumnId.InformationElapsedSeconds
                                     Select Case eUtilizationRole
                                         Case MEvConstants.EMEvUtilizationRoleId.Information
                                             strv = iDurX2.ToString
                                     End Select
-                                Case OEETableStructure.ColumnId.EColumnId.MTCOEENotSchedInterrupted
+                                Case OEETableStructure.ColumnId.EColumnId.InterruptedProductionElapsedSeconds
                                     Select Case eUtilizationRole
                                         Case MEvConstants.EMEvUtilizationRoleId.InterruptedProduction
                                             strv = iDurX2.ToString
                                     End Select
-                                Case OEETableStructure.ColumnId.EColumnId.MTCOEENotSchedIdle
+                                Case OEETableStructure.ColumnId.EColumnId.NotScheduledForWorkElapsedSeconds
                                     Select Case eUtilizationRole
                                         Case MEvConstants.EMEvUtilizationRoleId.NotScheduledForWork
                                             strv = iDurX2.ToString
                                     End Select
-                                Case OEETableStructure.ColumnId.EColumnId.MTCOEENotSchedPlannedDowntime
+                                Case OEETableStructure.ColumnId.EColumnId.PlannedDowntimeElapsedSeconds
                                     Select Case eUtilizationRole
                                         Case MEvConstants.EMEvUtilizationRoleId.PlannedDowntime
                                             strv = iDurX2.ToString
                                     End Select
-                                Case OEETableStructure.ColumnId.EColumnId.MTCOEENotSchedBreak
+                                Case OEETableStructure.ColumnId.EColumnId.ProductionElapsedSeconds
                                     Select Case eUtilizationRole
                                         Case MEvConstants.EMEvUtilizationRoleId.Information, MEvConstants.EMEvUtilizationRoleId.Overrun
                                             strv = iDurX2.ToString
                                     End Select
-                                Case OEETableStructure.ColumnId.EColumnId.MTCOEEIdle
+                                Case OEETableStructure.ColumnId.EColumnId.ProductionElapsedOverrunSeconds
                                     Select Case eUtilizationRole
                                         Case MEvConstants.EMEvUtilizationRoleId.Overrun
                                             strv = iDurX2.ToString
                                         Case Else
                                             strv = "0"
                                     End Select
-                                Case OEETableStructure.ColumnId.EColumnId.MTCOEEOverrun
+                                Case OEETableStructure.ColumnId.EColumnId.ProductionElapsedNominalSeconds
                                     Select Case eUtilizationRole
                                         Case MEvConstants.EMEvUtilizationRoleId.Production
                                             strv = iDurX2.ToString
@@ -1029,18 +1031,18 @@ Partial Public Class MEvDataRecords
             Dim iV As Integer
             If 1 = 1 Then
                 Select Case oTSC.Id
-                    Case PerformanceMachEvTableStructure.ColumnId.EColumnId.MTPEvId
+                    Case PerformanceMachEvTableStructure.ColumnId.EColumnId.DataRecordId
                         ' The event id comes from the session point's record, not from the newest
                         ' base point of dp.
                         iV = oDR.Id : strv = iV.ToString
-                    Case PerformanceMachEvTableStructure.ColumnId.EColumnId.MTCPEMachineId
+                    Case PerformanceMachEvTableStructure.ColumnId.EColumnId.MachineId
                         iV = mt.Id : strv = iV.ToString
 
-                    Case PerformanceMachEvTableStructure.ColumnId.EColumnId.MTPEvEndTime
+                    Case PerformanceMachEvTableStructure.ColumnId.EColumnId.Finish
                         ' Start and end come from the session, not from the displayed period of
                         ' dp.
                         strv = Common.SQLDateTime(oSDP.SessionEnd)
-                    Case PerformanceMachEvTableStructure.ColumnId.EColumnId.MTPEvStartTime
+                    Case PerformanceMachEvTableStructure.ColumnId.EColumnId.Start
                         strv = Common.SQLDateTime(oSDP.SessionStart)
                 End Select
 
