@@ -1213,6 +1213,9 @@ Partial Public Class ChartParameters
         DncFileTransfer     ' 5
         Machine1DaySummary ' 6
         Machine1DayDetails ' 7
+        CellTotal = DncFileDownload
+        MachineTotal = DncFileUpload
+        NcWorkTotal = DncFileTransfer
     End Enum
 
     ''' <summary>
@@ -1222,6 +1225,8 @@ Partial Public Class ChartParameters
         Undefined
         OverallOEE
         Performance
+        OeeReport = OverallOEE
+        PerformanceReport = Performance
     End Enum
     Private _chartType As EChartType = EChartType.Undefined
     Public Property ChartType As EChartType
@@ -2079,6 +2084,22 @@ Partial Public Class ChartParameters
 
     End Function
 
+    Private Function GetArchiveDataSupportTableCommandSqlServer(targetDataSource As String) As String
+        ' SELECT INTO writes a copy of the support table into the archive database, named by the
+        ' Database of the targetDataSource connection string, as <database>.dbo.<support table>.
+        ' Brackets in the names are doubled, and Nothing is treated as "".
+        Dim csb As New System.Data.Common.DbConnectionStringBuilder()
+        Dim database As Object = Nothing
+        csb.ConnectionString = If(targetDataSource, "")
+        If Not csb.TryGetValue("Initial Catalog", database) Then
+            csb.TryGetValue("Database", database)
+        End If
+        Return String.Format("SELECT * INTO [{0}].dbo.[{1}] FROM [{1}]",
+                                  If(database, "").ToString().Replace("]", "]]"),
+                                  Me.SupportTableName.Replace("]", "]]"))
+
+    End Function
+
     Private ReadOnly Property CreateIndexKeyQuerySets As CreateIndexKeyQuerySets
         Get
             Return Me._createIndexKeyQuerySets
@@ -2371,5 +2392,6 @@ Partial Public Class ChartParameters
     Public Enum EInstanceSemaphoreModeId
         XML
         Database
+        SemaphoreXml = XML
     End Enum
 End Class
