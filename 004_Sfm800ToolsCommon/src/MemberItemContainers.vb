@@ -47,8 +47,8 @@ Public Class MemberItemContainers
     Public Sub Refresh()
         Clear()
         Using oDbConnection As New OleDb.OleDbConnection(Sfm800DbStructure.Common.DbConfig.ConnectionString())
-            Using oDbCommand As OleDb.OleDbCommand = MakeSelectCommand()
-                oDbCommand.Connection = oDbConnection
+            Using oDbCommand As New OleDb.OleDbCommand(SelectCommandText, oDbConnection)
+                oDbCommand.Parameters.Add(MakeSelectParameter())
                 oDbConnection.Open()
                 Using oDataReader As OleDb.OleDbDataReader = oDbCommand.ExecuteReader()
                     Do While oDataReader.Read()
@@ -64,16 +64,24 @@ Public Class MemberItemContainers
     End Sub
 
     ''' <summary>
-    ''' SELECT of the container id column of the linking table for the member's id, which goes in
-    ''' as the one parameter.
+    ''' SELECT of the container id column of the linking table for one member id, which goes in as
+    ''' the one parameter.
     ''' </summary>
-    Friend Function MakeSelectCommand() As OleDb.OleDbCommand
-        Dim oDbCommand As New OleDb.OleDbCommand()
-        oDbCommand.CommandText = "SELECT " & Sfm800DbStructure.Common.SQLDelimit(Parent.Containers.ContainerIdField) & _
-            " FROM " & Sfm800DbStructure.Common.SQLDelimit(Parent.TableName) & _
-            " WHERE " & Sfm800DbStructure.Common.SQLDelimit(Parent.Items.ItemIdField) & " = ?"
-        oDbCommand.Parameters.Add(New OleDb.OleDbParameter(Parent.Items.ItemIdField, OleDb.OleDbType.Integer)).Value = ActiveMember.ItemId
-        Return oDbCommand
+    Friend ReadOnly Property SelectCommandText As String
+        Get
+            Return "SELECT " & Sfm800DbStructure.Common.SQLDelimit(Parent.Containers.ContainerIdField) & _
+                " FROM " & Sfm800DbStructure.Common.SQLDelimit(Parent.TableName) & _
+                " WHERE " & Sfm800DbStructure.Common.SQLDelimit(Parent.Items.ItemIdField) & " = ?"
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' The member's id, as the parameter of SelectCommandText.
+    ''' </summary>
+    Friend Function MakeSelectParameter() As OleDb.OleDbParameter
+        Dim oParameter As New OleDb.OleDbParameter(Parent.Items.ItemIdField, OleDb.OleDbType.Integer)
+        oParameter.Value = ActiveMember.ItemId
+        Return oParameter
     End Function
 
 End Class
