@@ -5,7 +5,7 @@ Public Class Cht7DayDataPoints
     Inherits ChtByDaysDataPoints
 
     Private Sub New(ByVal parent As Cht7DayDataPointsSet, ByVal enmDataClass As ChtByDaysDataPoint.EDataClass, ByVal intOffset As Integer, ByVal dtmBegin As DateTime, ByVal dtmEnd As DateTime, ByVal oShift As MEvShift)
-        MyBase.New(parent:=parent, _
+        MyBase.New(oParent:=parent, _
                    enmDataClass:=enmDataClass, intOffset:=intOffset, _
                    dtmBegin:=dtmBegin, dtmEnd:=dtmEnd, oShift:=oShift)
     End Sub

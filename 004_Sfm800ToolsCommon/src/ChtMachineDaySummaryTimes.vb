@@ -34,7 +34,7 @@ Public Class ChtMachineDaySummaryTimes
         Get
             If Me.PointsSet.Count = 0 Then Return 0
             Dim point As ChtByDaysDataPoints = Me.PointsSet.First
-            Return point.Parent(nurid)
+            Return point.Parent.SessionCount(nurid)
         End Get
     End Property
     Private _BeginTime As Date = Date.MinValue

@@ -313,19 +313,6 @@ Partial Public Class MEvDataRecords
                  ChtByDaysDataPointsSet.EChtByDaysDataPointsSetTypeId.PreprocessPerformanceReport
                 Return BuildMachinePreprocess(uf, cps, dtmUpdateTime, oShift, oInterval)
 
-            Case ChtByDaysDataPointsSet.EChtByDaysDataPointsSetTypeId.ByMachinePreprocess
-                Return BuildMachinePreprocess(uf, cps, dtmUpdateTime, oShift, oInterval)
-            Case ChtByDaysDataPointsSet.EChtByDaysDataPointsSetTypeId.ByMachinePreprocessMESLineData
-                Return BuildMachinePreprocess(uf, cps, dtmUpdateTime, oShift, oInterval)
-            Case ChtByDaysDataPointsSet.EChtByDaysDataPointsSetTypeId.ByMachinePreprocessOEEData
-                Return BuildMachinePreprocess(uf, cps, dtmUpdateTime, oShift, oInterval)
-            Case ChtByDaysDataPointsSet.EChtByDaysDataPointsSetTypeId.ByMachinePreprocessSummaryStatusData
-                Return BuildMachinePreprocess(uf, cps, dtmUpdateTime, oShift, oInterval)
-            Case ChtByDaysDataPointsSet.EChtByDaysDataPointsSetTypeId.ByMachinePreprocessAlarms
-                Return BuildMachinePreprocess(uf, cps, dtmUpdateTime, oShift, oInterval)
-            Case ChtByDaysDataPointsSet.EChtByDaysDataPointsSetTypeId.ByMachinePreprocessMachState
-                Return BuildMachinePreprocess(uf, cps, dtmUpdateTime, oShift, oInterval)
-
             Case Else
 
         End Select

@@ -67,6 +67,7 @@ Public Class MEvStatusColumn
         Export_OOE_Month
         Export_TEEP_Month
         Export_PartsTime_Month
+        ChtUrl
     End Enum
 
     ''' <summary>

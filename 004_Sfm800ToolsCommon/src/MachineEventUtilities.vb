@@ -252,39 +252,39 @@ Public Class MEvStatusRow
                             ' The entry name is the column id name, "Machine", and the value
                             ' is the quoted machine name.
                             Me.AddEntry(oColumn.Id.ToString, StatusPayload.Quote(MachineTool.Name))
-                        Case MEvStatusColumn.EColumnId.CostRates
+                        Case MEvStatusColumn.EColumnId.Export_MachineCostRates
                             GeneratePayloadEntriesMachineCostRates()
-                        Case MEvStatusColumn.EColumnId.OEEToday
+                        Case MEvStatusColumn.EColumnId.Export_OEE_Today2
                             GeneratePayloadEntriesForTimespan(ETimeSection.OEE, ETimeFrame.Today2)
-                        Case MEvStatusColumn.EColumnId.OOEToday
+                        Case MEvStatusColumn.EColumnId.Export_OOE_Today2
                             GeneratePayloadEntriesForTimespan(ETimeSection.OOE, ETimeFrame.Today2)
-                        Case MEvStatusColumn.EColumnId.TEEPToday
+                        Case MEvStatusColumn.EColumnId.Export_TEEP_Today2
                             GeneratePayloadEntriesForTimespan(ETimeSection.TEEP, ETimeFrame.Today2)
-                        Case MEvStatusColumn.EColumnId.PartsTimeToday
+                        Case MEvStatusColumn.EColumnId.Export_PartsTime_Today2
                             GeneratePayloadEntriesForTimespan(ETimeSection.PartsTime, ETimeFrame.Today2)
-                        Case MEvStatusColumn.EColumnId.OEEYesterday
+                        Case MEvStatusColumn.EColumnId.Export_OEE_Yesterday
                             GeneratePayloadEntriesForTimespan(ETimeSection.OEE, ETimeFrame.Yesterday)
-                        Case MEvStatusColumn.EColumnId.OOEYesterday
+                        Case MEvStatusColumn.EColumnId.Export_OOE_Yesterday
                             GeneratePayloadEntriesForTimespan(ETimeSection.OOE, ETimeFrame.Yesterday)
-                        Case MEvStatusColumn.EColumnId.TEEPYesterday
+                        Case MEvStatusColumn.EColumnId.Export_TEEP_Yesterday
                             GeneratePayloadEntriesForTimespan(ETimeSection.TEEP, ETimeFrame.Yesterday)
-                        Case MEvStatusColumn.EColumnId.PartsTimeYesterday
+                        Case MEvStatusColumn.EColumnId.Export_PartsTime_Yesterday
                             GeneratePayloadEntriesForTimespan(ETimeSection.PartsTime, ETimeFrame.Yesterday)
-                        Case MEvStatusColumn.EColumnId.OEEWeek
+                        Case MEvStatusColumn.EColumnId.Export_OEE_Week
                             GeneratePayloadEntriesForTimespan(ETimeSection.OEE, ETimeFrame.Week)
-                        Case MEvStatusColumn.EColumnId.OOEWeek
+                        Case MEvStatusColumn.EColumnId.Export_OOE_Week
                             GeneratePayloadEntriesForTimespan(ETimeSection.OOE, ETimeFrame.Week)
-                        Case MEvStatusColumn.EColumnId.TEEPWeek
+                        Case MEvStatusColumn.EColumnId.Export_TEEP_Week
                             GeneratePayloadEntriesForTimespan(ETimeSection.TEEP, ETimeFrame.Week)
-                        Case MEvStatusColumn.EColumnId.PartsTimeWeek
+                        Case MEvStatusColumn.EColumnId.Export_PartsTime_Week
                             GeneratePayloadEntriesForTimespan(ETimeSection.PartsTime, ETimeFrame.Week)
-                        Case MEvStatusColumn.EColumnId.OEEMonth
+                        Case MEvStatusColumn.EColumnId.Export_OEE_Month
                             GeneratePayloadEntriesForTimespan(ETimeSection.OEE, ETimeFrame.Month)
-                        Case MEvStatusColumn.EColumnId.OOEMonth
+                        Case MEvStatusColumn.EColumnId.Export_OOE_Month
                             GeneratePayloadEntriesForTimespan(ETimeSection.OOE, ETimeFrame.Month)
-                        Case MEvStatusColumn.EColumnId.TEEPMonth
+                        Case MEvStatusColumn.EColumnId.Export_TEEP_Month
                             GeneratePayloadEntriesForTimespan(ETimeSection.TEEP, ETimeFrame.Month)
-                        Case MEvStatusColumn.EColumnId.PartsTimeMonth
+                        Case MEvStatusColumn.EColumnId.Export_PartsTime_Month
                             GeneratePayloadEntriesForTimespan(ETimeSection.PartsTime, ETimeFrame.Month)
 
                     End Select
@@ -718,23 +718,23 @@ Public Class MEvStatusRow
         Select Case columnId
             Case MEvStatusColumn.EColumnId.Machine
                 Return True
-            Case MEvStatusColumn.EColumnId.CostRates, _
-                MEvStatusColumn.EColumnId.OEEMonth, _
-                MEvStatusColumn.EColumnId.OOEMonth, _
-                MEvStatusColumn.EColumnId.TEEPMonth, _
-                MEvStatusColumn.EColumnId.PartsTimeMonth, _
-                MEvStatusColumn.EColumnId.OEEWeek, _
-                MEvStatusColumn.EColumnId.OOEWeek, _
-                MEvStatusColumn.EColumnId.TEEPWeek, _
-                MEvStatusColumn.EColumnId.PartsTimeWeek, _
-                MEvStatusColumn.EColumnId.OEEYesterday, _
-                MEvStatusColumn.EColumnId.OOEYesterday, _
-                MEvStatusColumn.EColumnId.TEEPYesterday, _
-                MEvStatusColumn.EColumnId.PartsTimeYesterday, _
-                MEvStatusColumn.EColumnId.OEEToday, _
-                MEvStatusColumn.EColumnId.OOEToday, _
-                MEvStatusColumn.EColumnId.TEEPToday, _
-                MEvStatusColumn.EColumnId.PartsTimeToday
+            Case MEvStatusColumn.EColumnId.Export_MachineCostRates, _
+                MEvStatusColumn.EColumnId.Export_OEE_Month, _
+                MEvStatusColumn.EColumnId.Export_OOE_Month, _
+                MEvStatusColumn.EColumnId.Export_TEEP_Month, _
+                MEvStatusColumn.EColumnId.Export_PartsTime_Month, _
+                MEvStatusColumn.EColumnId.Export_OEE_Week, _
+                MEvStatusColumn.EColumnId.Export_OOE_Week, _
+                MEvStatusColumn.EColumnId.Export_TEEP_Week, _
+                MEvStatusColumn.EColumnId.Export_PartsTime_Week, _
+                MEvStatusColumn.EColumnId.Export_OEE_Yesterday, _
+                MEvStatusColumn.EColumnId.Export_OOE_Yesterday, _
+                MEvStatusColumn.EColumnId.Export_TEEP_Yesterday, _
+                MEvStatusColumn.EColumnId.Export_PartsTime_Yesterday, _
+                MEvStatusColumn.EColumnId.Export_OEE_Today2, _
+                MEvStatusColumn.EColumnId.Export_OOE_Today2, _
+                MEvStatusColumn.EColumnId.Export_TEEP_Today2, _
+                MEvStatusColumn.EColumnId.Export_PartsTime_Today2
                 ' Cost and all time-span columns appear only on the OEE standard row.
                 Return standardRowId = EStandardRowId.OEE
             Case MEvStatusColumn.EColumnId.ChtUrl

@@ -170,6 +170,67 @@ Public Class NcFileHistoryRecord
         FixEventMacro
         ConvertBinaryToText
 
+        ' Actions of the machine transfer protocol (what was sent to or got from the control).
+        ConnectionStarted
+        NcProgramSend
+        NcProgramGet
+        NcProgramList
+        LadderSend
+        LadderGet
+        LadderActivate
+        LineProgramSend
+        LineProgramGet
+        ParameterSend
+        ParameterGet
+        ParameterList
+        MacroSend
+        MacroGet
+        LogGet
+        SendOtherFile
+        ReceiveOtherFile
+        DirectoryMake
+        DirectoryDelete
+        DirectoryList
+        DirectoryComplete
+        FileDelete
+        SimpleFileList
+
+        ' Steps of a data transfer.
+        DataTransferDownloadMemoryRequested
+        DataTransferDownloadMemoryInProgress
+        DataTransferDownloadMemoryFinished
+        DataTransferDownloadCompleted
+        DataTransferDownloadOtherMemoryStarted
+        DataTransferDownloadOtherMemoryInProgress
+        DataTransferDownloadOtherMemoryCompleted
+        DataTransferDownloadOtherMemoryAborted
+        DataTransferDownloadDripfeedRequested
+        DataTransferDownloadDripfeedInProgress
+        DataTransferDownloadOtherDripfeedStarted
+        DataTransferDownloadOtherDripfeedCompleted
+        DataTransferDownloadOtherDripfeedAborted
+        DataTransferUploadRequested
+        DataTransferUploadInProgress
+        DataTransferUploadFinished
+        DataTransferUploadCompleted
+        DataTransferUploadOtherStarted
+        DataTransferUploadOtherInProgress
+        DataTransferUploadOtherCompleted
+        DataTransferUploadOtherAborted
+        DataTransferCancelled
+
+        ' Other names: completions, and the first and last action of the queue, begin and
+        ' failure blocks above (ranges run in this numeric order).
+        DownloadThisCompleted = DataTransferDownloadCompleted
+        DownloadOtherCompleted = DataTransferDownloadOtherMemoryCompleted
+        UploadOtherCompleted = DataTransferUploadOtherCompleted
+        QueueJobBegin = QueueToSendUserRuntimeOnceMemory
+        QueueJobEndCompleted = QueueToReceiveRemoteRequest
+        PingBegin = FileTransferSendStart
+        TransferJobBeginAttempt = FileTransferReceiveRestart
+        PingFailed = FileTransferEndAbort
+        CanceledByOperator = FileTransferEndCancelled
+
     End Enum
 
     ''' <summary>

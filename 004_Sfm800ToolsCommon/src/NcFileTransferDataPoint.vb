@@ -29,7 +29,7 @@ Public Class NcFileTransferDataPoint
     ''' <summary>
     ''' Returns Nothing when either the record or the category is missing.
     ''' </summary>
-    Public Shared Function CreateCategorized( _
+    Public Shared Overloads Function CreateCategorized( _
                 ByVal r As NcFileHistoryRecord, ByVal oShift As MEvShift, _
                 ByVal c As Cht7DayDataCategory _
             ) As NcFileTransferDataPoint
@@ -189,7 +189,7 @@ Public Class NcFileTransferDataPoint
     ''' Linear search. Returns Nothing when no category with that number was added, for example
     ''' a series MakeCategories left out for the current chart type.
     ''' </summary>
-    Public Function GetCategory(ByVal categories As Cht7DayDataCategories, _
+    Public Overloads Function GetCategory(ByVal categories As Cht7DayDataCategories, _
                                 ByVal enmCategory As ESeriesCategory) As Cht7DayDataCategory
 
         For Each category As Cht7DayDataCategory In categories
