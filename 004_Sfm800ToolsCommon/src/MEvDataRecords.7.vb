@@ -638,6 +638,7 @@ Partial Public Class MEvDataRecords
         Case MEvDataRecord.EFieldId.EndTime, MEvDataRecord.EFieldId.EndDate, MEvDataRecord.EFieldId.EndTimeOnly, _
            MEvDataRecord.EFieldId.RunElapsedTime, MEvDataRecord.EFieldId.RunElapsedSeconds, _
            MEvDataRecord.EFieldId.RunElapsedDays, MEvDataRecord.EFieldId.RunElapsedTimeOnly
+          Return True
         Case Else
       End Select
     ElseIf uv.HasChange(PendingChange.EChangeId.MarkTime) Then

@@ -21,6 +21,7 @@ Public Class MEvSessionHistoryListViewData
       List
       Identity
       Data
+      Observed = Data
     End Enum
 
     ''' <summary>

@@ -27,6 +27,10 @@ Public Class PendingChange
         MarkTime
         NextIdleStart
         BadParts
+        EditSessionStartTime = StartTime
+        EditSessionEndTime = EndTime
+        EditMarkTime = MarkTime
+        EditSessionNextStartTime = NextIdleStart
     End Enum
     ''' <summary>
     ''' Returns Nothing for Undefined and BadParts. Bad-part edits go through

@@ -5,6 +5,13 @@ Public MustInherit Class UserFeedback
         Start
         Progress
         Finish
+        ' Names the feedback classes use: post at once, at most once per time span, or forced.
+        None = Start
+        UPDATE_RULE = Start
+        TimeSpan = Progress
+        SHOW_RULE = Progress
+        Complete = Finish
+        FLUSH_RULE = Finish
     End Enum
 
 
@@ -20,6 +27,12 @@ Public MustInherit Class UserFeedback
         Completed = -1
         Failed = -2
         Aborted = -3
+        ProcessingData = ProcessData
+        SavingData = SaveData
+        Complete = Completed
+        dbCOMPLETE = Completed
+        dbFAILED = Failed
+        dbABORTED = Aborted
     End Enum
 
 
