@@ -282,6 +282,15 @@ Public Class SaveStepsTests
         Assert.EndsWith(criteria, q(2))
     End Sub
 
+    <Fact>
+    Public Sub SqlServerArchiveCopiesTheSupportTableIntoTheArchiveDatabase()
+        Dim cps As New ChartParameters()
+        SetPrivate(cps, "SourceDbProviderId", Sfm800DbStructure.DbConfiguration.EProvider.SqlServer)
+        SetPrivate(cps, "SupportTableName", "Shifts")
+        Assert.Equal("SELECT * INTO [HistArch].dbo.[Shifts] FROM [Shifts]",
+                     cps.GetArchiveDataSupportTableCommand("Provider=SQLOLEDB;Data Source=srv;Initial Catalog=HistArch;Integrated Security=SSPI"))
+    End Sub
+
     ' Each preprocess set type reaches a machine preprocess builder (which then needs the machine
     ' list of the database, so it throws here); the evaluation ones take the machines from cps.
     <Theory>
