@@ -132,6 +132,138 @@ Public Class MEvDataRecord
         EstimatedCycleTimeSeconds
         EstimatedCycleTimeDays
         EstimatedCycleTimePartOfDay
+        ' MachEv2 columns that the edit-save INSERT builders copy or recalculate (MEvDataRecords.7/.8).
+        EndTime
+        EndDate
+        EndTimeOnly
+        RunElapsedTime
+        RunElapsedSeconds
+        RunElapsedDays
+        RunElapsedTimeOnly
+        IdleElapsedTime
+        IdleElapsedSeconds
+        IdleElapsedDays
+        IdleElapsedTimeOnly
+        EditStatus
+        EditStatusNotes
+        FactoryId
+        CellId
+        CellName
+        MachineId
+        MachineName
+        SessionId
+        SessionFileName
+        StartTime
+        StartDate
+        StartTimeOnly
+        PartCount
+        PartNumber
+        PartSerialNumber
+        RevisionNumber
+        OperationNumber
+        TerminatorNumber
+        CalminaNumber
+        ExternalNotes
+        ExternalDescription
+        InternalNotes
+        InFixture
+        FixtureName
+        ChangeOperator
+        ChangeOperatorName
+        ProgramLoadedBy
+        ProgramLoadedByName
+        ValidatedBy
+        ValidatedByName
+        JobSetupNotes
+        ProgramSetupNotes
+        StopRequestStatusId
+        StopRequestStatusName
+        StopRequestStatusNotes
+        StopRequestDateTime
+        StopRequestUserId
+        StopRequestUserName
+        EndOperatorReasonId
+        EndOperatorReasonName
+        EndOperatorReasonNotes
+        NominalCycleTimeSeconds
+        NominalCycleTimeDays
+        NominalCycleTimePartOfDay
+        ProductionTransferDateTime
+        ProductionTransferUserId
+        ProductionTransferUserName
+        ActualCycleTimeTransferDateTime
+        ActualCycleTimeTransferUserId
+        ActualCycleTimeTransferUserName
+        GoodPartsThisCycle
+        ManualPartsCount
+        ManualPartsNotes
+        IsWaitingForMaterial
+        MonitorStatus
+        IdleEndTime
+        OwnerId
+        OwnerTypeId
+        OldEndTime
+        OldWorkOrderNumber
+        EditFlag
+        AutomaticGenerated
+        StepId
+        DrawingNumber
+        DrawingRevisionNumber
+        DrawingImageFilePath
+        DrawingLength
+        DrawingWidth
+        DrawingThickness
+        DrawingWeight
+        TimeSinceStartOfDayInSeconds
+        MaterialFeatureType
+        MaterialFeatureId
+        GoodMaterialPartsCount
+        BadMaterialPartsCount
+        MaterialPartsCountNotes
+        MaterialPartId
+        SeqNum
+        LogId
+        ExtentId
+        CauseId
+        RunningElapsedSeconds
+        ProductionDurationInSeconds
+        ProductionPartCountGoalIdeal
+        InformationDurationInSecondsActual
+        ProductionDurationInSecondsActual
+        InterruptedProductionDurationInSecondsActual
+        PlannedDownDurationInSecondsActual
+        NotScheduledForWorkDurationInSecondsActual
+        EditStatusName
+        OriginalValueId
+        EditUserId
+        EditUserName
+        EditTimestamp
+        EventDateTimeAdjust
+        AddTime
+        DeleteTime
+        MarkDateOnly
+        MarkTypeId
+        MarkEventId
+        MarkMessageId
+        MarkGroupId
+        MarkNoteId
+        MarkReasonId
+        MarkReportFlag
+        CustomReport1
+        CustomReport2
+        MarkTimeOnly
+        StartDateOnly
+        DateTimeStartOfSession
+        NextIdleStart
+        NextIdleTotalSeconds
+        NextIdleTotalDays
+        NextIdleStartTime
+        LeftOvernightPrevId
+        LeftOvernightNextId
+        ReplacesEditStatusId
+        DateTimeClientEdit
+        UserNameClientEdit
+        UserIdClientEdit
     End Enum
 
 #End Region
@@ -156,7 +288,7 @@ Public Class MEvDataRecord
     ''' Reads a record like the overload below and also links the preceding session mark, so the
     ''' record can refer back to it.
     ''' </summary>
-    Public Shared Function ReadFromDataRecord(ByVal d As OleDb.OleDbDataReader, _
+    Public Shared Function ReadFromDataRecord(ByVal d As IDataRecord, _
                                               ByVal di As MEvDataItem, _
                                               ByVal previousMark As MEvDataRecord, _
                                               ByVal recordNumber As Integer) _
@@ -181,7 +313,7 @@ Public Class MEvDataRecord
     ''' row. Returns Nothing when no reader is given. Any property whose column is absent, unknown
     ''' or null keeps its default from the field declarations.
     ''' </summary>
-    Public Shared Function ReadFromDataRecord(ByVal d As OleDb.OleDbDataReader, _
+    Public Shared Function ReadFromDataRecord(ByVal d As IDataRecord, _
                                               ByVal di As MEvDataItem, _
                                               ByVal recordNumber As Integer) _
                                               As MEvDataRecord
