@@ -135,7 +135,9 @@ Public Class SaveStepsTests
         r.Value.RoleId = MEvConstants.EMEvValueRoleId.SessionClose
         r.ElapsedTime.UpdateStartTime(Day.AddMinutes(fromMinute))
         r.ElapsedTime.UpdateTotalSeconds((toMinute - fromMinute) * 60)
-        Return MEvSessionDataPoint.CreateUncategorized(r, MEvShift.CreateNoShift())
+        Dim sdp = MEvSessionDataPoint.CreateUncategorized(r, MEvShift.CreateNoShift())
+        GetType(MEvDataPoint).GetField("m_DataItem", BindingFlags.Instance Or BindingFlags.NonPublic).SetValue(sdp, MEvDataItem.Create(5))
+        Return sdp
     End Function
 
     Private Function MakeSet(ParamArray points As ChtByDaysDataPoint()) As PointsSet
@@ -303,7 +305,7 @@ Public Class SaveStepsTests
         Dim build = GetType(MEvDataRecords).GetMethod("BuildByDaysDataPointsSet", BindingFlags.Instance Or BindingFlags.NonPublic)
         Dim ex = Assert.ThrowsAny(Of TargetInvocationException)(
             Sub() build.Invoke(New MEvDataRecords(), New Object() {New Feedback(), New ChartParameters(), typeId, Day, MEvShift.CreateNoShift(), Nothing}))
-        Dim frames = New Diagnostics.StackTrace(ex.InnerException, False).GetFrames().Select(Function(f) f.GetMethod().Name).ToList()
+        Dim frames = New Diagnostics.StackTrace(ex.InnerException, False).GetFrames().Select(Function(f) If(f.GetMethod()?.Name, "")).ToList()
         Dim idx = frames.IndexOf("BuildByDaysDataPointsSet")
         Assert.True(idx > 0, ex.InnerException.ToString())
         Assert.Equal(builder, frames(idx - 1))
