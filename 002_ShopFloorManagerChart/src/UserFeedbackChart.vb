@@ -537,6 +537,7 @@ Public Class UserFeedbackChart
             ' The text is assigned only after the whole string is built, so a failure partway
             ' through leaves the previous progress text showing.
             Progress.Text = sb.ToString()
+            HasReportedCompleteAbortOrFail = IsFinished
 
         Catch ex As Exception
 
