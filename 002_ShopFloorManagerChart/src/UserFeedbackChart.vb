@@ -149,7 +149,7 @@ Public Class UserFeedbackChart
         DataItemCount = count
         DataItemTotal = total
 
-        PostFeedback()
+        PostFeedback(EPostRule.UPDATE_RULE)
 
     End Sub
 
@@ -197,7 +197,7 @@ Public Class UserFeedbackChart
         CurrentMachineTool = item
         MachineCount = count
         MachineTotal = total
-        PostFeedback()
+        PostFeedback(EPostRule.UPDATE_RULE)
     End Sub
 
     Private _elapsedTimeSegments As Integer = 0
@@ -372,7 +372,7 @@ Public Class UserFeedbackChart
         ProcessedTotal = 0
         RetrievedRecordCount = 0
 
-        PostFeedback()
+        PostFeedback(EPostRule.UPDATE_RULE)
     End Sub
 
 
@@ -386,7 +386,7 @@ Public Class UserFeedbackChart
         End Set
     End Property
 
-    Protected Overrides Sub PostFeedback(Optional rule As EPostRule = EPostRule.UPDATE_RULE)
+    Protected Overrides Sub PostFeedback(rule As EPostRule)
         ' Now is read once so the throttle check and the stored timestamp use the same
         ' instant.
         Dim dateNow As DateTime = Now
