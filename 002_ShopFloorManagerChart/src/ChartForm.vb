@@ -27,7 +27,6 @@ Public Class ChartForm
         Me.Text = cps.WindowTitle
         Me.Size = New Size(1024, 700)
         cht.Dock = DockStyle.Fill
-        cht.ChartAreas.Add("Main")
         AddHandler cht.MouseClick, AddressOf Chart_MouseClick
         lblDetails.Dock = DockStyle.Top
         rtbDetails.Dock = DockStyle.Fill
@@ -66,6 +65,15 @@ Public Class ChartForm
         BuildChart()
     End Sub
 
+    ''' <summary>
+    ''' Closing the window ends the chart run; a failed build has already finished it.
+    ''' </summary>
+    Protected Overrides Sub OnFormClosed(e As FormClosedEventArgs)
+        tmrUpdate.Stop()
+        If Not Feedback.IsFinished Then Feedback.StatusId = UserFeedback.EStatus.Completed
+        MyBase.OnFormClosed(e)
+    End Sub
+
     Private Sub tmrUpdate_Tick(sender As Object, e As EventArgs) Handles tmrUpdate.Tick
         BuildChart()
     End Sub
@@ -81,6 +89,8 @@ Public Class ChartForm
         Try
             Feedback.UpdateStatus("Building chart")
             cps.Filter.RefreshTimeSpan(dtmNow, dtmNow)
+            Dim strTitle As String = cps.Filter.MachineSelectionDescription & vbCrLf & cps.EffectiveTimeSpanDescription
+            If cht.ChartAreas.Count = 0 Then cht.ChartAreas.Add("Main")
             Dim ct As DataVisualization.Charting.SeriesChartType = cps.PreferredSeriesChartType
             Dim drs As MEvDataRecords = Utility.MyData.MachineEventHandler.DataRecords
             Dim dp As DataVisualization.Charting.DataPoint = Nothing
@@ -104,7 +114,7 @@ Public Class ChartForm
                 dbydFocus = TryCast(dp.Tag, ChtByDaysDataPoint)
             End If
             cht.Titles.Clear()
-            cht.Titles.Add(cps.Filter.MachineSelectionDescription & vbCrLf & cps.EffectiveTimeSpanDescription)
+            cht.Titles.Add(New DataVisualization.Charting.Title(strTitle))
             Feedback.UpdateStatus("Updated " & dtmNow.ToString("T"))
             If cps.IsUpdateable Then
                 tmrUpdate.Interval = CInt(Utility.MyData.Configuration.SfmChartsUpdateInterval.TotalMilliseconds)

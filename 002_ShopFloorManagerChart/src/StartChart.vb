@@ -13,8 +13,12 @@ Public Module StartChart
             Return 1
         End If
         Utility.Parameters = cps
+        ' The feedbacks write to this program's log, so its writer goes to the same folder.
         If cps.LogFolder.Length > 0 Then
             Sfm800DbStructure.CommandLineSwitches.Switches.StartLogChart(cps.GetLogPath())
+            My.Application.Log.DefaultFileLogWriter.Location = Logging.LogFileLocation.Custom
+            My.Application.Log.DefaultFileLogWriter.CustomLocation = cps.GetLogPath()
+            My.Application.Log.DefaultFileLogWriter.AutoFlush = True
         End If
         cps.UpdateSignal(InvokerSignalFile.EAutoProcessSignalStatusId.Started, cps.WindowTitle, InvokerSignalFile.EUpdateMode.Always2, InvokerSignalFile.EPrefixTypeId.Update)
 
@@ -49,10 +53,12 @@ Public Module StartChart
             strResult = "Failed: " & ex.Message
         End Try
 
+        ' The feedbacks that a run to its end leaves Completed.
+        Dim ufsFinishing As UserFeedback() = If(cps.FunctionId = ChartParameters.EFunction.EvaluateOEEDataPerformanceData, {ufs(1), ufs(2)}, {ufs(0)})
         Dim intExitCode As Integer = 0
-        For Each uf As UserFeedback In ufs
-            If uf.StatusId = UserFeedback.EStatus.Failed OrElse uf.StatusId = UserFeedback.EStatus.Aborted Then
-                If strResult = "Completed" Then strResult = uf.StatusId.ToString()
+        For Each uf As UserFeedback In ufsFinishing
+            If uf.StatusId <> UserFeedback.EStatus.Completed Then
+                If strResult = "Completed" Then strResult = If(uf.StatusId = UserFeedback.EStatus.Aborted, "Aborted", "Failed")
                 intExitCode = 2
             End If
         Next
