@@ -2020,9 +2020,9 @@ Partial Public Class ChartParameters
                 Case (MEvConstants.EMEvValueTypeId.Session)
 
                     Select Case edThis.Properties.UtilizationRoleId
-                        Case MEvConstants.EMEvUtilizationRoleId.OEERelevant
+                        Case MEvConstants.EMEvUtilizationRoleId.Production
                             lstOtherSessions.Add(edThis)
-                        Case MEvConstants.EMEvUtilizationRoleId.NoOEEImpact
+                        Case MEvConstants.EMEvUtilizationRoleId.Information
                             If (edThis.Properties.IsUserLogin) Then
                                 lstUserLoginSessions.Add(edThis)
                             Else

@@ -629,7 +629,7 @@ Public Class ChtByDaysDataPoint
                                              ChtMachineDaySummaryTimes.ESummaryElapsedTimeType.Information
                                         result = ChtMachineDaySummaryTimes.ESummaryElapsedTimeType.PlannedBreak
                                 End Select
-                            Case MEvConstants.EMEvUtilizationRoleId.JobSetup
+                            Case MEvConstants.EMEvUtilizationRoleId.Production
                                 Select Case result
                                     Case ChtMachineDaySummaryTimes.ESummaryElapsedTimeType.IdleOrNoData, _
                                             ChtMachineDaySummaryTimes.ESummaryElapsedTimeType.Information

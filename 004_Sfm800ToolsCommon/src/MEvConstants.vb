@@ -41,16 +41,12 @@ Public Module MEvConstants
 
     ''' <summary>
     ''' 0 to 5 are the roles part 005 stores (DataItem.UtilizationRoleIdEnum); the rest are the
-    ''' idle and overrun roles of the charts. The other names are aliases.
+    ''' idle and overrun roles of the charts. The other names are aliases; Information and
+    ''' Production have none, because their names are shown (UtilizationRoleName, OEE columns).
     ''' </summary>
     Public Enum EMEvUtilizationRoleId
         Information = 0
-        Available = Information
-        NoOEEImpact = Information
         Production = 1
-        Part = Production
-        JobSetup = Production
-        OEERelevant = Production
         InterruptedProduction = 2
         ProductionNDH = InterruptedProduction
         UnplannedBreak = InterruptedProduction

@@ -17,11 +17,11 @@ Partial Public Class MEvDataRecords
     ' A change type with no case here falls through, and the function returns False.
     Select Case changeType
       Case EChangeType.Start
-        Return SaveChangedBuildInsertQueryStart(oCommand, originalRecord, uv, ud, newQuery)
+        Return SaveChangedBuildInsertQueryStart(oCommand.ExecuteReader(), originalRecord, uv, ud, newQuery)
       Case EChangeType.Marker
-        Return SaveChangedBuildInsertQueryMark(oCommand, originalRecord, uv, ud, newQuery)
+        Return SaveChangedBuildInsertQueryMark(oCommand.ExecuteReader(), originalRecord, uv, ud, newQuery)
       Case EChangeType.Ended
-        Return SaveChangedBuildInsertQueryEnd(oCommand, originalRecord, uv, ud, newQuery)
+        Return SaveChangedBuildInsertQueryEnd(oCommand.ExecuteReader(), originalRecord, uv, ud, newQuery)
     End Select
   End Function
 
@@ -30,16 +30,15 @@ Partial Public Class MEvDataRecords
   ''' are recalculated from the pending edits, and the rest are copied. newQuery is set only when
   ''' True is returned.
   ''' </summary>
-  Private Function SaveChangedBuildInsertQueryEnd( _
-      ByVal oCommand As OleDbCommand, _
+  Friend Function SaveChangedBuildInsertQueryEnd( _
+      ByVal d As System.Data.Common.DbDataReader, _
       ByVal originalRecord As MEvDataRecord, _
       ByVal uv As MEvHistoryListItem.UpdatedValues, _
       ByVal ud As EditingUserAndDate, _
       ByRef newQuery As String _
       ) As Boolean
-    ' Only the first row of the command's result is used, so the command must select the
-    ' original record's columns.
-    Using d As OleDbDataReader = oCommand.ExecuteReader()    '<-- Do the actual query
+    ' Only the first row of the reader is used, so it must hold the original record's columns.
+    Using d
       If d.HasRows Then
         If d.Read Then
           Dim newEndTime As DateTime = DateTime.MinValue
@@ -205,7 +204,7 @@ Partial Public Class MEvDataRecords
         End If
       End If
     End Using
-    ' Returns False when the command returns no row, and newQuery is left as it was.
+    ' Returns False when the reader has no row, and newQuery is left as it was.
     Return False
   End Function
   ''' <summary>
@@ -214,7 +213,7 @@ Partial Public Class MEvDataRecords
   ''' column.
   ''' </summary>
   Private Function SaveChangedBuildInsertQueryCopyFieldValue( _
-      ByVal oRdr1 As OleDbDataReader, _
+      ByVal oRdr1 As System.Data.Common.DbDataReader, _
       ByVal i As Int32, ByVal fieldId As MEvDataRecord.EFieldId, _
       ByVal originalRecord As MEvDataRecord, _
       ByVal newIdleElapsedTime2 As TimeSpan, ByVal newRunElapsedTime As TimeSpan, _

@@ -293,15 +293,15 @@ Partial Public Class MEvDataRecords
     End Class
 
     ''' <summary>
-    ''' Builds an INSERT that copies the first row returned by oCommand and applies the edited
-    ''' mark time. Returns False and leaves newQuery unset when the command returns no row.
+    ''' Builds an INSERT that copies the first row of oReader and applies the edited mark time.
+    ''' Returns False and leaves newQuery unset when the reader has no row.
     ''' </summary>
-    Private Function SaveChangedBuildInsertQueryMark(ByVal oCommand As OleDb.OleDbCommand,
+    Friend Function SaveChangedBuildInsertQueryMark(ByVal oReader As System.Data.Common.DbDataReader,
                                                      ByVal originalRecord As MEvDataRecord,
                   ByVal uv As MEvHistoryListItem.UpdatedValues,
                   ByVal ud As EditingUserAndDate,
                   ByRef newQuery As String) As Boolean
-        Using oReader As OleDb.OleDbDataReader = oCommand.ExecuteReader()
+        Using oReader
             If oReader.HasRows Then
                 If oReader.Read() Then
                     Dim dtmMarkTime As DateTime = DateTime.MinValue
@@ -436,16 +436,15 @@ Partial Public Class MEvDataRecords
     End Function
 
     ''' <summary>
-    ''' Builds an INSERT that copies the first row returned by oCommand and applies the edited
-    ''' start and next idle times. Returns False and leaves newQuery unset when no row comes
-    ''' back.
+    ''' Builds an INSERT that copies the first row of oReader and applies the edited start and
+    ''' next idle times. Returns False and leaves newQuery unset when the reader has no row.
     ''' </summary>
-    Private Function SaveChangedBuildInsertQueryStart(ByVal oCommand As OleDb.OleDbCommand,
+    Friend Function SaveChangedBuildInsertQueryStart(ByVal oReader As System.Data.Common.DbDataReader,
                                                       ByVal originalRecord As MEvDataRecord,
                   ByVal uv As MEvHistoryListItem.UpdatedValues,
                   ByVal ud As EditingUserAndDate,
                   ByRef newQuery As String) As Boolean
-        Using oReader As OleDb.OleDbDataReader = oCommand.ExecuteReader()
+        Using oReader
             If oReader.HasRows Then
                 If oReader.Read() Then
                     Dim dtmStartTime As DateTime = DateTime.MinValue
@@ -595,6 +594,31 @@ Partial Public Class MEvDataRecords
         If originalRecord Is Nothing Then Throw New ArgumentNullException("originalRecord", "expected reference to machine event data record to modify")
         If ud Is Nothing Then Throw New ArgumentNullException("ud", "expected reference to editing user and date")
 
+        Dim sQuery As String = MarkRecordAsReplacedQuery(originalRecord, ud)
+
+        ' The inner catch wraps the query text into the error. The outer one shows any failure
+        ' through uf and returns, so nothing is rethrown to the caller.
+        Try
+            Dim oCommand As OleDb.OleDbCommand = oCnn.CreateCommand
+            oCommand.CommandText = sQuery
+
+            Dim cRowsAffected As Integer
+            Try
+                cRowsAffected = oCommand.ExecuteNonQuery
+            Catch ex As Exception
+                Throw New InvalidOperationException("Failed to execute: " & sQuery, ex)
+            End Try
+        Catch ex As Exception
+            uf.Message(Common.FormatMessage(ex, sQuery), "")
+            Exit Sub
+        End Try
+
+    End Sub
+
+    ''' <summary>
+    ''' The UPDATE that MarkRecordAsReplaced runs.
+    ''' </summary>
+    Friend Function MarkRecordAsReplacedQuery(ByVal originalRecord As MEvDataRecord, ByVal ud As EditingUserAndDate) As String
         Dim oSb As New System.Text.StringBuilder
         Dim fHasPrevious As Boolean = False
         ' Walks every EFieldId, so the SET list follows enum order; only the five edit fields
@@ -624,29 +648,11 @@ Partial Public Class MEvDataRecords
         Next
 
         ' Targets the single original row by its Id.
-        Dim sQuery As String = "UPDATE " & Common.SQLDelimit(Me.TableName) & vbCrLf &
+        Return "UPDATE " & Common.SQLDelimit(Me.TableName) & vbCrLf &
                                 "SET " & oSb.ToString & vbCrLf &
                                 "WHERE " & Common.SQLDelimit(MEvDataRecord.EFieldId.Id.ToString) &
                                 " = " & originalRecord.Id
-
-        ' The inner catch wraps the query text into the error. The outer one shows any failure
-        ' through uf and returns, so nothing is rethrown to the caller.
-        Try
-            Dim oCommand As OleDb.OleDbCommand = oCnn.CreateCommand
-            oCommand.CommandText = sQuery
-
-            Dim cRowsAffected As Integer
-            Try
-                cRowsAffected = oCommand.ExecuteNonQuery
-            Catch ex As Exception
-                Throw New InvalidOperationException("Failed to execute: " & sQuery, ex)
-            End Try
-        Catch ex As Exception
-            uf.Message(Common.FormatMessage(ex, sQuery), "")
-            Exit Sub
-        End Try
-
-    End Sub
+    End Function
 
     ''' <summary>
     ''' Returns the newest row by DateTimeStamp for this machine's Id and the item's

@@ -288,7 +288,7 @@ Public Class MEvSessionDataPoint
 
     ''' <summary>
     ''' Points of any other type count as older. A later SessionStart is newer. On equal starts,
-    ''' roles rank NotScheduledForWork, then Maintenance, ProductionNDH, Production, Available. This
+    ''' roles rank NotScheduledForWork, then Maintenance, ProductionNDH, Production, Information. This
     ''' point is newer unless the other point's role ranks higher, and equal roles count as newer.
     ''' </summary>
     Public Overrides Function IsNewerThan(ByVal p As ChtDataPoint) As Boolean
@@ -297,7 +297,7 @@ Public Class MEvSessionDataPoint
         If Me.SessionStart > pMEv.SessionStart Then Return True
         If Me.SessionStart < pMEv.SessionStart Then Return False
         Select Case Me.EvDataRecord.UtilizationRoleId
-            Case MEvConstants.EMEvUtilizationRoleId.Available
+            Case MEvConstants.EMEvUtilizationRoleId.Information
                 Select Case pMEv.EvDataRecord.UtilizationRoleId
                     Case MEvConstants.EMEvUtilizationRoleId.Production, MEvConstants.EMEvUtilizationRoleId.Maintenance, MEvConstants.EMEvUtilizationRoleId.ProductionNDH, MEvConstants.EMEvUtilizationRoleId.NotScheduledForWork
                         Return False

@@ -1,0 +1,94 @@
+Imports Sfm800ToolsCommon
+
+' The SQL that saving an edited MachEv2 record builds: the INSERT of the new version (from the
+' original row and the pending edits) and the UPDATE that marks the original as replaced.
+' The rows are made here; Jet literals are used (no DbConfig).
+Public Class EditSaveSqlTests
+
+    Private Class Editor
+        Implements MEvDataRecords.IUser
+        Public ReadOnly Property Name As String Implements MEvDataRecords.IUser.Name
+            Get
+                Return "O'Neil"
+            End Get
+        End Property
+        Public ReadOnly Property Id As Integer Implements MEvDataRecords.IUser.Id
+            Get
+                Return 5
+            End Get
+        End Property
+    End Class
+
+    Private Shared ReadOnly EditTime As New DateTime(2025, 3, 12, 11, 0, 0)
+    Private Shared ReadOnly Records As New MEvDataRecords
+
+    ' A closed session: run from 10:00 to 10:30, idle from 09:45 before it.
+    Private Shared Function SessionEndRow() As DataTable
+        Dim t As New DataTable("MachEv2")
+        t.Columns.Add("Id", GetType(Integer))
+        t.Columns.Add("EndTime", GetType(DateTime))
+        t.Columns.Add("RunElapsedTime", GetType(DateTime))
+        t.Columns.Add("RunElapsedSeconds", GetType(Integer))
+        t.Columns.Add("IdleElapsedTime", GetType(DateTime))
+        t.Columns.Add("IdleElapsedSeconds", GetType(Integer))
+        t.Columns.Add("PartNumber", GetType(String))
+        t.Columns.Add("SeqNum", GetType(Integer))
+        t.Columns.Add("EditStatusId", GetType(Integer))
+        t.Columns.Add("OriginalValueId", GetType(Integer))
+        t.Columns.Add("EditUserName", GetType(String))
+        t.Columns.Add("AddTime", GetType(DateTime))
+        t.Columns.Add("NoSuchColumn", GetType(Integer))
+        t.Rows.Add(41, #3/12/2025 10:30:00 AM#, #3/12/2025 10:00:00 AM#, 1800,
+                   #3/12/2025 9:45:00 AM#, 900, "P-1", 7, 0, DBNull.Value, DBNull.Value, #3/12/2025 10:30:00 AM#, 3)
+        Return t
+    End Function
+
+    Private Shared Function Original(t As DataTable) As MEvDataRecord
+        Using r = t.CreateDataReader()
+            r.Read()
+            Return MEvDataRecord.ReadFromDataRecord(r, Nothing, 1)
+        End Using
+    End Function
+
+    Private Shared Function Edits(ParamArray pcs As PendingChange()) As MEvHistoryListItem.UpdatedValues
+        Return MEvHistoryListItem.UpdatedValues.Create(New List(Of PendingChange)(pcs).AsReadOnly())
+    End Function
+
+    <Fact>
+    Public Sub EditedStartMakesANewCurrentVersionOfTheEndRecord()
+        Dim t = SessionEndRow()
+        Dim uv = Edits(PendingChange.CreateEditedTime(PendingChange.EChangeId.EditSessionStartTime, #3/12/2025 10:05:00 AM#, 0))
+        Dim sql As String = Nothing
+        Assert.True(Records.SaveChangedBuildInsertQueryEnd(t.CreateDataReader(), Original(t), uv,
+                                                            MEvDataRecords.EditingUserAndDate.Create(New Editor, EditTime), sql))
+        Assert.Equal("INSERT INTO [MachEv2]" & vbCrLf &
+                     "([Id], [EndTime], [RunElapsedTime], [RunElapsedSeconds], [IdleElapsedTime], [IdleElapsedSeconds], [PartNumber], [SeqNum], [EditStatusId], [OriginalValueId], [EditUserName])" & vbCrLf &
+                     "VALUES (41, #2025-03-12 10:30:00#, #2025-03-12 10:05:00#, 1500, #2025-03-12 09:45:00#, 1200, 'P-1', 8, 0, 41, 'O''Neil')",
+                     sql)
+    End Sub
+
+    <Fact>
+    Public Sub NoRowBuildsNoInsert()
+        Dim t = SessionEndRow()
+        Dim rec = Original(t)
+        t.Rows.Clear()
+        Dim sql As String = "unchanged"
+        Assert.False(Records.SaveChangedBuildInsertQueryEnd(t.CreateDataReader(), rec, Edits(),
+                                                             MEvDataRecords.EditingUserAndDate.Create(New Editor, EditTime), sql))
+        Assert.Equal("unchanged", sql)
+    End Sub
+
+    <Fact>
+    Public Sub OriginalIsMarkedReplacedByNumber()
+        Dim sql = Records.MarkRecordAsReplacedQuery(Original(SessionEndRow()), MEvDataRecords.EditingUserAndDate.Create(New Editor, EditTime))
+        Assert.Equal("UPDATE [MachEv2]" & vbCrLf &
+                     "SET [EditStatusId] = 1," & vbCrLf & vbTab &
+                     "[ReplacesEditStatusId] = 1," & vbCrLf & vbTab &
+                     "[DateTimeClientEdit] = #2025-03-12 11:00:00#," & vbCrLf & vbTab &
+                     "[UserNameClientEdit] = 'O''Neil'," & vbCrLf & vbTab &
+                     "[UserIdClientEdit] = 5" & vbCrLf &
+                     "WHERE [Id] = 41",
+                     sql)
+    End Sub
+
+End Class
