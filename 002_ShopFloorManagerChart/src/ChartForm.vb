@@ -90,6 +90,7 @@ Public Class ChartForm
             Feedback.UpdateStatus("Building chart")
             cps.Filter.RefreshTimeSpan(dtmNow, dtmNow)
             Dim strTitle As String = cps.Filter.MachineSelectionDescription & vbCrLf & cps.EffectiveTimeSpanDescription
+            ' The builds draw into the first chart area.
             If cht.ChartAreas.Count = 0 Then cht.ChartAreas.Add("Main")
             Dim ct As DataVisualization.Charting.SeriesChartType = cps.PreferredSeriesChartType
             Dim drs As MEvDataRecords = Utility.MyData.MachineEventHandler.DataRecords
