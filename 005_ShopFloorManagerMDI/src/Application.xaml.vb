@@ -263,7 +263,7 @@ Partial Public Class Application
     ''' <summary>
     ''' Ignored when the main window is not a MainWindow, for example ErrorWindow.
     ''' </summary>
-    Public Sub NotifyConnectionFailure()
+    Public Sub NotifyConnectionFailure() Implements DebugCallbackClientInterface.NotifyConnectionFailure
         Dim frm As MainWindow = TryCast(Me.MainWindow, MainWindow)
         If (Not frm Is Nothing) Then
             frm.NotifyConnectionFailure()
@@ -273,7 +273,7 @@ Partial Public Class Application
     ''' <summary>
     ''' Ignored when the main window is not a MainWindow.
     ''' </summary>
-    Public Sub NotifyError(strMessage As String, strLogged As String)
+    Public Sub NotifyError(strMessage As String, strLogged As String) Implements DebugCallbackClientInterface.NotifyError
         Dim frm As MainWindow = TryCast(Me.MainWindow, MainWindow)
         If (Not frm Is Nothing) Then
             frm.NotifyError(strMessage, strLogged)

@@ -113,6 +113,11 @@ Public Class DataItem
         TextValue
         IntegerValue
         FloatValue
+        Text = TextValue
+        [Integer] = IntegerValue
+        Int32 = IntegerValue
+        Float = FloatValue
+        [Double] = FloatValue
     End Enum
 
     Public Enum UtilizationRoleIdEnum
@@ -122,6 +127,7 @@ Public Class DataItem
         PlannedDowntime
         NotScheduledForWork
         Quality
+        Gauge
     End Enum
 
     Private _recordId As Integer = 0

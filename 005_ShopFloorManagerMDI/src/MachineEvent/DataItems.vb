@@ -105,7 +105,7 @@ Public Class DataItems : Inherits List(Of DataItem)
     ''' This shadows List.Clear rather than overriding it. A call through a List(Of DataItem)
     ''' reference runs the base Clear and leaves ById still filled.
     ''' </summary>
-    Public Overloads Sub Clear() Implements Membership.Members.Clear
+    Public Overloads Sub Clear()
         MyBase.Clear()
         Me.ById.Clear()
     End Sub
@@ -296,7 +296,7 @@ Public Class DataItems : Inherits List(Of DataItem)
         ' ById. Items fetched earlier are no longer members of the list.
         Refresh()
 
-        For Each item In Me
+        For Each item As DataItem In Me
             If item.UtilizationRoleId = roleId Then
                 retVal.Add(item)
             End If

@@ -77,7 +77,7 @@ Public Class Picklist
         tempPicklist.Refresh()
         Return tempPicklist
     End Function
-    Public Sub Refresh() Implements Membership.Container.Refresh
+    Public Sub Refresh()
         ' Both collections are emptied first, so a reload never keeps values from an earlier read.
         Clear()
         Me.ById.Clear()
@@ -182,7 +182,7 @@ Public Class Picklists
     Public Shared Function Create() As Picklists
         Return New Picklists
     End Function
-    Public ReadOnly Property RecordIdFieldName As String Implements Membership.Containers.RecordIdFieldName
+    Public ReadOnly Property RecordIdFieldName As String
         Get
             Return ColumnEnum.RecordId.ToString
         End Get

@@ -6,7 +6,7 @@ Public Class StateList : Inherits ValueList : Implements Membership.Container
     Private Sub New(ByVal recordId As Integer, ByVal name As String, ByVal number As Integer, ByVal isModifiable As Boolean, ByVal isRemovable As Boolean)
         MyBase.New(recordId, name, number, isModifiable, isRemovable)
     End Sub
-    Public ReadOnly Property Values() As StateValues Implements Membership.Container.Members
+    Public ReadOnly Property Values() As StateValues
         Get
             ' Created on first read with this list as owner, so Refresh loads only rows for this
             ' list's RecordId.

@@ -34,7 +34,7 @@ Public Class StateLists : Inherits List(Of StateList) : Implements Membership.Co
         If container Is Nothing Then Return False
         Return TypeOf container Is StateList
     End Function
-    Public ReadOnly Property ContainerIdFieldName() As String Implements Membership.Containers.OwnerIdFieldName
+    Public ReadOnly Property ContainerIdFieldName() As String Implements Membership.Containers.ContainerIdFieldName
         Get
             Return _containerIdFieldName
         End Get

@@ -66,7 +66,7 @@ Public Class StateValue : Inherits ValueBase
                                 If IsNumeric(value) Then sessionAppliesToEventId = CInt(value)
                             Case ColumnEnum.ListRecordId
                                 If IsNumeric(value) Then sessionListValueId = CInt(value)
-                            Case ColumnEnum.SortPosition
+                            Case ColumnEnum.ValueNumber
                                 If IsNumeric(value) Then sessionSortPosition = CInt(value)
                             Case ColumnEnum.Description
                                 sessionValueDescription = value.ToString

@@ -32,7 +32,7 @@ Public Class StateValues : Inherits List(Of StateValue) : Implements Membership.
         End Get
     End Property
     Private _tableName As String = "ME2StateValue"
-    Public Sub Refresh()
+    Public Sub Refresh() Implements Membership.Members.Refresh
         ' Both stores are cleared first, so with no owner, no table or a failed query the
         ' collection ends empty or partial.
         Clear()
@@ -95,7 +95,7 @@ Public Class StateValues : Inherits List(Of StateValue) : Implements Membership.
         If TypeOf member Is StateValue Then Return True
         Return False
     End Function
-    Public ReadOnly Property MemberIdFieldName() As String Implements Membership.Members.OwnerIdFieldName
+    Public ReadOnly Property MemberIdFieldName() As String Implements Membership.Members.MemberIdFieldName
         Get
             Return _memberIdFieldName
         End Get
