@@ -30,16 +30,21 @@ Public Class Users
     End Property
 
     ''' <summary>
-    ''' Reloads both stores from the database; SfUsers leaves them empty when the read fails.
+    ''' Reloads both stores from the database. As in SfUsers, a failed read leaves them empty.
     ''' </summary>
     Public Sub Refresh()
         Clear()
         ById.Clear()
-        For Each u As SfUser In SfUsers.Create()
-            Dim curr As New User(u)
-            Add(curr)
-            ById.Add(curr.UserId, curr)
-        Next
+        Try
+            For Each u As SfUser In SfUsers.Create()
+                Dim curr As New User(u)
+                Add(curr)
+                ById.Add(curr.UserId, curr)
+            Next
+        Catch ex As Exception
+            Clear()
+            ById.Clear()
+        End Try
     End Sub
 
 #Region "IdentifierHandlerInterface"

@@ -1,0 +1,16 @@
+Public Class RemoteRequestCommandCommonTests
+
+    ''' <summary>
+    ''' Free text goes between event separators ("/" unless the database says otherwise), so each
+    ''' separator in it is replaced by the first replacement character that differs from it.
+    ''' </summary>
+    <Theory>
+    <InlineData("X/Y/Z", "X-Y-Z")>
+    <InlineData("/lead", "-lead")>
+    <InlineData("no separator", "no separator")>
+    Public Sub ReplaceArgumentSeparators_KeepsTextInOneArgument(ByVal text As String, ByVal expected As String)
+        WpfStandIn.Use()
+        Dim common As RemoteRequestCommandCommon = RemoteRequestCommandCommon.Create(New MachineTool(26, "Mill", True, False))
+        Assert.Equal(expected, common.ReplaceArgumentSeparators(text))
+    End Sub
+End Class
