@@ -3,7 +3,7 @@ Imports ShopFloorManagerMDI.MachineEvent
 
 ''' <summary>
 ''' The active users, read through 004's SfUsers, with an index by id. As an identifier handler
-''' it lets the user pick the user an event is for.
+''' it lets the operator pick the user an event is for (UserSelectWindow).
 ''' </summary>
 Public Class Users
     Inherits List(Of User)
@@ -65,7 +65,11 @@ Public Class Users
         Return String.Format("SELECT * FROM [UsersCCI] WHERE [Status] = {0} ORDER BY [UserName];", SfUser.StatusEnum.Active.ToString("D"))
     End Function
     Public Function SelectIdentifierObject(ByVal owner As System.Windows.Window, ByVal defaultObject As IdentifierObjectInterface, ByVal oMachine As MachineTool) As IdentifierObjectInterface Implements IdentifierHandlerInterface.SelectIdentifierObject
-        Throw New NotImplementedException()
+        Dim dlg As New UserSelectWindow(owner, TryCast(defaultObject, User), Me)
+        dlg.ShowDialog()
+        Dim result As User = dlg.SelectedUser
+        dlg.Close()
+        Return result
     End Function
 #End Region
 End Class
