@@ -216,7 +216,7 @@ Public Class EditSelectedSessionWindow
         SetupSessionMarksListView()
 
         Select Case djp.UtilizationRoleId
-            Case EMEvUtilizationRoleId.Part
+            Case EMEvUtilizationRoleId.Production
                 ' Hidden rather than Collapsed keeps the button row laid out the same for every
                 ' utilization role.
                 EditBadPartsButton.Visibility = Windows.Visibility.Visible
