@@ -51,9 +51,18 @@ Namespace Global.ShopFloorManagerMDI.Tests
     ''' </summary>
     Friend Module WpfStandIn
         Private _app As Object = Nothing
+        Private ReadOnly _lock As New Object
 
+        ''' <summary>
+        ''' Test classes run in parallel, so only the first call hooks in and makes the Application.
+        ''' </summary>
         Friend Sub Use()
-            If _app IsNot Nothing Then Return
+            SyncLock _lock
+                If _app Is Nothing Then Start()
+            End SyncLock
+        End Sub
+
+        Private Sub Start()
             AddHandler AppDomain.CurrentDomain.AssemblyResolve,
                 Function(sender As Object, e As ResolveEventArgs) As Reflection.Assembly
                     If e.Name.StartsWith("PresentationFramework,", StringComparison.Ordinal) Then
