@@ -1,5 +1,3 @@
-Imports Sfm800DbStructure
-
 ' Common.DbConfig is process-wide, so every test that sets it is in this class.
 Public Class CommonTests
 

@@ -1,5 +1,3 @@
-Imports Sfm800DbStructure
-
 Public Class StructureSqlTests
 
     Private Class TestColumnId

@@ -1,5 +1,3 @@
-Imports Sfm800ToolsCommon
-
 ' A data item read from ME2DataItem: which value type and value list it keeps, and how its
 ' utilization role reads. The numbers are those the table stores (part 005 writes the same ones).
 Public Class DataItemValueTypeTests

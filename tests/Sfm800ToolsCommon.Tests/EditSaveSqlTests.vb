@@ -1,5 +1,3 @@
-Imports Sfm800ToolsCommon
-
 ' The SQL that saving an edited MachEv2 record builds: the INSERT of the new version (from the
 ' original row and the pending edits) and the UPDATE that marks the original as replaced.
 ' The rows are made here; Jet literals are used (no DbConfig).

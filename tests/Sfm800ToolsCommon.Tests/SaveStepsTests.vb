@@ -1,6 +1,3 @@
-Imports System.Reflection
-Imports Sfm800ToolsCommon
-
 ' The save steps of preprocessing, export and evaluation: the commands each step would send for
 ' points made here (OleDb itself cannot run on Mono), and the builder each preprocess set type
 ' reaches.

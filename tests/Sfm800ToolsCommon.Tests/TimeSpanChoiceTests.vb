@@ -1,6 +1,3 @@
-Imports System.Reflection
-Imports Sfm800ToolsCommon
-
 ' The date range a chart filter takes from its time-span choice (ChartFilter.RefreshTimeSpan), and
 ' the choice each export timespan maps to.
 Public Class TimeSpanChoiceTests
