@@ -557,6 +557,31 @@ Partial Public Class MainWindow
     End Sub
 
     ''' <summary>
+    ''' Recorded sessions can be edited only for a Production session item of a machine.
+    ''' </summary>
+    Private Sub menuEdit_SubmenuOpened(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles menuEdit.SubmenuOpened
+        menuEditSession.IsEnabled = IsValidForEdit
+    End Sub
+    ''' <summary>
+    ''' The recorded sessions of the selected machine and data item are listed, and the one chosen
+    ''' is opened for editing.
+    ''' </summary>
+    Private Sub menuEditSession_Click(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs)
+        My.Application.DbRulesWrapper.LogMessage("menuEditSession_Click: begin", Sfm800DbRules.DbRulesWrapper.EMessageLevel.DEBUG)
+        Try
+            Dim item As Sfm800ToolsCommon.MEvSessionHistoryItem = SessionHistoryItems.Create(MyUserFeedback, EventData.MachineTool, EventData.DataItem).Choose(Me)
+            If item IsNot Nothing Then
+                Dim dlg As New EditSelectedSessionWindow()
+                dlg.Owner = Me
+                dlg.Edit(MyUserFeedback, item)
+            End If
+        Catch ex As Exception
+            My.Application.DbRulesWrapper.LogMessage(ex.ToString, Sfm800DbRules.DbRulesWrapper.EMessageLevel.ERROR)
+        Finally
+            My.Application.DbRulesWrapper.LogMessage("menuEditSession_Click: end")
+        End Try
+    End Sub
+    ''' <summary>
     ''' textbox content changed, lost focus, sort of the rethink of 
     ''' Identifer logic
     ''' </summary>
@@ -1309,7 +1334,7 @@ Partial Public Class MainWindow
                 Return False
             End If
 
-            Return False
+            Return True
         End Get
     End Property
     ''' <summary>
