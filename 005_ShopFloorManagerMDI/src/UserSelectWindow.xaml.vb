@@ -16,7 +16,7 @@ Partial Public Class UserSelectWindow
         For Each u As User In handler
             UserListBox.Items.Add(u)
             ' The default is preselected, so OK without touching the list returns it.
-            If (defaultSelection IsNot Nothing) AndAlso (u.UserId = defaultSelection.UserId) Then
+            If u.Equals(defaultSelection) Then
                 UserListBox.SelectedItem = u
             End If
         Next

@@ -60,7 +60,14 @@ Public Class Users
         Return String.Format("SELECT * FROM [UsersCCI] WHERE [Status] = {0} ORDER BY [UserName];", SfUser.StatusEnum.Active.ToString("D"))
     End Function
     Public Function SelectIdentifierObject(ByVal owner As System.Windows.Window, ByVal defaultObject As IdentifierObjectInterface, ByVal oMachine As MachineTool) As IdentifierObjectInterface Implements IdentifierHandlerInterface.SelectIdentifierObject
-        Throw New NotImplementedException()
+        ' As for machines and data items, the list is reloaded before it is shown.
+        Refresh()
+        Dim usw As New UserSelectWindow(owner, TryCast(defaultObject, User), Me)
+        usw.ShowDialog()
+        ' The window only hides itself on OK or Cancel, so the selection is read before Close.
+        Dim result As User = usw.SelectedUser
+        usw.Close()
+        Return result
     End Function
 #End Region
 End Class
