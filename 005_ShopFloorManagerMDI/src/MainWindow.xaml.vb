@@ -573,7 +573,10 @@ Partial Public Class MainWindow
             If item IsNot Nothing Then
                 Dim dlg As New EditSelectedSessionWindow()
                 dlg.Owner = Me
-                dlg.Edit(MyUserFeedback, item)
+                If dlg.Edit(MyUserFeedback, item).Value = EditSelectedSessionWindow.EditResult.ResultId.ChangedStartOrEndTimes Then
+                    ' The warning rests on the last recorded event, which the edit may have moved.
+                    UpdateWarningMessage()
+                End If
             End If
         Catch ex As Exception
             My.Application.DbRulesWrapper.LogMessage(ex.ToString, Sfm800DbRules.DbRulesWrapper.EMessageLevel.ERROR)
