@@ -516,6 +516,115 @@ Partial Public Class MEvDataRecords
 
     End Function
 
+    ''' <summary>
+    ''' Saves the performance data of an evaluation run: one row per session and, for each, a row
+    ''' in the machine event table that marks the session as processed.
+    ''' </summary>
+    Private Function BuildPreprocessPerformanceDataSaveData(ByVal cps As ChartParameters, _
+                                                            ByVal uf As UserFeedback, _
+                                                            ByVal o7DDS As ChtByDaysDataPointsSet, _
+                                                            ByVal oInterval As OEEDataPerformanceDataInterval) As Boolean
+
+        Return BuildPreprocessPerformanceSaveData(uf, BuildPreprocessPerformanceSaveDataCommands(cps, uf, o7DDS, oInterval, True), oInterval, True)
+
+    End Function
+
+    ''' <summary>
+    ''' Saves the performance data of a report run: one row per session.
+    ''' </summary>
+    Private Function BuildPreprocessPerformanceReportSaveData(ByVal uf As UserFeedback, _
+                                                              ByVal o7DDS As ChtByDaysDataPointsSet) As Boolean
+
+        Return BuildPreprocessPerformanceSaveData(uf, BuildPreprocessPerformanceSaveDataCommands(Nothing, uf, o7DDS, Nothing, False), Nothing, False)
+
+    End Function
+
+    ''' <summary>
+    ''' Builds the INSERT commands machine by machine: one list per session found among the base
+    ''' points of the points to be saved. A session spanning several points is saved once, with
+    ''' the first of them.
+    ''' </summary>
+    Friend Function BuildPreprocessPerformanceSaveDataCommands(ByVal cps As ChartParameters, _
+                                                               ByVal uf As UserFeedback, _
+                                                               ByVal o7DDS As ChtByDaysDataPointsSet, _
+                                                               ByVal oInterval As OEEDataPerformanceDataInterval, _
+                                                               ByVal bWithBasePoints As Boolean) As List(Of SaveDataMachineCommands)
+
+        Dim lstRv As New List(Of SaveDataMachineCommands)
+
+        For Each oDPs As ChtByDaysDataPoints In o7DDS.DataPointsSet
+            If Not oDPs.HasAssociatedMachineTool Then Continue For
+            Dim oMC As SaveDataMachineCommands = SaveDataMachineCommands.Create(oDPs.AssociatedMachineTool)
+            Dim lstSaved As New List(Of MEvSessionDataPoint)
+            For Each dp As ChtByDaysDataPoint In oDPs.Points
+                If Not BuildPreprocessPerformanceDataSaveData_SaveThisDp(uf, oMC.MachineTool, dp, oInterval) Then Continue For
+                For Each bdp As ChtDataPoint In dp.BaseDataPoints.Points
+                    Dim sdp As MEvSessionDataPoint = TryCast(bdp, MEvSessionDataPoint)
+                    If sdp Is Nothing OrElse sdp.EvDataRecord Is Nothing OrElse lstSaved.Contains(sdp) Then Continue For
+                    lstSaved.Add(sdp)
+                    Dim lstCommands As New List(Of String)
+                    lstCommands.Add(BuildPreprocessPerformanceSaveDataCommand(oMC.MachineTool, dp, sdp, dp.ProductionData))
+                    If bWithBasePoints Then
+                        lstCommands.Add(BuildPreprocessPerformanceSaveDataBasePointCommand(cps, oMC.MachineTool, dp, sdp))
+                    End If
+                    oMC.Add(dp, lstCommands)
+                Next
+            Next
+            If oMC.Points.Count > 0 Then lstRv.Add(oMC)
+        Next
+
+        Return lstRv
+
+    End Function
+
+    ''' <summary>
+    ''' Verifies or creates the target database, cleans the stale rows of each machine and runs the
+    ''' commands, reporting the saved points.
+    ''' </summary>
+    Private Function BuildPreprocessPerformanceSaveData(ByVal uf As UserFeedback, _
+                                                        ByVal lstMachines As List(Of SaveDataMachineCommands), _
+                                                        ByVal oInterval As OEEDataPerformanceDataInterval, _
+                                                        ByVal bWithBasePoints As Boolean) As Boolean
+
+        Dim strConnectionString As String
+        Dim bCreated As Boolean
+        Dim iSaved As Integer = 0
+        Dim iTotal As Integer = SaveDataMachineCommands.CountPoints(lstMachines)
+
+        uf.StatusId = UserFeedback.EStatus.SaveData
+        uf.UpdateSavedPoints(iSaved, iTotal)
+
+        Try
+            strConnectionString = DbConfig.ConnectionString(Sfm800DbStructure.DbConfiguration.EDbType.Performance)
+            Using oConnection As New OleDbConnection(strConnectionString)
+                bCreated = False
+                If Not BuildPreprocessPerformanceSaveDataVerifyDb(uf, strConnectionString, oConnection) Then
+                    If Not BuildPreprocessPerformanceSaveDataCreateDb(uf, strConnectionString, oConnection) Then
+                        Return False
+                    End If
+                    bCreated = True
+                End If
+                oConnection.Open()
+                ' A new database gets the machine event table too, when its rows are saved.
+                If bCreated AndAlso bWithBasePoints Then
+                    MyStructurePerformanceDataMachEv.CreateTable(oConnection)
+                End If
+                For Each oMC As SaveDataMachineCommands In lstMachines
+                    BuildPreprocessPerformanceDataSaveData_CleanStaleData(uf, oMC.MachineTool, oMC.FirstDataPoint, oInterval)
+                    If Not SaveDataExecuteCommands(uf, oConnection, oMC, iSaved, iTotal) Then
+                        Return False
+                    End If
+                Next
+            End Using
+        Catch ex As Exception
+            uf.Message(FormatMessage(ex), "")
+            Return False
+        End Try
+
+        Return True
+
+    End Function
+
     Private Function BuildPreprocessPerformanceSaveDataCommand(ByVal mt As MachineTool, _
                                                                ByVal dp As ChtByDaysDataPoint, _
                                                                ByVal sdp As MEvSessionDataPoint, _
@@ -675,15 +784,15 @@ Partial Public Class MEvDataRecords
                         strValue = mt.Id.ToString()
                     Case PerformanceTableStructure.ColumnId.EColumnId.MachineName
                         strValue = SQLQuote(mt.Name)
-                    Case PerformanceTableStructure.ColumnId.EColumnId.SessionStart
+                    Case PerformanceTableStructure.ColumnId.EColumnId.Start
                         strValue = SQLDateTime(sdp.SessionStart)
-                    Case PerformanceTableStructure.ColumnId.EColumnId.SessionEnd
+                    Case PerformanceTableStructure.ColumnId.EColumnId.Finish
                         strValue = SQLDateTime(sdp.SessionEnd)
                     Case PerformanceTableStructure.ColumnId.EColumnId.TotalParts
                         strValue = pd.TotalParts.ToString()
                     Case PerformanceTableStructure.ColumnId.EColumnId.BadParts
                         strValue = pd.BadParts.ToString()
-                    Case PerformanceTableStructure.ColumnId.EColumnId.HasNcFile
+                    Case PerformanceTableStructure.ColumnId.EColumnId.HasNcFileReference
                         strValue = SQLBoolean(pd.NcFile.HasReference)
                     Case PerformanceTableStructure.ColumnId.EColumnId.NcFileId
                         ' The NC file id, name and version columns are omitted when there is no
@@ -696,47 +805,47 @@ Partial Public Class MEvDataRecords
                     Case PerformanceTableStructure.ColumnId.EColumnId.NcFileVersion
                         bInclude = pd.NcFile.HasReference
                         strValue = pd.NcFile.Version.ToString()
-                    Case PerformanceTableStructure.ColumnId.EColumnId.NominalCycleTime
+                    Case PerformanceTableStructure.ColumnId.EColumnId.NominalCycleTimeInSeconds
                         strValue = iNominalCycleTimeSeconds.ToString()
-                    Case PerformanceTableStructure.ColumnId.EColumnId.ActualProductionTime
+                    Case PerformanceTableStructure.ColumnId.EColumnId.ActualCycleTimeInSeconds
                         strValue = dblActualProductionSeconds.ToString()
-                    Case PerformanceTableStructure.ColumnId.EColumnId.ElapsedTime
+                    Case PerformanceTableStructure.ColumnId.EColumnId.TotalCycleTimeInSeconds
                         strValue = sdp.EvDataRecord.ElapsedTime.Span.TotalSeconds.ToString()
-                    Case PerformanceTableStructure.ColumnId.EColumnId.NonProductionTime
+                    Case PerformanceTableStructure.ColumnId.EColumnId.NonProductionCycleTimeInSeconds
                         strValue = sdp.NonProductionSecondsReported.ToString()
                     Case PerformanceTableStructure.ColumnId.EColumnId.Performance
                         ' Keeps one to four decimals: 80 becomes "80.0" and 83.333333 becomes
                         ' "83.3333".
                         strValue = dblPerformance.ToString("0.0###")
-                    Case PerformanceTableStructure.ColumnId.EColumnId.NcFileKey
+                    Case PerformanceTableStructure.ColumnId.EColumnId.NcFileNameVersion
                         ' Composite keys join the parts with ':'. File "P100" version 3 on machine
                         ' "M1" gives 'P100:3', 'M1:P100:3' and 'P100:3:M1' for the three key
                         ' columns.
                         strValue = SQLQuote(pd.NcFile.Name & ":" & pd.NcFile.Version.ToString())
-                    Case PerformanceTableStructure.ColumnId.EColumnId.MachineNcFileKey
+                    Case PerformanceTableStructure.ColumnId.EColumnId.MachineNameNcFileNameVersion
                         strValue = SQLQuote(mt.Name & ":" & pd.NcFile.Name & ":" & pd.NcFile.Version.ToString())
-                    Case PerformanceTableStructure.ColumnId.EColumnId.NcFileMachineKey
+                    Case PerformanceTableStructure.ColumnId.EColumnId.NcFileNameVersionMachineName
                         strValue = SQLQuote(pd.NcFile.Name & ":" & pd.NcFile.Version.ToString() & ":" & mt.Name)
                     Case PerformanceTableStructure.ColumnId.EColumnId.JobNumber
                         strValue = SQLQuote(strSessionJobNumber)
                     Case PerformanceTableStructure.ColumnId.EColumnId.StartDate
                         strValue = SQLDateOnly(dp.DisplayedStartTime)
-                    Case PerformanceTableStructure.ColumnId.EColumnId.StartTime
+                    Case PerformanceTableStructure.ColumnId.EColumnId.StartTimeOfDay
                         strValue = SQLTimeOnly(dp.DisplayedStartTime)
-                    Case PerformanceTableStructure.ColumnId.EColumnId.EndDate
+                    Case PerformanceTableStructure.ColumnId.EColumnId.FinishDate
                         strValue = SQLDateOnly(dp.EndTime)
-                    Case PerformanceTableStructure.ColumnId.EColumnId.EndTime
+                    Case PerformanceTableStructure.ColumnId.EColumnId.FinishTimeOfDay
                         strValue = SQLTimeOnly(dp.EndTime)
-                    Case PerformanceTableStructure.ColumnId.EColumnId.HasUser
+                    Case PerformanceTableStructure.ColumnId.EColumnId.IsUserLoggedIn
                         strValue = SQLBoolean(bHasUser)
-                    Case PerformanceTableStructure.ColumnId.EColumnId.UserId
+                    Case PerformanceTableStructure.ColumnId.EColumnId.UserLoginId
                         ' oUser is read only when a logged-in user was found. Otherwise both user
                         ' columns are omitted.
                         bInclude = bHasUser
                         If bInclude Then
                             strValue = oUser.Id.ToString()
                         End If
-                    Case PerformanceTableStructure.ColumnId.EColumnId.UserName
+                    Case PerformanceTableStructure.ColumnId.EColumnId.UserLoginName
                         bInclude = bHasUser
                         If bInclude Then
                             strValue = SQLQuote(oUser.Name)
@@ -860,13 +969,13 @@ Partial Public Class MEvDataRecords
                 strFormat = ""
                 bQuoted = False
                 Select Case oColumnId.Id
-                    Case OEEMachEvTableStructure.ColumnId.EColumnId.RecordId
+                    Case OEEMachEvTableStructure.ColumnId.EColumnId.DataRecordId
                         strValue = oRecord.Id.ToString()
                     Case OEEMachEvTableStructure.ColumnId.EColumnId.MachineId
                         strValue = mt.Id.ToString()
-                    Case OEEMachEvTableStructure.ColumnId.EColumnId.EndTime
+                    Case OEEMachEvTableStructure.ColumnId.EColumnId.Finish
                         strValue = SQLDateTime(dp.EndTime)
-                    Case OEEMachEvTableStructure.ColumnId.EColumnId.StartTime
+                    Case OEEMachEvTableStructure.ColumnId.EColumnId.Start
                         strValue = SQLDateTime(dp.DisplayedStartTime)
                 End Select
 

@@ -1,57 +1,67 @@
 Imports System.Windows
-Imports System.Windows.Controls
 
 ''' <summary>
-''' Chooses a user identifier from the users the handler has loaded.
+''' Chooses the user an event is for, as DataItemSelectWindow chooses a data item.
 ''' </summary>
-Partial Public Class UserSelectWindow
+Public Partial Class UserSelectWindow
+    Inherits Window
+
     Private Sub New()
         InitializeComponent()
     End Sub
-
-    Public Sub New(ByVal owner As Window, ByVal defaultSelection As User, ByVal handler As Users)
+    Public Sub New(ByVal owner As Window, ByVal defaultSelection As User, ByVal users As Users)
         InitializeComponent()
-        Left = owner.Left + 25
-        Top = owner.Top + 25
-        For Each u As User In handler
-            UserListBox.Items.Add(u)
-            ' The default is preselected, so OK without touching the list returns it.
-            If u.Equals(defaultSelection) Then
-                UserListBox.SelectedItem = u
-            End If
-        Next
-        UpdateButton()
+        If owner IsNot Nothing Then
+            Left = owner.Left + 25
+            Top = owner.Top + 25
+        End If
+        Me.DefaultSelection = defaultSelection
+        Me.Users = users
     End Sub
 
-    Private _isAccepted As Boolean = False
-    ''' <summary>
-    ''' Nothing after Cancel or a title-bar close.
-    ''' </summary>
-    Public ReadOnly Property SelectedUser As User
-        Get
-            If Not _isAccepted Then
-                Return Nothing
-            End If
-            Return TryCast(UserListBox.SelectedItem, User)
-        End Get
-    End Property
+    Private Property DefaultSelection As User = Nothing
+    Private Property Users As Users = Nothing
+    Private Property IsAccepted As Boolean = False
 
     Private Sub OkButton_Click(ByVal sender As Object, ByVal e As RoutedEventArgs)
-        ' Hide leaves the selection readable by the caller after the dialog returns.
-        _isAccepted = True
+        Me.IsAccepted = True
         Me.Hide()
     End Sub
 
     Private Sub CancelButton_Click(ByVal sender As Object, ByVal e As RoutedEventArgs)
-        _isAccepted = False
+        Me.IsAccepted = False
         Me.Hide()
     End Sub
 
-    Private Sub UpdateButton()
-        OkButton.IsEnabled = (UserListBox.SelectedItem IsNot Nothing)
-    End Sub
+    ''' <summary>
+    ''' Cancel, or OK with nothing selected, gives the default back.
+    ''' </summary>
+    Public ReadOnly Property SelectedUser As User
+        Get
+            Dim result As User = Nothing
+            If Me.IsAccepted Then
+                result = TryCast(Me.UserListBox.SelectedItem, User)
+            End If
+            If result Is Nothing Then
+                result = Me.DefaultSelection
+            End If
+            Return result
+        End Get
+    End Property
 
-    Private Sub UserListBox_SelectionChanged(ByVal sender As Object, ByVal e As SelectionChangedEventArgs) Handles UserListBox.SelectionChanged
-        UpdateButton()
+    Private Sub UserSelectWindow_Loaded(ByVal sender As Object, ByVal e As RoutedEventArgs) Handles Me.Loaded
+        UserListBox.Focus()
+        With Me.UserListBox
+            .Items.Clear()
+            If Me.Users IsNot Nothing Then
+                Me.Users.Refresh()
+                For Each u As User In Me.Users
+                    .Items.Add(u)
+                    If u.Equals(Me.DefaultSelection) Then
+                        .SelectedItem = u
+                    End If
+                Next
+            End If
+        End With
     End Sub
 End Class

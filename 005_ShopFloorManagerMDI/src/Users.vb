@@ -3,7 +3,7 @@ Imports ShopFloorManagerMDI.MachineEvent
 
 ''' <summary>
 ''' The active users, read through 004's SfUsers, with an index by id. As an identifier handler
-''' it lets the user pick the user an event is for.
+''' it lets the operator pick the user an event is for (UserSelectWindow).
 ''' </summary>
 Public Class Users
     Inherits List(Of User)
@@ -30,16 +30,21 @@ Public Class Users
     End Property
 
     ''' <summary>
-    ''' Reloads both stores from the database; SfUsers leaves them empty when the read fails.
+    ''' Reloads both stores from the database. As in SfUsers, a failed read leaves them empty.
     ''' </summary>
     Public Sub Refresh()
         Clear()
         ById.Clear()
-        For Each u As SfUser In SfUsers.Create()
-            Dim curr As New User(u)
-            Add(curr)
-            ById.Add(curr.UserId, curr)
-        Next
+        Try
+            For Each u As SfUser In SfUsers.Create()
+                Dim curr As New User(u)
+                Add(curr)
+                ById.Add(curr.UserId, curr)
+            Next
+        Catch ex As Exception
+            Clear()
+            ById.Clear()
+        End Try
     End Sub
 
 #Region "IdentifierHandlerInterface"
@@ -60,13 +65,10 @@ Public Class Users
         Return String.Format("SELECT * FROM [UsersCCI] WHERE [Status] = {0} ORDER BY [UserName];", SfUser.StatusEnum.Active.ToString("D"))
     End Function
     Public Function SelectIdentifierObject(ByVal owner As System.Windows.Window, ByVal defaultObject As IdentifierObjectInterface, ByVal oMachine As MachineTool) As IdentifierObjectInterface Implements IdentifierHandlerInterface.SelectIdentifierObject
-        ' As for machines and data items, the list is reloaded before it is shown.
-        Refresh()
-        Dim usw As New UserSelectWindow(owner, TryCast(defaultObject, User), Me)
-        usw.ShowDialog()
-        ' The window only hides itself on OK or Cancel, so the selection is read before Close.
-        Dim result As User = usw.SelectedUser
-        usw.Close()
+        Dim dlg As New UserSelectWindow(owner, TryCast(defaultObject, User), Me)
+        dlg.ShowDialog()
+        Dim result As User = dlg.SelectedUser
+        dlg.Close()
         Return result
     End Function
 #End Region
