@@ -85,12 +85,9 @@ Public Class SessionHistoryItems
     End Property
 
     ''' <summary>
-    ''' Nothing when the list window is cancelled, or when there is no column layout to show.
+    ''' Nothing when the list window is cancelled. The list must hold a session, so it has a Factory.
     ''' </summary>
     Public Function Choose(ByVal mw As MainWindow) As MEvSessionHistoryItem
-        If Factory Is Nothing Then
-            Return Nothing
-        End If
         Dim ssw As New SessionSelectWindow(mw, Me)
         ssw.ShowDialog()
         ' The window only hides itself on OK or Cancel, so the selection is read before Close.
