@@ -1309,7 +1309,7 @@ Partial Public Class MainWindow
                 Return False
             End If
 
-            Return False
+            Return True
         End Get
     End Property
     ''' <summary>
