@@ -1964,9 +1964,11 @@ Partial Public Class ChartParameters
                     Return Me.HistoryConnectionString
                 Case DbConfiguration.EDbType.PrimaryDb
                     Return Me.PrimaryConnectionString
-                ' Both target database kinds map to the single TargetConnectionString. Any other
-                ' EDbType throws.
+                ' Both target database kinds map to the single TargetConnectionString. An
+                ' evaluation file has none: its OEE and performance tables are read beside MachEv2
+                ' (MEvDataRecords.5), in the history database. Any other EDbType throws.
                 Case DbConfiguration.EDbType.TargetDb1, DbConfiguration.EDbType.TargetDb2
+                    If Me.FunctionId = EFunction.EvaluateOEEDataPerformanceData Then Return Me.HistoryConnectionString
                     Return Me.TargetConnectionString
                 Case Else
                     Throw New ArgumentOutOfRangeException("typeId", typeId, "undefined enumeration value")
