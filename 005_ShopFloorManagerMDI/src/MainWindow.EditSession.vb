@@ -1,4 +1,3 @@
-Imports System.Windows
 Imports Sfm800ToolsCommon
 
 Partial Public Class MainWindow

@@ -1,5 +1,3 @@
-Imports System.Data.OleDb
-Imports Sfm800DbStructure
 Imports Sfm800ToolsCommon
 
 ''' <summary>

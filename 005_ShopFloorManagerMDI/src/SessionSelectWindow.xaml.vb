@@ -1,6 +1,3 @@
-Imports System.Windows
-Imports System.Windows.Controls
-Imports System.Windows.Data
 Imports Sfm800ToolsCommon
 
 ''' <summary>

@@ -1,5 +1,3 @@
-Imports System.Windows
-
 ''' <summary>
 ''' Chooses the user an event is for, as DataItemSelectWindow chooses a data item.
 ''' </summary>

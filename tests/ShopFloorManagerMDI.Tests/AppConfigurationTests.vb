@@ -1,5 +1,3 @@
-Imports Sfm800DbStructure
-
 Public Class AppConfigurationTests
 
     ''' <summary>

@@ -1,5 +1,3 @@
-Imports ShopFloorManagerMDI.MachineEvent
-
 Public Class EventDataTests
 
     ''' <summary>
