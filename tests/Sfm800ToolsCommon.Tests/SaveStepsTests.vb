@@ -4,46 +4,6 @@
 Public Class SaveStepsTests
 
 #Region "Points made in the test"
-    Private Class Feedback
-        Inherits UserFeedback
-        Public Messages As New List(Of String)
-        Public Overrides Sub UpdateIssue(strText As String)
-        End Sub
-        Public Overrides Sub UpdateIssue(strText As String, backColor As Drawing.Color)
-        End Sub
-        Public Overrides Sub UpdateStatus(strText As String)
-            Messages.Add(strText)
-        End Sub
-        Public Overrides Sub Message(strMessage As String, Optional strTitle As String = "")
-            Messages.Add(strMessage)
-        End Sub
-        Public Overrides Sub Message(ex As Exception)
-            Messages.Add(ex.Message)
-        End Sub
-        Public Overrides Sub UpdateDataItemCount(item As MEvDataItem, count As Integer, total As Integer)
-        End Sub
-        Public Overrides Sub UpdateMachineCount(item As MachineTool, count As Integer, total As Integer)
-        End Sub
-        Public Overrides Sub UpdateRetrievedRecordCount(count As Integer)
-        End Sub
-        Public Overrides Sub UpdateMergedDataCount(count As Integer, total As Integer)
-        End Sub
-        Public Overrides Sub UpdateProcessedSets(setName As String, count As Integer, total As Integer)
-        End Sub
-        Public Overrides Sub UpdateProcessedCount(count As Integer, total As Integer)
-        End Sub
-        Public Overrides Sub UpdateElapsedTimeSegments(count As Integer)
-        End Sub
-        Public Overrides Sub UpdateSavedPoints(count As Integer, total As Integer)
-        End Sub
-        Public Overrides Sub UpdateFlush()
-        End Sub
-        Public Overrides Sub UpdateAfterStatusIdChange()
-        End Sub
-        Protected Overrides Sub PostFeedback(rule As EPostRule)
-        End Sub
-    End Class
-
     Private Class PointsSet
         Inherits ChtByDaysDataPointsSet
         Public Sub New()

@@ -1,4 +1,4 @@
-' Things the session tests make for themselves: chart parameters read from a command file, MachEv2
+' Things the 004 tests make for themselves: chart parameters read from a command file, MachEv2
 ' rows read through the program's own reader, and a feedback that never finishes.
 Friend Module SessionTestData
 
