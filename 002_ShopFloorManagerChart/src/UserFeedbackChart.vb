@@ -443,9 +443,9 @@ Public Class UserFeedbackChart
 
             'Update status
             Select Case StatusId
-                Case EStatus.dbCOMPLETE,
-                     EStatus.dbABORTED,
-                     EStatus.dbFAILED
+                Case EStatus.Completed,
+                     EStatus.Aborted,
+                     EStatus.Failed
                     Debug.Print("Status = " + StatusId.ToString())
 
                     ' For a complete, aborted or failed status, rendering stops once this flag

@@ -406,7 +406,7 @@ Public Class UserFeedbackPP
     ''' </summary>
     Private Sub Serialize()
         Select Case Me.StatusId
-            Case EStatus.Aborted, EStatus.Failed, EStatus.Complete
+            Case EStatus.Aborted, EStatus.Failed, EStatus.Completed
                 System.Diagnostics.Debug.Print("Status = " & Me.StatusId.ToString)
                 If Me.HasReportedCompleteAbortOrFail Then
                     System.Diagnostics.Debug.Print("Already reported")
@@ -483,7 +483,7 @@ Public Class UserFeedbackPP
             xElementClone.Save(Me.FileNameStatus)
 
             Select Case Me.StatusId
-                Case EStatus.Aborted, EStatus.Failed, EStatus.Complete
+                Case EStatus.Aborted, EStatus.Failed, EStatus.Completed
                     ' The flag is set only after Save succeeds, so a failed final write is tried
                     ' again on the next post.
                     Me.HasReportedCompleteAbortOrFail = True
@@ -498,9 +498,9 @@ Public Class UserFeedbackPP
         Select Case Me.StatusId
             Case EStatus.NotStarted
                 Return "Not Started"
-            Case EStatus.ProcessingData
+            Case EStatus.ProcessData
                 Return "Processing Data"
-            Case EStatus.SavingData
+            Case EStatus.SaveData
                 Return "Saving Data"
             Case Else
                 Return Me.StatusId.ToString

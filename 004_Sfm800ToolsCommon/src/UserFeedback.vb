@@ -27,12 +27,6 @@ Public MustInherit Class UserFeedback
         Completed = -1
         Failed = -2
         Aborted = -3
-        ProcessingData = ProcessData
-        SavingData = SaveData
-        Complete = Completed
-        dbCOMPLETE = Completed
-        dbFAILED = Failed
-        dbABORTED = Aborted
     End Enum
 
 

@@ -67,6 +67,7 @@ Public Class UserFeedbackPPTests
         Assert.Equal(UserFeedback.EStatus.Aborted, uf.StatusId)
         Assert.False(IO.File.Exists(strAbort))
         Assert.Equal("-3", XElement.Load(strStatus).@StatusId)
+        Assert.Equal("Aborted", XElement.Load(strStatus).@StatusName)
         IO.File.Delete(strStatus)
         uf.UpdateFlush()
         Assert.False(IO.File.Exists(strStatus))
