@@ -209,8 +209,8 @@ Partial Public Class MEvDataRecords
   End Function
   ''' <summary>
   ''' Turns one reader column into SQL literal text in value. False means the column is omitted: a
-  ''' null reader, an unlisted or unused field, or any failed read, such as a typed read of a null
-  ''' column.
+  ''' null reader, the Id (the database numbers the new version), an unused field, or any failed
+  ''' read, such as a typed read of a null column. A column no case names is copied as it is.
   ''' </summary>
   Private Function SaveChangedBuildInsertQueryCopyFieldValue( _
       ByVal oRdr1 As System.Data.Common.DbDataReader, _
@@ -226,7 +226,9 @@ Partial Public Class MEvDataRecords
     Try
       Select Case fieldId
         Case MEvDataRecord.EFieldId.Id
-          value = oRdr1.GetInt32(i).ToString
+          ' The original keeps its Id, which MarkRecordAsReplaced marks, and the new version gets
+          ' its own.
+          Return False
         '' Factory
         Case MEvDataRecord.EFieldId.FactoryId
           value = Common.SQLQuote(oRdr1.GetString(i))
@@ -589,7 +591,20 @@ Partial Public Class MEvDataRecords
           value = Common.SQLTimeOnly(originalRecord.EstimatedCycleTimePartOfDay)
 
         Case Else
-          Return False
+          ' SerialNumber, ConnectionId, ValueRoleId, DateTimeStamp and the other columns that the
+          ' record is read and found by carry over to the new version.
+          Dim o As Object = oRdr1.GetValue(i)
+          If TypeOf o Is String Then
+            value = Common.SQLQuote(CStr(o))
+          ElseIf TypeOf o Is Date Then
+            value = Common.SQLDateTime(CDate(o))
+          ElseIf TypeOf o Is Boolean Then
+            value = Common.SQLBoolean(CBool(o))
+          ElseIf TypeOf o Is DBNull Then
+            value = "NULL"
+          Else
+            value = Convert.ToString(o, Globalization.CultureInfo.InvariantCulture)
+          End If
       End Select
 
       Return True

@@ -24,6 +24,7 @@ Public Class EditSaveSqlTests
     Private Shared Function SessionEndRow() As DataTable
         Dim t As New DataTable("MachEv2")
         t.Columns.Add("Id", GetType(Integer))
+        t.Columns.Add("SerialNumber", GetType(String))
         t.Columns.Add("EndTime", GetType(DateTime))
         t.Columns.Add("RunElapsedTime", GetType(DateTime))
         t.Columns.Add("RunElapsedSeconds", GetType(Integer))
@@ -36,7 +37,7 @@ Public Class EditSaveSqlTests
         t.Columns.Add("EditUserName", GetType(String))
         t.Columns.Add("AddTime", GetType(DateTime))
         t.Columns.Add("NoSuchColumn", GetType(Integer))
-        t.Rows.Add(41, #3/12/2025 10:30:00 AM#, #3/12/2025 10:00:00 AM#, 1800,
+        t.Rows.Add(41, "S-41", #3/12/2025 10:30:00 AM#, #3/12/2025 10:00:00 AM#, 1800,
                    #3/12/2025 9:45:00 AM#, 900, "P-1", 7, 0, DBNull.Value, DBNull.Value, #3/12/2025 10:30:00 AM#, 3)
         Return t
     End Function
@@ -60,8 +61,8 @@ Public Class EditSaveSqlTests
         Assert.True(Records.SaveChangedBuildInsertQueryEnd(t.CreateDataReader(), Original(t), uv,
                                                             MEvDataRecords.EditingUserAndDate.Create(New Editor, EditTime), sql))
         Assert.Equal("INSERT INTO [MachEv2]" & vbCrLf &
-                     "([Id], [EndTime], [RunElapsedTime], [RunElapsedSeconds], [IdleElapsedTime], [IdleElapsedSeconds], [PartNumber], [SeqNum], [EditStatusId], [OriginalValueId], [EditUserName])" & vbCrLf &
-                     "VALUES (41, #2025-03-12 10:30:00#, #2025-03-12 10:05:00#, 1500, #2025-03-12 09:45:00#, 1200, 'P-1', 8, 0, 41, 'O''Neil')",
+                     "([SerialNumber], [EndTime], [RunElapsedTime], [RunElapsedSeconds], [IdleElapsedTime], [IdleElapsedSeconds], [PartNumber], [SeqNum], [EditStatusId], [OriginalValueId], [EditUserName])" & vbCrLf &
+                     "VALUES ('S-41', #2025-03-12 10:30:00#, #2025-03-12 10:05:00#, 1500, #2025-03-12 09:45:00#, 1200, 'P-1', 8, 0, 41, 'O''Neil')",
                      sql)
     End Sub
 
