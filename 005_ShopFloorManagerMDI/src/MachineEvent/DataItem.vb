@@ -127,7 +127,8 @@ Public Class DataItem
         PlannedDowntime
         NotScheduledForWork
         Quality
-        Gauge
+        ' Not one of the roles part 004 numbers (MEvConstants.EMEvUtilizationRoleId, up to 9).
+        Gauge = 10
     End Enum
 
     Private _recordId As Integer = 0
