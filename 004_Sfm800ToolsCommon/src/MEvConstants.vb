@@ -123,7 +123,7 @@ Public Module MEvConstants
         NCFileId = DncFile
         UserId = 2
         UserCCI = UserId
-        UtilizationRole = 3
+        UtilizationRole = DncFile
     End Enum
 
     Public Enum EMEvIdentifierObjectModeId

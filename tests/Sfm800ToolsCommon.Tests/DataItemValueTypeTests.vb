@@ -38,6 +38,19 @@ Public Class DataItemValueTypeTests
         Assert.Equal(name, di.Properties.UtilizationRoleName)
     End Sub
 
+    <Theory>
+    <InlineData(MEvConstants.EMEvIdentifierObjectTypeId.DncFile, True)>
+    <InlineData(MEvConstants.EMEvIdentifierObjectTypeId.UserId, False)>
+    Public Sub OnlyAnNcFileIdentifierListsTheNcFileColumns(typeId As MEvConstants.EMEvIdentifierObjectTypeId, listsNcFile As Boolean)
+        Dim di = MEvDataItem.Create(7, 12, "Run", "Run", True, "Program", typeId,
+                                    MEvConstants.EMEvIdentifierObjectModeId.Id, MEvConstants.EMEvDataItemTypeId.Singleton,
+                                    True, True, MEvConstants.EMEvValueTypeId.Session, SessionList(), False,
+                                    MEvConstants.EMEvItemDataTypeId.Text, "", MEvConstants.EMEvUtilizationRoleId.Production,
+                                    False, False)
+        Dim layout = MEvSessionHistoryListViewData.ColumnDefinitions.Create(di, MEvSessionHistoryListViewData.ColumnDefinitions.TypeId.List)
+        Assert.Equal(listsNcFile, layout.Items.Any(Function(c) c.BindingSource = "DncFileName"))
+    End Sub
+
     <Fact>
     Public Sub UnknownRoleHasNoNormalizedRole()
         Dim di = Item(1, SessionList(), 42)
