@@ -135,7 +135,7 @@ Public Class MEvSessionDataPoints
                                           ByVal styleId As MEvDataPoints.StyleId) As Cht7DayDataPointsSet
         Dim oFilter As ChartFilter = cps.Filter
         If oFilter Is Nothing Then Return Nothing
-        MakeCategories(oFilter)
+        MakeCategories(oFilter, cps.GetEventDataItemList())
         Dim dps As Cht7DayDataPointsSet = _
             Cht7DayDataPointsSet.Create(ChtByDaysDataPoint.EDataClass.MachineEvent, _
                            Me.Items, Me.StartDateTime.DateTimeStamp, _
@@ -260,7 +260,12 @@ Public Class MEvSessionDataPoints
     ''' other category, each with an exception twin; any other item gets one category and its
     ''' exception twin. Items of the not-scheduled-for-work role share one category.
     ''' </summary>
-    Private Sub MakeCategories(ByVal oFilter As ChartFilter)
+    ''' <summary>
+    ''' The categories come from the session items charted, not from this machine's points, so that
+    ''' every machine of a chart has the same ones (BuildUtilizationChartRun finds each machine's
+    ''' series by category name).
+    ''' </summary>
+    Private Sub MakeCategories(ByVal oFilter As ChartFilter, ByVal lstDataItems As List(Of MEvDataItem))
         Me.Categories = New Cht7DayDataCategories(Cht7DayDataCategory.EDisplayNoDataRule.NamedCategory)
         Me.Categories.AddCategorySession(m_intcCategoryNoData, "No Data", Cht7DayDataCategory.EStandardMissingValueRule.IsStandardValue, _
                                          Cht7DayDataCategory.EShowAssociatedDataRule.DoesNotShow, ESeriesCategory.NoData, _
@@ -271,9 +276,8 @@ Public Class MEvSessionDataPoints
         Dim intNumber As Integer = m_intcCategoryIdle + 1
         Dim blnHasNotScheduled As Boolean = False
         Dim lstItemIds As New List(Of Integer)
-        For Each dp As MEvSessionDataPoint In Me.Items
-            Dim item As MEvDataItem = dp.DataItem
-            If item Is Nothing OrElse lstItemIds.Contains(item.ItemId) Then Continue For
+        For Each item As MEvDataItem In lstDataItems
+            If item Is Nothing OrElse item.Properties.ValueTypeId <> MEvConstants.EMEvValueTypeId.Session OrElse lstItemIds.Contains(item.ItemId) Then Continue For
             lstItemIds.Add(item.ItemId)
             If item.Properties.UtilizationRoleId = MEvConstants.EMEvUtilizationRoleId.NotScheduledForWork Then
                 If Not blnHasNotScheduled Then
