@@ -614,14 +614,14 @@ Public Class ChtByDaysDataPoint
                                     Case ChtMachineDaySummaryTimes.ESummaryElapsedTimeType.IdleOrNoData
                                         result = ChtMachineDaySummaryTimes.ESummaryElapsedTimeType.Information
                                 End Select
-                            Case MEvConstants.EMEvUtilizationRoleId.UnplannedBreak
+                            Case MEvConstants.EMEvUtilizationRoleId.InterruptedProduction
                                 Select Case result
                                     Case ChtMachineDaySummaryTimes.ESummaryElapsedTimeType.Production, _
                                             ChtMachineDaySummaryTimes.ESummaryElapsedTimeType.IdleOrNoData, _
                                             ChtMachineDaySummaryTimes.ESummaryElapsedTimeType.Information
                                         result = ChtMachineDaySummaryTimes.ESummaryElapsedTimeType.UnplannedBreak
                                 End Select
-                            Case MEvConstants.EMEvUtilizationRoleId.PlannedBreak
+                            Case MEvConstants.EMEvUtilizationRoleId.PlannedDowntime
                                 Select Case result
                                     Case ChtMachineDaySummaryTimes.ESummaryElapsedTimeType.Production, _
                                              ChtMachineDaySummaryTimes.ESummaryElapsedTimeType.UnplannedBreak, _
@@ -635,7 +635,7 @@ Public Class ChtByDaysDataPoint
                                             ChtMachineDaySummaryTimes.ESummaryElapsedTimeType.Information
                                         result = ChtMachineDaySummaryTimes.ESummaryElapsedTimeType.Production
                                 End Select
-                            Case MEvConstants.EMEvUtilizationRoleId.MarkerNonScheduledTime
+                            Case MEvConstants.EMEvUtilizationRoleId.NotScheduledForWork
                                 Select Case result
                                     Case ChtMachineDaySummaryTimes.ESummaryElapsedTimeType.Production, _
                                             ChtMachineDaySummaryTimes.ESummaryElapsedTimeType.PlannedBreak, _

@@ -48,22 +48,13 @@ Public Module MEvConstants
         Information = 0
         Production = 1
         InterruptedProduction = 2
-        ProductionNDH = InterruptedProduction
-        UnplannedBreak = InterruptedProduction
         PlannedDowntime = 3
-        Maintenance = PlannedDowntime
-        PlannedBreak = PlannedDowntime
-        Break1 = PlannedDowntime
         NotScheduledForWork = 4
-        MarkerNonScheduledTime = NotScheduledForWork
         Quality = 5
         Overrun = 6
         IdleLongStop = 7
-        LongStop = IdleLongStop
         IdleSmallStop = 8
-        SmallStop = IdleSmallStop
         IdleGeneric = 9
-        Idle = IdleGeneric
     End Enum
 
     ''' <summary>

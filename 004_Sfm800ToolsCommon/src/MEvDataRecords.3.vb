@@ -1083,10 +1083,10 @@ Partial Public Class MEvDataRecords
         Select Case roleId
             Case MEvConstants.EMEvUtilizationRoleId.InterruptedProduction : strRv = "Interrupt"
             Case MEvConstants.EMEvUtilizationRoleId.NotScheduledForWork : strRv = "Time Not Scheduled"
-            Case MEvConstants.EMEvUtilizationRoleId.Break1 : strRv = "Break"
-            Case MEvConstants.EMEvUtilizationRoleId.LongStop : strRv = "Long Stop"
-            Case MEvConstants.EMEvUtilizationRoleId.SmallStop : strRv = "Small Stop"
-            Case MEvConstants.EMEvUtilizationRoleId.Idle : strRv = "Idle"
+            Case MEvConstants.EMEvUtilizationRoleId.PlannedDowntime : strRv = "Break"
+            Case MEvConstants.EMEvUtilizationRoleId.IdleLongStop : strRv = "Long Stop"
+            Case MEvConstants.EMEvUtilizationRoleId.IdleSmallStop : strRv = "Small Stop"
+            Case MEvConstants.EMEvUtilizationRoleId.IdleGeneric : strRv = "Idle"
             Case MEvConstants.EMEvUtilizationRoleId.Overrun : strRv = "Overrun"
             Case Else : strRv = roleId.ToString
         End Select

@@ -299,12 +299,12 @@ Public Class MEvSessionDataPoint
         Select Case Me.EvDataRecord.UtilizationRoleId
             Case MEvConstants.EMEvUtilizationRoleId.Information
                 Select Case pMEv.EvDataRecord.UtilizationRoleId
-                    Case MEvConstants.EMEvUtilizationRoleId.Production, MEvConstants.EMEvUtilizationRoleId.Maintenance, MEvConstants.EMEvUtilizationRoleId.ProductionNDH, MEvConstants.EMEvUtilizationRoleId.NotScheduledForWork
+                    Case MEvConstants.EMEvUtilizationRoleId.Production, MEvConstants.EMEvUtilizationRoleId.PlannedDowntime, MEvConstants.EMEvUtilizationRoleId.InterruptedProduction, MEvConstants.EMEvUtilizationRoleId.NotScheduledForWork
                         Return False
                     Case Else
                         Return True
                 End Select
-            Case MEvConstants.EMEvUtilizationRoleId.Maintenance
+            Case MEvConstants.EMEvUtilizationRoleId.PlannedDowntime
                 Select Case pMEv.EvDataRecord.UtilizationRoleId
                     Case MEvConstants.EMEvUtilizationRoleId.NotScheduledForWork
                         Return False
@@ -313,16 +313,16 @@ Public Class MEvSessionDataPoint
                 End Select
             Case MEvConstants.EMEvUtilizationRoleId.NotScheduledForWork
                 Return True
-            Case MEvConstants.EMEvUtilizationRoleId.ProductionNDH
+            Case MEvConstants.EMEvUtilizationRoleId.InterruptedProduction
                 Select Case pMEv.EvDataRecord.UtilizationRoleId
-                    Case MEvConstants.EMEvUtilizationRoleId.Maintenance, MEvConstants.EMEvUtilizationRoleId.NotScheduledForWork
+                    Case MEvConstants.EMEvUtilizationRoleId.PlannedDowntime, MEvConstants.EMEvUtilizationRoleId.NotScheduledForWork
                         Return False
                     Case Else
                         Return True
                 End Select
             Case MEvConstants.EMEvUtilizationRoleId.Production
                 Select Case pMEv.EvDataRecord.UtilizationRoleId
-                    Case MEvConstants.EMEvUtilizationRoleId.Maintenance, MEvConstants.EMEvUtilizationRoleId.ProductionNDH, MEvConstants.EMEvUtilizationRoleId.NotScheduledForWork
+                    Case MEvConstants.EMEvUtilizationRoleId.PlannedDowntime, MEvConstants.EMEvUtilizationRoleId.InterruptedProduction, MEvConstants.EMEvUtilizationRoleId.NotScheduledForWork
                         Return False
                     Case Else
                         Return True
