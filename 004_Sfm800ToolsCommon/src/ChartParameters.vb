@@ -2089,16 +2089,19 @@ Partial Public Class ChartParameters
     Private Function GetArchiveDataSupportTableCommandSqlServer(targetDataSource As String) As String
         ' SELECT INTO writes a copy of the support table into the archive database, named by the
         ' Database of the targetDataSource connection string, as <database>.dbo.<support table>.
-        ' Brackets in the names are doubled, and Nothing is treated as "".
+        ' Every threshold step archives into that one database, so the copy is made only while the
+        ' table is not there yet. Brackets in the names are doubled, and Nothing is treated as "".
         Dim csb As New System.Data.Common.DbConnectionStringBuilder()
         Dim database As Object = Nothing
         csb.ConnectionString = If(targetDataSource, "")
         If Not csb.TryGetValue("Initial Catalog", database) Then
             csb.TryGetValue("Database", database)
         End If
-        Return String.Format("SELECT * INTO [{0}].dbo.[{1}] FROM [{1}]",
+        Dim strTarget As String = String.Format("[{0}].dbo.[{1}]",
                                   If(database, "").ToString().Replace("]", "]]"),
                                   Me.SupportTableName.Replace("]", "]]"))
+        Return String.Format("IF OBJECT_ID(N'{0}') IS NULL SELECT * INTO {1} FROM [{2}]",
+                             strTarget.Replace("'", "''"), strTarget, Me.SupportTableName.Replace("]", "]]"))
 
     End Function
 
