@@ -68,12 +68,12 @@ Public Class CAdapterClass
     End Sub
 
     ''' <summary>
-    ''' Signs in the configured name (no password check here) and opens that user's profile. An
-    ''' empty name cannot sign in.
+    ''' Signs in the configured name (no password check here) and opens that user's profile. The
+    ''' settings may leave the name empty; then the account running the program signs in.
     ''' </summary>
     Public Function SfUserLogin(ByVal userName As String) As Boolean Implements CAdapter.SfUserLogin
         If String.IsNullOrEmpty(userName) Then
-            Return False
+            userName = Environment.UserName
         End If
         Dim fileName As String = String.Join("_", userName.Split(Path.GetInvalidFileNameChars())) & ".xml"
         _userProfile = New CUserProfileAdapter(Path.Combine(_dataFolder, "Profiles", fileName))
