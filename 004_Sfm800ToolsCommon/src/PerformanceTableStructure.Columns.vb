@@ -230,9 +230,11 @@ Partial Public Class PerformanceTableStructure
                 dbType = Sfm800DbStructure.Column.EDbType.DbBit
             Case ColumnId.EColumnId.UserLoginId
                 dbType = Sfm800DbStructure.Column.EDbType.DbInteger
+                defaultIsCurrentTimestamp = True
             Case ColumnId.EColumnId.UserLoginName
                 dbType = Sfm800DbStructure.Column.EDbType.DbText
                 size = 127
+                defaultIsCurrentTimestamp = True
             Case ColumnId.EColumnId.HasJobNumber
                 dbType = Sfm800DbStructure.Column.EDbType.DbBit
             ' A new EColumnId member without a case here makes Create return Nothing.
