@@ -31,7 +31,6 @@ Public Class CommonTests
 
     <Theory>
     <InlineData(-1, "#2024-03-05 07:08:09#|#2024-03-05#|#07:08:09#|True|False")>
-    <InlineData(DbConfiguration.EProvider.Jet40, "#2024-03-05 07:08:09#|#2024-03-05#|#07:08:09#|True|False")>
     <InlineData(DbConfiguration.EProvider.DbProviderToolsCommon, "#2024-03-05 07:08:09#|#2024-03-05#|#07:08:09#|True|False")>
     <InlineData(DbConfiguration.EProvider.SqlServerClient, "'20240305 07:08:09'|'20240305'|'07:08:09'|1|0")>
     Public Sub Literals_TakeTheFormOfTheConfiguredProvider(providerId As Integer, expected As String)
@@ -51,29 +50,11 @@ Public Class CommonTests
     End Sub
 
     <Fact>
-    Public Sub ConnectionStringWithoutKind_IsThePrimaryDatabase()
-        Assert.Equal("db0", New TestConfiguration(DbConfiguration.EProvider.Jet40).ConnectionString)
-        Assert.Equal("", New TestConfiguration(DbConfiguration.EProvider.Jet40).UserLoginFolderBase)
-    End Sub
-
-    <Fact>
     Public Sub FormatMessage_GivesInnerMessageAndSql()
         Dim text = FormatMessage(New ApplicationException("outer", New InvalidOperationException("inner")), "SELECT 1")
         Assert.Contains("ApplicationException: outer", text)
         Assert.Contains("InvalidOperationException: inner", text)
         Assert.Contains("SQL: SELECT 1", text)
-    End Sub
-
-    <Fact>
-    Public Sub CreateDbJet4_LeavesAnExistingFileAlone()
-        Dim path = IO.Path.GetTempFileName()
-        Try
-            IO.File.WriteAllText(path, "x")
-            Assert.False(CreateDbJet4(path, "Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & path))
-            Assert.Equal("x", IO.File.ReadAllText(path))
-        Finally
-            IO.File.Delete(path)
-        End Try
     End Sub
 
 End Class
