@@ -6,6 +6,7 @@ Public Class EventDataTests
     ''' </summary>
     <Fact>
     Public Sub SubmittedEvent_BuildsTheDataLineAndBothFileNames()
+        WpfStandIn.Use()
         Dim folder As String = Path.Combine(Path.GetTempPath(), "MdiTests_" & Guid.NewGuid().ToString("N"))
         Directory.CreateDirectory(folder)
         Try
