@@ -28,7 +28,8 @@ Public Module StartChart
         Dim strResult As String = "Completed"
         Try
             Dim dtmNow As Date = Now
-            cps.Filter.RefreshTimeSpan(dtmNow, dtmNow)
+            ' The chart window refreshes the span at each build, where it shows a failure.
+            If cps.FunctionId <> ChartParameters.EFunction.DisplayChart Then cps.Filter.RefreshTimeSpan(dtmNow, dtmNow)
             Dim drs As MEvDataRecords = Utility.MyData.MachineEventHandler.DataRecords
             Select Case cps.FunctionId
                 Case ChartParameters.EFunction.DisplayChart

@@ -36,7 +36,10 @@ Public Class ExportStatusHandler
     End Sub
 
     Protected Function ReportActivePrograms() As Boolean
-        Return modUtility.MyData.WorkstationStatus.Update(Me.Feedback)
+        ' The run ends with the result, as SaveExportEventStatus ends a status export.
+        Dim bResult As Boolean = modUtility.MyData.WorkstationStatus.Update(Me.Feedback)
+        Me.Feedback.StatusId = If(bResult, UserFeedback.EStatus.Completed, UserFeedback.EStatus.Failed)
+        Return bResult
     End Function
 
     ''' <summary>
