@@ -80,8 +80,9 @@ Public Class ArchivePurgeRun
     End Function
 
     Private Sub Archive(acd As ChartParameters.ArchiveConnectionDetails)
+        ' A Jet archive is a file of its own for each step, which SELECT ... INTO ... IN needs to exist.
         If acd.ProviderId = Sfm800DbStructure.DbConfiguration.EProvider.Jet40 Then
-            My.Computer.FileSystem.CreateDirectory(My.Computer.FileSystem.GetParentPath(acd.TargetDataSource))
+            Sfm800DbStructure.Common.CreateDbJet4(acd.TargetDataSource, acd.TargetConnectionString)
         End If
         aps.ArchivedRecordsCount += ExecuteNonQuery(acd.SourceConnectionString, cps.GetArchiveDataCommand(acd))
         If acd.HasSupportTable Then
