@@ -10,15 +10,16 @@ Public Class CreateIndexKeyQuery
     End Sub
 
     ''' <summary>
-    ''' SQL Server gets the stored text unchanged. MySQL gets every occurrence of
-    ''' SourceTableName replaced by TargetTableName(), matched case-sensitively and also inside
-    ''' longer names. Any other provider throws.
+    ''' Jet gets the stored text unchanged: its archive table keeps the source name, in a file of
+    ''' its own. SQL Server and MySQL get every occurrence of SourceTableName replaced by
+    ''' TargetTableName(), the name with the threshold day (GetArchiveConnectionDetails), matched
+    ''' case-sensitively and also inside longer names. Any other provider throws.
     ''' </summary>
     Public Function GetQueryText(ByVal acd As ChartParameters.ArchiveConnectionDetails) As String
         Select Case acd.ProviderId
-            Case Sfm800DbStructure.DbConfiguration.EProvider.SqlServerClient
+            Case Sfm800DbStructure.DbConfiguration.EProvider.Jet40
                 Return Me.Text
-            Case Sfm800DbStructure.DbConfiguration.EProvider.MySqlClient
+            Case Sfm800DbStructure.DbConfiguration.EProvider.SqlServerClient, Sfm800DbStructure.DbConfiguration.EProvider.MySqlClient
                 Debug.Print(Me.Text)
                 Dim strResult As String = Me.Text.Replace(acd.SourceTableName, acd.TargetTableName())
                 Debug.Print(strResult)
