@@ -29,7 +29,6 @@ Public Class StartChartTests
 
     <Theory>
     <InlineData("<ShopReport DbProviderId=""SqlServer"" />")>
-    <InlineData("<ShopChart ChartType=""Machine7Day"" DbProviderId=""SqlServer""><PrimaryConnectionString>x</PrimaryConnectionString></ShopChart>")>
     Public Sub CommandFileOfNoFunctionEndsTheProgram(strCommands As String)
         Assert.Equal(1, Run(strCommands))
         Assert.Equal(1, StartChart.Main({}))

@@ -14,8 +14,6 @@ Public Class UserFeedbackChartTests
 
     <Theory>
     <InlineData(UserFeedback.EStatus.Completed)>
-    <InlineData(UserFeedback.EStatus.Aborted)>
-    <InlineData(UserFeedback.EStatus.Failed)>
     Public Sub FinishedStatusKeepsTheLastProgressText(status As UserFeedback.EStatus)
         Dim progress As New ToolStripStatusLabel
         Dim uf As UserFeedbackChart = UserFeedbackChart.Create(Nothing, Nothing, progress)

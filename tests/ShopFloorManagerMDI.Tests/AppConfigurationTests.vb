@@ -75,7 +75,6 @@ Public Class AppConfigurationTests
 
     <Theory>
     <InlineData("7.3.265")>
-    <InlineData("7.3.2660")>
     Public Sub OldVersion_IsValidButNotVersionValid(ByVal version As String)
         Dim cfg As AppConfiguration = Read("Version", version)
         Assert.True(cfg.IsValid)

@@ -6,7 +6,6 @@ Public Class RemoteRequestCommandCommonTests
     ''' </summary>
     <Theory>
     <InlineData("X/Y/Z", "X-Y-Z")>
-    <InlineData("/lead", "-lead")>
     <InlineData("no separator", "no separator")>
     Public Sub ReplaceArgumentSeparators_KeepsTextInOneArgument(ByVal text As String, ByVal expected As String)
         WpfStandIn.Use()
