@@ -221,7 +221,6 @@ Public Class MEvDataRecord
         BadMaterialPartsCount
         MaterialPartsCountNotes
         MaterialPartId
-        SeqNum
         LogId
         ExtentId
         CauseId
@@ -233,11 +232,6 @@ Public Class MEvDataRecord
         InterruptedProductionDurationInSecondsActual
         PlannedDownDurationInSecondsActual
         NotScheduledForWorkDurationInSecondsActual
-        EditStatusName
-        OriginalValueId
-        EditUserId
-        EditUserName
-        EditTimestamp
         EventDateTimeAdjust
         AddTime
         DeleteTime
@@ -260,10 +254,6 @@ Public Class MEvDataRecord
         NextIdleStartTime
         LeftOvernightPrevId
         LeftOvernightNextId
-        ReplacesEditStatusId
-        DateTimeClientEdit
-        UserNameClientEdit
-        UserIdClientEdit
     End Enum
 
 #End Region

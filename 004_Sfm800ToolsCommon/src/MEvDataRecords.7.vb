@@ -70,10 +70,10 @@ Partial Public Class MEvDataRecords
               ' columns are therefore always written, even when the source value is null.
               If Not isNull Or IsRecordModifyingFieldEnd(fieldId, uv) Then
                 Select Case fieldId
-                  ' The derived columns below depend on reader column order. EndDate and
-                  ' EndTimeOnly read newEndTime, so EndTime must come before them in the result
+                  ' The derived columns below depend on reader column order. DateOnly and
+                  ' TimeOnly read newEndTime, so DateTimeStamp must come before them in the result
                   ' set, or they are written from DateTime.MinValue.
-                  Case MEvDataRecord.EFieldId.EndTime
+                  Case MEvDataRecord.EFieldId.DateTimeStamp
                     ' The new end time comes from a pending EndTime change, else from a pending
                     ' MarkTime change, else from the original column. isChangingEndTime becomes
                     ' True only in that last fallback, and then EditStatus and EditStatusNotes
@@ -84,49 +84,49 @@ Partial Public Class MEvDataRecords
                       isChangingEndTime = True
                     End If
                     value = Common.SQLDateTime(newEndTime)
-                  Case MEvDataRecord.EFieldId.EndDate
+                  Case MEvDataRecord.EFieldId.DateOnly
                     value = Common.SQLDateOnly(newEndTime)
-                  Case MEvDataRecord.EFieldId.EndTimeOnly
+                  Case MEvDataRecord.EFieldId.TimeOnly
                     value = Common.SQLTimeOnly(newEndTime)
 
 
-                  ' The RunElapsedTime column stores the start instant, not a span. The span is
+                  ' The ElapsedTimeStartTime column stores the start instant, not a span. The span is
                   ' end minus start: an end of 10:30 and a start of 10:00 give 1800 seconds, 0
-                  ' days and 00:30:00. EndTime must be read before this column.
-                  Case MEvDataRecord.EFieldId.RunElapsedTime
+                  ' days and 00:30:00. DateTimeStamp must be read before this column.
+                  Case MEvDataRecord.EFieldId.ElapsedTimeStartTime
                     If Not uv.GetNewTimestamp(PendingChange.EChangeId.StartTime, newStartTime) Then
                       newStartTime = d.GetDateTime(i)
                     End If
                     newRunElapsedTime = newEndTime.Subtract(newStartTime)
                     value = Common.SQLDateTime(newStartTime)
-                  Case MEvDataRecord.EFieldId.RunElapsedSeconds
+                  Case MEvDataRecord.EFieldId.ElapsedTimeTotalSeconds
                     ' TotalSeconds is a Double, so fractional seconds are written as they are,
                     ' for example 1800.5.
                     value = newRunElapsedTime.TotalSeconds.ToString
-                  Case MEvDataRecord.EFieldId.RunElapsedDays
+                  Case MEvDataRecord.EFieldId.ElapsedTimeTotalDays
                     value = newRunElapsedTime.Days.ToString
                   ' Adding the span to today's midnight keeps only the time of day, and whole
-                  ' days go to RunElapsedDays. A span of 26 hours gives Days 1 and 02:00:00.
-                  Case MEvDataRecord.EFieldId.RunElapsedTimeOnly
+                  ' days go to ElapsedTimeTotalDays. A span of 26 hours gives Days 1 and 02:00:00.
+                  Case MEvDataRecord.EFieldId.ElapsedTimeFractionOfDay
                     Dim temp As DateTime = DateTime.Today
                     value = Common.SQLTimeOnly(temp.Add(newRunElapsedTime))
 
 
-                  ' Idle time runs from the idle start to this record's start, so RunElapsedTime
+                  ' Idle time runs from the idle start to this record's start, so ElapsedTimeStartTime
                   ' must be read first to set newStartTime, or the start stays
                   ' DateTime.MinValue. An idle start of 09:45 and a start of 10:00 give 900
                   ' seconds.
-                  Case MEvDataRecord.EFieldId.IdleElapsedTime
+                  Case MEvDataRecord.EFieldId.IdleTimeStartTime
                     If Not uv.GetNewTimestamp(PendingChange.EChangeId.NextIdleStart, newIdleStartTime) Then
                       newIdleStartTime = d.GetDateTime(i)
                     End If
                     newIdleElapsedTime = newStartTime.Subtract(newIdleStartTime)
                     value = Common.SQLDateTime(newIdleStartTime)
-                  Case MEvDataRecord.EFieldId.IdleElapsedSeconds
+                  Case MEvDataRecord.EFieldId.IdleTimeTotalSeconds
                     value = newIdleElapsedTime.TotalSeconds.ToString
-                  Case MEvDataRecord.EFieldId.IdleElapsedDays
+                  Case MEvDataRecord.EFieldId.IdleTimeTotalDays
                     value = newIdleElapsedTime.Days.ToString
-                  Case MEvDataRecord.EFieldId.IdleElapsedTimeOnly
+                  Case MEvDataRecord.EFieldId.IdleTimeFractionOfDay
                     Dim temp As DateTime = DateTime.Today
                     value = Common.SQLTimeOnly(temp.Add(newIdleElapsedTime))
 
@@ -438,7 +438,7 @@ Partial Public Class MEvDataRecords
           value = oRdr1.GetInt32(i).ToString
         ' The copy's sequence number is one past the original's, so 7 becomes 8. Unless integer
         ' overflow checks are turned off, Int32.MaxValue throws here and the column is dropped.
-        Case MEvDataRecord.EFieldId.SeqNum
+        Case MEvDataRecord.EFieldId.RecordVersion
           value = (oRdr1.GetInt32(i) + 1).ToString
         Case MEvDataRecord.EFieldId.LogId
           value = oRdr1.GetInt32(i).ToString
@@ -554,17 +554,17 @@ Partial Public Class MEvDataRecords
         ' The copy is always marked Current, with both the id and the name written.
         Case MEvDataRecord.EFieldId.EditStatusId
           value = MEvConstants.EMEvEditStatusId.Current.ToString("d")
-        Case MEvDataRecord.EFieldId.EditStatusName
+        Case MEvDataRecord.EFieldId.EditStatusDescription
           value = Common.SQLQuote(MEvConstants.EMEvEditStatusId.Current.ToString())
         ' Links the copy to the record it was made from.
-        Case MEvDataRecord.EFieldId.OriginalValueId
+        Case MEvDataRecord.EFieldId.EditSourceRecordId
           value = originalRecord.Id.ToString
-        Case MEvDataRecord.EFieldId.EditUserId
+        Case MEvDataRecord.EFieldId.EditedByUserId
           ' The user id is written as quoted text, not as a number.
           value = Common.SQLQuote(ud.User.Id.ToString)
-        Case MEvDataRecord.EFieldId.EditUserName
+        Case MEvDataRecord.EFieldId.EditedByUserName
           value = Common.SQLQuote(ud.User.Name)
-        Case MEvDataRecord.EFieldId.EditTimestamp
+        Case MEvDataRecord.EFieldId.EditedDate
           value = Common.SQLDateTime(ud.EditTimestamp)
 
         ' Returning False leaves these columns out of the insert.
@@ -623,43 +623,43 @@ Partial Public Class MEvDataRecords
       Case MEvDataRecord.EFieldId.EditFlag, MEvDataRecord.EFieldId.AutomaticGenerated, _
            MEvDataRecord.EFieldId.StepId, MEvDataRecord.EFieldId.DrawingNumber, _
            MEvDataRecord.EFieldId.DrawingRevisionNumber, MEvDataRecord.EFieldId.DrawingImageFilePath, _
-           MEvDataRecord.EFieldId.SeqNum, _
-           MEvDataRecord.EFieldId.EditStatusId, MEvDataRecord.EFieldId.EditStatusName, _
-           MEvDataRecord.EFieldId.OriginalValueId, MEvDataRecord.EFieldId.EditUserId, _
-           MEvDataRecord.EFieldId.EditUserName, MEvDataRecord.EFieldId.EditTimestamp
+           MEvDataRecord.EFieldId.RecordVersion, _
+           MEvDataRecord.EFieldId.EditStatusId, MEvDataRecord.EFieldId.EditStatusDescription, _
+           MEvDataRecord.EFieldId.EditSourceRecordId, MEvDataRecord.EFieldId.EditedByUserId, _
+           MEvDataRecord.EFieldId.EditedByUserName, MEvDataRecord.EFieldId.EditedDate
         Return True
     End Select
     ' A new start time moves both the run and idle spans, since both are measured from it.
     If uv.HasChange(PendingChange.EChangeId.StartTime) Then
       Select Case enmField
-        Case MEvDataRecord.EFieldId.RunElapsedTime, MEvDataRecord.EFieldId.RunElapsedSeconds, _
-         MEvDataRecord.EFieldId.RunElapsedDays, MEvDataRecord.EFieldId.RunElapsedTimeOnly
+        Case MEvDataRecord.EFieldId.ElapsedTimeStartTime, MEvDataRecord.EFieldId.ElapsedTimeTotalSeconds, _
+         MEvDataRecord.EFieldId.ElapsedTimeTotalDays, MEvDataRecord.EFieldId.ElapsedTimeFractionOfDay
           Return True
-        Case MEvDataRecord.EFieldId.IdleElapsedTime, MEvDataRecord.EFieldId.IdleElapsedSeconds, _
-         MEvDataRecord.EFieldId.IdleElapsedDays, MEvDataRecord.EFieldId.IdleElapsedTimeOnly
+        Case MEvDataRecord.EFieldId.IdleTimeStartTime, MEvDataRecord.EFieldId.IdleTimeTotalSeconds, _
+         MEvDataRecord.EFieldId.IdleTimeTotalDays, MEvDataRecord.EFieldId.IdleTimeFractionOfDay
           Return True
         Case Else
       End Select
     ElseIf uv.HasChange(PendingChange.EChangeId.NextIdleStart) Then
       Select Case enmField
-        Case MEvDataRecord.EFieldId.IdleElapsedSeconds, _
-         MEvDataRecord.EFieldId.IdleElapsedDays, MEvDataRecord.EFieldId.IdleElapsedTimeOnly, MEvDataRecord.EFieldId.IdleElapsedTime
+        Case MEvDataRecord.EFieldId.IdleTimeTotalSeconds, _
+         MEvDataRecord.EFieldId.IdleTimeTotalDays, MEvDataRecord.EFieldId.IdleTimeFractionOfDay, MEvDataRecord.EFieldId.IdleTimeStartTime
           Return True
         Case Else
       End Select
     ElseIf uv.HasChange(PendingChange.EChangeId.EndTime) Then
       Select Case enmField
-        Case MEvDataRecord.EFieldId.EndTime, MEvDataRecord.EFieldId.EndDate, MEvDataRecord.EFieldId.EndTimeOnly, _
-           MEvDataRecord.EFieldId.RunElapsedTime, MEvDataRecord.EFieldId.RunElapsedSeconds, _
-           MEvDataRecord.EFieldId.RunElapsedDays, MEvDataRecord.EFieldId.RunElapsedTimeOnly
+        Case MEvDataRecord.EFieldId.DateTimeStamp, MEvDataRecord.EFieldId.DateOnly, MEvDataRecord.EFieldId.TimeOnly, _
+           MEvDataRecord.EFieldId.ElapsedTimeStartTime, MEvDataRecord.EFieldId.ElapsedTimeTotalSeconds, _
+           MEvDataRecord.EFieldId.ElapsedTimeTotalDays, MEvDataRecord.EFieldId.ElapsedTimeFractionOfDay
           Return True
         Case Else
       End Select
     ElseIf uv.HasChange(PendingChange.EChangeId.MarkTime) Then
       Select Case enmField
-        Case MEvDataRecord.EFieldId.EndTime, MEvDataRecord.EFieldId.EndDate, MEvDataRecord.EFieldId.EndTimeOnly, _
-           MEvDataRecord.EFieldId.RunElapsedTime, MEvDataRecord.EFieldId.RunElapsedSeconds, _
-           MEvDataRecord.EFieldId.RunElapsedDays, MEvDataRecord.EFieldId.RunElapsedTimeOnly
+        Case MEvDataRecord.EFieldId.DateTimeStamp, MEvDataRecord.EFieldId.DateOnly, MEvDataRecord.EFieldId.TimeOnly, _
+           MEvDataRecord.EFieldId.ElapsedTimeStartTime, MEvDataRecord.EFieldId.ElapsedTimeTotalSeconds, _
+           MEvDataRecord.EFieldId.ElapsedTimeTotalDays, MEvDataRecord.EFieldId.ElapsedTimeFractionOfDay
           Return True
         Case Else
       End Select

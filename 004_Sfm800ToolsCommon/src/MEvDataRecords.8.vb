@@ -621,21 +621,19 @@ Partial Public Class MEvDataRecords
     Friend Function MarkRecordAsReplacedQuery(ByVal originalRecord As MEvDataRecord, ByVal ud As EditingUserAndDate) As String
         Dim oSb As New System.Text.StringBuilder
         Dim fHasPrevious As Boolean = False
-        ' Walks every EFieldId, so the SET list follows enum order; only the five edit fields
-        ' below are written.
+        ' Walks every EFieldId, so the SET list follows enum order; only the four edit fields
+        ' below are written, in the columns MEvDataRecord reads a replaced row's edit from.
         For Each enmField As MEvDataRecord.EFieldId In [Enum].GetValues(GetType(MEvDataRecord.EFieldId))
             Dim fIsFieldReplaceValue As Boolean = True
             Dim sNewValue As String = ""
             Select Case enmField
                 Case MEvDataRecord.EFieldId.EditStatusId
                     sNewValue = MEvConstants.EMEvEditStatusId.Replaced.ToString("d")
-                Case MEvDataRecord.EFieldId.ReplacesEditStatusId
-                    sNewValue = MEvConstants.EMEvEditStatusId.Replaced.ToString("d")
-                Case MEvDataRecord.EFieldId.DateTimeClientEdit
+                Case MEvDataRecord.EFieldId.SuppressedDate
                     sNewValue = Common.SQLDateTime(ud.EditTimestamp)
-                Case MEvDataRecord.EFieldId.UserNameClientEdit
+                Case MEvDataRecord.EFieldId.SuppressedByUserName
                     sNewValue = Common.SQLQuote(ud.User.Name)
-                Case MEvDataRecord.EFieldId.UserIdClientEdit
+                Case MEvDataRecord.EFieldId.SuppressedByUserId
                     sNewValue = ud.User.Id.ToString
                 Case Else
                     fIsFieldReplaceValue = False

@@ -25,16 +25,16 @@ Public Class EditSaveSqlTests
         Dim t As New DataTable("MachEv2")
         t.Columns.Add("Id", GetType(Integer))
         t.Columns.Add("SerialNumber", GetType(String))
-        t.Columns.Add("EndTime", GetType(DateTime))
-        t.Columns.Add("RunElapsedTime", GetType(DateTime))
-        t.Columns.Add("RunElapsedSeconds", GetType(Integer))
-        t.Columns.Add("IdleElapsedTime", GetType(DateTime))
-        t.Columns.Add("IdleElapsedSeconds", GetType(Integer))
+        t.Columns.Add("DateTimeStamp", GetType(DateTime))
+        t.Columns.Add("ElapsedTimeStartTime", GetType(DateTime))
+        t.Columns.Add("ElapsedTimeTotalSeconds", GetType(Integer))
+        t.Columns.Add("IdleTimeStartTime", GetType(DateTime))
+        t.Columns.Add("IdleTimeTotalSeconds", GetType(Integer))
         t.Columns.Add("PartNumber", GetType(String))
-        t.Columns.Add("SeqNum", GetType(Integer))
+        t.Columns.Add("RecordVersion", GetType(Integer))
         t.Columns.Add("EditStatusId", GetType(Integer))
-        t.Columns.Add("OriginalValueId", GetType(Integer))
-        t.Columns.Add("EditUserName", GetType(String))
+        t.Columns.Add("EditSourceRecordId", GetType(Integer))
+        t.Columns.Add("EditedByUserName", GetType(String))
         t.Columns.Add("AddTime", GetType(DateTime))
         t.Columns.Add("NoSuchColumn", GetType(Integer))
         t.Rows.Add(41, "S-41", #3/12/2025 10:30:00 AM#, #3/12/2025 10:00:00 AM#, 1800,
@@ -61,7 +61,7 @@ Public Class EditSaveSqlTests
         Assert.True(Records.SaveChangedBuildInsertQueryEnd(t.CreateDataReader(), Original(t), uv,
                                                             MEvDataRecords.EditingUserAndDate.Create(New Editor, EditTime), sql))
         Assert.Equal("INSERT INTO [MachEv2]" & vbCrLf &
-                     "([SerialNumber], [EndTime], [RunElapsedTime], [RunElapsedSeconds], [IdleElapsedTime], [IdleElapsedSeconds], [PartNumber], [SeqNum], [EditStatusId], [OriginalValueId], [EditUserName])" & vbCrLf &
+                     "([SerialNumber], [DateTimeStamp], [ElapsedTimeStartTime], [ElapsedTimeTotalSeconds], [IdleTimeStartTime], [IdleTimeTotalSeconds], [PartNumber], [RecordVersion], [EditStatusId], [EditSourceRecordId], [EditedByUserName])" & vbCrLf &
                      "VALUES ('S-41', #2025-03-12 10:30:00#, #2025-03-12 10:05:00#, 1500, #2025-03-12 09:45:00#, 1200, 'P-1', 8, 0, 41, 'O''Neil')",
                      sql)
     End Sub
@@ -82,10 +82,9 @@ Public Class EditSaveSqlTests
         Dim sql = Records.MarkRecordAsReplacedQuery(Original(SessionEndRow()), MEvDataRecords.EditingUserAndDate.Create(New Editor, EditTime))
         Assert.Equal("UPDATE [MachEv2]" & vbCrLf &
                      "SET [EditStatusId] = 1," & vbCrLf & vbTab &
-                     "[ReplacesEditStatusId] = 1," & vbCrLf & vbTab &
-                     "[DateTimeClientEdit] = #2025-03-12 11:00:00#," & vbCrLf & vbTab &
-                     "[UserNameClientEdit] = 'O''Neil'," & vbCrLf & vbTab &
-                     "[UserIdClientEdit] = 5" & vbCrLf &
+                     "[SuppressedByUserId] = 5," & vbCrLf & vbTab &
+                     "[SuppressedByUserName] = 'O''Neil'," & vbCrLf & vbTab &
+                     "[SuppressedDate] = #2025-03-12 11:00:00#" & vbCrLf &
                      "WHERE [Id] = 41",
                      sql)
     End Sub
