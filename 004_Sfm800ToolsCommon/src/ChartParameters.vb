@@ -2089,8 +2089,8 @@ Partial Public Class ChartParameters
     Private Function GetArchiveDataSupportTableCommandSqlServer(targetDataSource As String) As String
         ' SELECT INTO writes a copy of the support table into the archive database, named by the
         ' Database of the targetDataSource connection string, as <database>.dbo.<support table>.
-        ' Every threshold step archives into that one database, so the copy is made only while the
-        ' table is not there yet. Brackets in the names are doubled, and Nothing is treated as "".
+        ' Every threshold step archives into that one database, so an earlier step's copy is
+        ' replaced, as each Jet step gets a fresh one. Brackets in the names are doubled, and Nothing is treated as "".
         Dim csb As New System.Data.Common.DbConnectionStringBuilder()
         Dim database As Object = Nothing
         csb.ConnectionString = If(targetDataSource, "")
@@ -2100,7 +2100,7 @@ Partial Public Class ChartParameters
         Dim strTarget As String = String.Format("[{0}].dbo.[{1}]",
                                   If(database, "").ToString().Replace("]", "]]"),
                                   Me.SupportTableName.Replace("]", "]]"))
-        Return String.Format("IF OBJECT_ID(N'{0}') IS NULL SELECT * INTO {1} FROM [{2}]",
+        Return String.Format("IF OBJECT_ID(N'{0}') IS NOT NULL DROP TABLE {1}; SELECT * INTO {1} FROM [{2}]",
                              strTarget.Replace("'", "''"), strTarget, Me.SupportTableName.Replace("]", "]]"))
 
     End Function

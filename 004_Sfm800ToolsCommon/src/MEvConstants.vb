@@ -41,8 +41,8 @@ Public Module MEvConstants
 
     ''' <summary>
     ''' 0 to 5 are the roles part 005 stores (DataItem.UtilizationRoleIdEnum); the rest are the
-    ''' idle and overrun roles of the charts. The other names are aliases; Information and
-    ''' Production have none, because their names are shown (UtilizationRoleName, OEE columns).
+    ''' idle and overrun roles of the charts. Each role has one name, because the names are shown
+    ''' (UtilizationRoleName, OEE columns).
     ''' </summary>
     Public Enum EMEvUtilizationRoleId
         Information = 0

@@ -248,10 +248,6 @@ Public Class MEvDataRecord
         MarkTimeOnly
         StartDateOnly
         DateTimeStartOfSession
-        NextIdleStart
-        NextIdleTotalSeconds
-        NextIdleTotalDays
-        NextIdleStartTime
         LeftOvernightPrevId
         LeftOvernightNextId
     End Enum

@@ -265,7 +265,7 @@ Partial Public Class MEvDataRecords
         Case MEvDataRecord.EFieldId.OperationNumber
           value = Common.SQLQuote(oRdr1.GetString(i))
         Case MEvDataRecord.EFieldId.SequenceNumber
-          value = Common.SQLQuote(oRdr1.GetString(i))
+          value = oRdr1.GetInt32(i).ToString
         Case MEvDataRecord.EFieldId.TerminatorNumber
           value = Common.SQLQuote(oRdr1.GetString(i))
         Case MEvDataRecord.EFieldId.CalminaNumber
@@ -436,7 +436,7 @@ Partial Public Class MEvDataRecords
           value = Common.SQLQuote(oRdr1.GetString(i))
         Case MEvDataRecord.EFieldId.MaterialPartId
           value = oRdr1.GetInt32(i).ToString
-        ' The copy's sequence number is one past the original's, so 7 becomes 8. Unless integer
+        ' The copy's version is one past the original's, so 7 becomes 8. Unless integer
         ' overflow checks are turned off, Int32.MaxValue throws here and the column is dropped.
         Case MEvDataRecord.EFieldId.RecordVersion
           value = (oRdr1.GetInt32(i) + 1).ToString

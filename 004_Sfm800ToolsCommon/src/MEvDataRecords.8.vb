@@ -314,7 +314,7 @@ Partial Public Class MEvDataRecords
 
                     ' Values computed from one column are reused by later ones, so this relies
                     ' on column order. The mark date or DateTimeStamp column must come before
-                    ' DateOnly and TimeOnly, and IdleTimeFractionOfDay must come before the
+                    ' DateOnly and TimeOnly, and IdleTimeStartTime must come before the
                     ' other idle fields. Otherwise those fields see the initial MinValue or
                     ' zero.
                     For ixRecordField As Integer = 0 To oReader.FieldCount - 1
@@ -343,7 +343,7 @@ Partial Public Class MEvDataRecords
                                         sNewValue = Common.SQLDateOnly(dtmMarkTime)
                                     Case MEvDataRecord.EFieldId.TimeOnly
                                         sNewValue = Common.SQLTimeOnly(dtmMarkTime)
-                                    Case MEvDataRecord.EFieldId.IdleTimeFractionOfDay
+                                    Case MEvDataRecord.EFieldId.IdleTimeStartTime
                                         If Not uv.GetNewTimestamp(PendingChange.EChangeId.StartTime, dtmStartTime) Then
                                             dtmStartTime = oReader.GetDateTime(ixRecordField)
                                         End If
@@ -356,7 +356,7 @@ Partial Public Class MEvDataRecords
                                         sNewValue = tsIdleTime.TotalSeconds.ToString
                                     Case MEvDataRecord.EFieldId.IdleTimeTotalDays
                                         sNewValue = tsIdleTime.Days.ToString
-                                    Case MEvDataRecord.EFieldId.IdleTimeStartTime
+                                    Case MEvDataRecord.EFieldId.IdleTimeFractionOfDay
                                         ' Only the part under 24 hours survives as a time of
                                         ' day; whole days go in IdleTimeTotalDays. 26 hours
                                         ' gives 1 day and 02:00:00.
@@ -481,7 +481,7 @@ Partial Public Class MEvDataRecords
                                         sNewValue = Common.SQLTimeOnly(dtmStartTime)
                                     Case MEvDataRecord.EFieldId.DateTimeStartOfSession
                                         sNewValue = Common.SQLDateTime(dtmStartTime)
-                                    Case MEvDataRecord.EFieldId.NextIdleStart
+                                    Case MEvDataRecord.EFieldId.IdleTimeStartTime
                                         If Not uv.GetNewTimestamp(PendingChange.EChangeId.NextIdleStart, dtmNextIdleStart) Then
                                             dtmNextIdleStart = oReader.GetDateTime(ixRecordField)
                                         End If
@@ -491,11 +491,11 @@ Partial Public Class MEvDataRecords
                                         ' fills.
                                         tsIdleTime = dtmStartTime.Subtract(dtmNextIdleStart)
                                         sNewValue = Common.SQLDateTime(dtmNextIdleStart)
-                                    Case MEvDataRecord.EFieldId.NextIdleTotalSeconds
+                                    Case MEvDataRecord.EFieldId.IdleTimeTotalSeconds
                                         sNewValue = tsIdleTime.TotalSeconds.ToString
-                                    Case MEvDataRecord.EFieldId.NextIdleTotalDays
+                                    Case MEvDataRecord.EFieldId.IdleTimeTotalDays
                                         sNewValue = tsIdleTime.Days.ToString
-                                    Case MEvDataRecord.EFieldId.NextIdleStartTime
+                                    Case MEvDataRecord.EFieldId.IdleTimeFractionOfDay
                                         sNewValue = Common.SQLTimeOnly(DateTime.Today.Add(tsIdleTime))
                                     ' With an unedited start the link is copied as it stands;
                                     ' with an edited start it is reset to the Normal status
@@ -573,8 +573,8 @@ Partial Public Class MEvDataRecords
                     End Select
                 ElseIf uv.HasChange(PendingChange.EChangeId.NextIdleStart) Then
                     Select Case enmField
-                        Case MEvDataRecord.EFieldId.NextIdleStart, MEvDataRecord.EFieldId.NextIdleTotalSeconds,
-                                    MEvDataRecord.EFieldId.NextIdleTotalDays, MEvDataRecord.EFieldId.NextIdleStartTime
+                        Case MEvDataRecord.EFieldId.IdleTimeStartTime, MEvDataRecord.EFieldId.IdleTimeTotalSeconds,
+                                    MEvDataRecord.EFieldId.IdleTimeTotalDays, MEvDataRecord.EFieldId.IdleTimeFractionOfDay
                             Return True
                         Case Else
                             'ignore

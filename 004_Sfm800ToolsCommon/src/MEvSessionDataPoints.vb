@@ -254,16 +254,13 @@ Public Class MEvSessionDataPoints
     End Function
 
     ''' <summary>
-    ''' Builds the categories from the data items of the points, in order of first appearance:
-    ''' 0 No Data (the standard missing value), 1 Idle, then per item its active categories. An item
-    ''' that needs an identifier, with an identifier enabled in the filter, gets a matching and an
-    ''' other category, each with an exception twin; any other item gets one category and its
-    ''' exception twin. Items of the not-scheduled-for-work role share one category.
-    ''' </summary>
-    ''' <summary>
-    ''' The categories come from the session items charted, not from this machine's points, so that
-    ''' every machine of a chart has the same ones (BuildUtilizationChartRun finds each machine's
-    ''' series by category name).
+    ''' Builds the categories from the session items charted, in list order, not from this
+    ''' machine's points, so that every machine of a chart has the same ones
+    ''' (BuildUtilizationChartRun finds each machine's series by category name): 0 No Data (the
+    ''' standard missing value), 1 Idle, then per item its active categories. An item that needs an
+    ''' identifier, with an identifier enabled in the filter, gets a matching and an other category,
+    ''' each with an exception twin; any other item gets one category and its exception twin. Items
+    ''' of the not-scheduled-for-work role share one category.
     ''' </summary>
     Private Sub MakeCategories(ByVal oFilter As ChartFilter, ByVal lstDataItems As List(Of MEvDataItem))
         Me.Categories = New Cht7DayDataCategories(Cht7DayDataCategory.EDisplayNoDataRule.NamedCategory)

@@ -246,7 +246,7 @@ Public Class SaveStepsTests
         Dim cps As New ChartParameters()
         SetPrivate(cps, "SourceDbProviderId", Sfm800DbStructure.DbConfiguration.EProvider.SqlServer)
         SetPrivate(cps, "SupportTableName", "Shifts")
-        Assert.Equal("IF OBJECT_ID(N'[HistArch].dbo.[Shifts]') IS NULL SELECT * INTO [HistArch].dbo.[Shifts] FROM [Shifts]",
+        Assert.Equal("IF OBJECT_ID(N'[HistArch].dbo.[Shifts]') IS NOT NULL DROP TABLE [HistArch].dbo.[Shifts]; SELECT * INTO [HistArch].dbo.[Shifts] FROM [Shifts]",
                      cps.GetArchiveDataSupportTableCommand("Provider=SQLOLEDB;Data Source=srv;Initial Catalog=HistArch;Integrated Security=SSPI"))
     End Sub
 
