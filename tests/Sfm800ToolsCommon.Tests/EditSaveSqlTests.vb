@@ -67,6 +67,22 @@ Public Class EditSaveSqlTests
     End Sub
 
     <Fact>
+    Public Sub EditedIdleStartGoesToTheIdleColumnsOfTheStartRecord()
+        Dim t As New DataTable("MachEv2")
+        t.Columns.Add("Id", GetType(Integer))
+        t.Columns.Add("DateTimeStamp", GetType(DateTime))
+        t.Columns.Add("IdleTimeStartTime", GetType(DateTime))
+        t.Columns.Add("IdleTimeTotalSeconds", GetType(Integer))
+        t.Rows.Add(40, #3/12/2025 10:00:00 AM#, #3/12/2025 9:45:00 AM#, 900)
+        Dim uv = Edits(PendingChange.CreateEditedTime(PendingChange.EChangeId.NextIdleStart, #3/12/2025 9:20:00 AM#, 0))
+        Dim sql As String = Nothing
+        Assert.True(Records.SaveChangedBuildInsertQueryStart(t.CreateDataReader(), Original(t), uv,
+                                                              MEvDataRecords.EditingUserAndDate.Create(New Editor, EditTime), sql))
+        Assert.Contains("[IdleTimeStartTime], [IdleTimeTotalSeconds]", sql)
+        Assert.Contains("#2025-03-12 09:20:00#, 2400", sql)
+    End Sub
+
+    <Fact>
     Public Sub NoRowBuildsNoInsert()
         Dim t = SessionEndRow()
         Dim rec = Original(t)
