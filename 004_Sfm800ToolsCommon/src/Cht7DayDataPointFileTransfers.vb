@@ -243,8 +243,11 @@ Public Class Cht7DayDataPointFileTransfers
                         ' The category number is read as an ESeriesCategory. A number with no
                         ' branch below leaves the category unchanged.
                         Select Case (CType([Enum].Parse(GetType(NcFileTransferDataPoint.ESeriesCategory), Category.Number.ToString), NcFileTransferDataPoint.ESeriesCategory))
-                            ' Any further completion of a memory download becomes
-                            ' DownloadOtherMemory. That value is never changed again.
+                            ' Any further completion of an update or memory download becomes
+                            ' DownloadOtherMemory. That value and DownloadOtherAdministration are
+                            ' never changed again.
+                            Case (NcFileTransferDataPoint.ESeriesCategory.DownloadThisUpdate)
+                                Category = ft.DataPoint.GetCategory(Categories, NcFileTransferDataPoint.ESeriesCategory.DownloadOtherMemory)
                             Case (NcFileTransferDataPoint.ESeriesCategory.DownloadThisMemory)
                                 Category = ft.DataPoint.GetCategory(Categories, NcFileTransferDataPoint.ESeriesCategory.DownloadOtherMemory)
                             Case (NcFileTransferDataPoint.ESeriesCategory.DownloadOtherMemory)
@@ -256,11 +259,17 @@ Public Class Cht7DayDataPointFileTransfers
                                 If (TransferCount > 1) Then
                                     Category = ft.DataPoint.GetCategory(Categories, NcFileTransferDataPoint.ESeriesCategory.DownloadOtherDripfeed)
                                 End If
+                            Case (NcFileTransferDataPoint.ESeriesCategory.DownloadThisAdministration)
+                                ' Administration switches on any later completion, with no count
+                                ' check.
+                                Category = ft.DataPoint.GetCategory(Categories, NcFileTransferDataPoint.ESeriesCategory.DownloadOtherDripfeed)
+
                             Case (NcFileTransferDataPoint.ESeriesCategory.DownloadOtherDripfeed)
                                 If (TransferCount > 1) Then
                                     Category = ft.DataPoint.GetCategory(Categories, NcFileTransferDataPoint.ESeriesCategory.DownloadThisDripfeed)
                                 End If
 
+                            Case (NcFileTransferDataPoint.ESeriesCategory.DownloadOtherAdministration)
                         End Select
                     End If
 

@@ -170,66 +170,72 @@ Public Class NcFileHistoryRecord
         FixEventMacro
         ConvertBinaryToText
 
-        ' Actions of the machine transfer protocol (what was sent to or got from the control).
-        ConnectionStarted
-        NcProgramSend
-        NcProgramGet
-        NcProgramList
-        LadderSend
-        LadderGet
-        LadderActivate
-        LineProgramSend
-        LineProgramGet
-        ParameterSend
-        ParameterGet
-        ParameterList
-        MacroSend
-        MacroGet
-        LogGet
-        SendOtherFile
-        ReceiveOtherFile
-        DirectoryMake
-        DirectoryDelete
-        DirectoryList
-        DirectoryComplete
-        FileDelete
-        SimpleFileList
-
-        ' Steps of a data transfer.
+        ' Steps of a data transfer, in this order: requests (queue), begins, the steps between,
+        ' completions, aborts and the cancel. The names below are other names of these values.
         DataTransferDownloadMemoryRequested
-        DataTransferDownloadMemoryInProgress
-        DataTransferDownloadMemoryFinished
-        DataTransferDownloadCompleted
-        DataTransferDownloadOtherMemoryStarted
-        DataTransferDownloadOtherMemoryInProgress
-        DataTransferDownloadOtherMemoryCompleted
-        DataTransferDownloadOtherMemoryAborted
         DataTransferDownloadDripfeedRequested
-        DataTransferDownloadDripfeedInProgress
-        DataTransferDownloadOtherDripfeedStarted
-        DataTransferDownloadOtherDripfeedCompleted
-        DataTransferDownloadOtherDripfeedAborted
         DataTransferUploadRequested
-        DataTransferUploadInProgress
-        DataTransferUploadFinished
-        DataTransferUploadCompleted
+        DataTransferDownloadOtherMemoryStarted
+        DataTransferDownloadOtherDripfeedStarted
         DataTransferUploadOtherStarted
+        DataTransferDownloadMemoryInProgress
+        DataTransferDownloadOtherMemoryInProgress
+        DataTransferDownloadMemoryFinished
+        DataTransferDownloadDripfeedInProgress
+        DataTransferUploadInProgress
         DataTransferUploadOtherInProgress
+        DataTransferUploadFinished
+        DataTransferDownloadCompleted
+        DataTransferDownloadOtherMemoryCompleted
+        DataTransferDownloadOtherDripfeedCompleted
+        DataTransferUploadCompleted
         DataTransferUploadOtherCompleted
+        DataTransferDownloadOtherMemoryAborted
+        DataTransferDownloadOtherDripfeedAborted
         DataTransferUploadOtherAborted
         DataTransferCancelled
 
-        ' Other names: completions, and the first and last action of the queue, begin and
-        ' failure blocks above (ranges run in this numeric order).
+        ' The step names of the 7-day file transfer chart: completions, and the first and last
+        ' step of the request, begin and abort blocks above (ranges run in this numeric order).
         DownloadThisCompleted = DataTransferDownloadCompleted
         DownloadOtherCompleted = DataTransferDownloadOtherMemoryCompleted
         UploadOtherCompleted = DataTransferUploadOtherCompleted
-        QueueJobBegin = QueueToSendUserRuntimeOnceMemory
-        QueueJobEndCompleted = QueueToReceiveRemoteRequest
-        PingBegin = FileTransferSendStart
-        TransferJobBeginAttempt = FileTransferReceiveRestart
-        PingFailed = FileTransferEndAbort
-        CanceledByOperator = FileTransferEndCancelled
+        QueueJobBegin = DataTransferDownloadMemoryRequested
+        QueueJobEndCompleted = DataTransferUploadRequested
+        PingBegin = DataTransferDownloadOtherMemoryStarted
+        TransferJobBeginAttempt = DataTransferUploadOtherStarted
+        PingFailed = DataTransferDownloadOtherMemoryAborted
+        CanceledByOperator = DataTransferCancelled
+
+        ' The actions of the machine transfer protocol that the file transfer queries filter on,
+        ' on the side the queries put them: downloads (the connection start is the request, the
+        ' other-file receive the begin, the sends the completion), uploads (the other-file send is
+        ' the begin, the gets the completion), and the directory and list actions, which both
+        ' queries take, as steps between. The 1-day query takes the begin and the NC program
+        ' completion of each side.
+        ConnectionStarted = DataTransferDownloadMemoryRequested
+        ReceiveOtherFile = DataTransferDownloadOtherMemoryStarted
+        NcProgramSend = DataTransferDownloadCompleted
+        LadderSend = DataTransferDownloadOtherMemoryCompleted
+        LineProgramSend = DataTransferDownloadOtherMemoryCompleted
+        ParameterSend = DataTransferDownloadOtherMemoryCompleted
+        MacroSend = DataTransferDownloadOtherMemoryCompleted
+        LadderActivate = DataTransferDownloadMemoryInProgress
+        DirectoryMake = DataTransferDownloadMemoryInProgress
+        DirectoryDelete = DataTransferDownloadMemoryInProgress
+        FileDelete = DataTransferDownloadMemoryInProgress
+        SendOtherFile = DataTransferUploadOtherStarted
+        NcProgramGet = DataTransferUploadOtherCompleted
+        LadderGet = DataTransferUploadOtherCompleted
+        LineProgramGet = DataTransferUploadOtherCompleted
+        ParameterGet = DataTransferUploadOtherCompleted
+        MacroGet = DataTransferUploadOtherCompleted
+        LogGet = DataTransferUploadOtherCompleted
+        NcProgramList = DataTransferUploadInProgress
+        ParameterList = DataTransferUploadInProgress
+        DirectoryList = DataTransferUploadInProgress
+        DirectoryComplete = DataTransferUploadInProgress
+        SimpleFileList = DataTransferUploadInProgress
 
     End Enum
 
@@ -306,7 +312,7 @@ Public Class NcFileHistoryRecord
     ''' gives Nothing out. Columns may come in any order, and null columns are skipped, leaving the
     ''' field defaults.
     ''' </summary>
-    Public Shared Function ReadFromDataRecord(ByVal d As OleDb.OleDbDataReader) As NcFileHistoryRecord
+    Public Shared Function ReadFromDataRecord(ByVal d As IDataRecord) As NcFileHistoryRecord
 
         If d Is Nothing Then Return Nothing
 

@@ -683,8 +683,8 @@ Public Class NcFileHistoryRecords
 		blnAddedOne = False
 		' Every action id is placed in one of three groups. Send-side ids count as downloads,
 		' get-side ids count as uploads, and listing and directory ids go with either. Ids not
-		' listed are never included.
-		For Each eActionId As NcFileHistoryRecord.EActionId In [Enum].GetValues(GetType(NcFileHistoryRecord.EActionId))
+		' listed are never included. A value with several names is taken once.
+		For Each eActionId As NcFileHistoryRecord.EActionId In [Enum].GetValues(GetType(NcFileHistoryRecord.EActionId)).Cast(Of NcFileHistoryRecord.EActionId).Distinct()
 
 			Dim blnIncludeActionId As Boolean = False
 

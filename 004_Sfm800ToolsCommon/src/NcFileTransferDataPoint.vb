@@ -79,6 +79,12 @@ Public Class NcFileTransferDataPoint
         StartDownloadOtherMemory
         StartDownloadOtherDripfeed
         StartUploadOther
+
+        ' Categories of the 7-day transfer evaluation for which no series is made: no action id
+        ' maps to them, so they stay out of every chart.
+        DownloadThisUpdate
+        DownloadThisAdministration
+        DownloadOtherAdministration
     End Enum
 
     ''' <summary>
