@@ -5,8 +5,8 @@
 ''' as far as ArchivePurgeMaximumProcessCount records allow, but at least one such unit. Data of
 ''' the last ArchivePurgeMinimumDateDifferenceInDays days is never touched. Archiving copies a
 ''' step into its own archive table (with its support table, indexes and keys) before deleting it
-''' from the history table. Progress goes to the status file; the abort file stops the run after
-''' the current step.
+''' from the history table. Progress goes to the status file; the abort file stops the run before
+''' the next step.
 ''' </summary>
 Public Class ArchivePurgeRun
 
@@ -43,6 +43,7 @@ Public Class ArchivePurgeRun
         If aps.RecordsToProcess > 0 AndAlso Not IsDBNull(objEarliest) Then
             Dim dtmThreshold As Date = CDate(objEarliest).Date
             Do While dtmThreshold < dtmEnd
+                If uf.StatusId = UserFeedback.EStatus.Aborted Then Return
                 dtmThreshold = NextThreshold(dtmThreshold, dtmEnd)
                 Dim acd As ChartParameters.ArchiveConnectionDetails = cps.GetArchiveConnectionDetails(dtmThreshold)
                 If Action = ChartParameters.EArchivePurgeActionId.ArchiveData Then
@@ -51,7 +52,6 @@ Public Class ArchivePurgeRun
                 aps.PurgedRecordsCount += ExecuteNonQuery(cps.HistoryConnectionString, cps.GetPurgeDataCommand(dtmThreshold))
                 uf.Message(cps.GetMessagePurgeCompleted(aps, acd, Now))
                 uf.UpdateProcessedCount(aps.PurgedRecordsCount, aps.RecordsToProcess)
-                If uf.StatusId = UserFeedback.EStatus.Aborted Then Return
             Loop
         End If
         uf.StatusId = UserFeedback.EStatus.Completed

@@ -89,7 +89,6 @@ Public Class ChartForm
         Try
             Feedback.UpdateStatus("Building chart")
             cps.Filter.RefreshTimeSpan(dtmNow, dtmNow)
-            Dim strTitle As String = cps.Filter.MachineSelectionDescription & vbCrLf & cps.EffectiveTimeSpanDescription
             ' The builds draw into the first chart area.
             If cht.ChartAreas.Count = 0 Then cht.ChartAreas.Add("Main")
             Dim ct As DataVisualization.Charting.SeriesChartType = cps.PreferredSeriesChartType
@@ -115,7 +114,7 @@ Public Class ChartForm
                 dbydFocus = TryCast(dp.Tag, ChtByDaysDataPoint)
             End If
             cht.Titles.Clear()
-            cht.Titles.Add(New DataVisualization.Charting.Title(strTitle))
+            cht.Titles.Add(New DataVisualization.Charting.Title(cps.Filter.MachineSelectionDescription & vbCrLf & cps.EffectiveTimeSpanDescription))
             Feedback.UpdateStatus("Updated " & dtmNow.ToString("T"))
             If cps.IsUpdateable Then
                 tmrUpdate.Interval = CInt(Utility.MyData.Configuration.SfmChartsUpdateInterval.TotalMilliseconds)

@@ -578,8 +578,8 @@ Partial Public Class MEvDataRecords
     End Function
 
     ''' <summary>
-    ''' Verifies or creates the target database, cleans the stale rows of each machine and runs the
-    ''' commands, reporting the saved points.
+    ''' Verifies the target database or creates it (an evaluation: its tables), cleans the stale rows
+    ''' of each machine and runs the commands, reporting the saved points.
     ''' </summary>
     Private Function BuildPreprocessPerformanceSaveData(ByVal uf As UserFeedback, _
                                                         ByVal lstMachines As List(Of SaveDataMachineCommands), _
@@ -599,14 +599,16 @@ Partial Public Class MEvDataRecords
             Using oConnection As New OleDbConnection(strConnectionString)
                 bCreated = False
                 If Not BuildPreprocessPerformanceSaveDataVerifyDb(uf, strConnectionString, oConnection) Then
-                    If Not BuildPreprocessPerformanceSaveDataCreateDb(uf, strConnectionString, oConnection) Then
+                    If Not bWithBasePoints AndAlso Not BuildPreprocessPerformanceSaveDataCreateDb(uf, strConnectionString, oConnection) Then
                         Return False
                     End If
                     bCreated = True
                 End If
                 oConnection.Open()
-                ' A new database gets the machine event table too, when its rows are saved.
+                ' An evaluation (rows with base points) saves into the history database, which is
+                ' never replaced: its missing tables are created in it.
                 If bCreated AndAlso bWithBasePoints Then
+                    MyStructurePerformance.CreateTable(oConnection)
                     MyStructurePerformanceDataMachEv.CreateTable(oConnection)
                 End If
                 For Each oMC As SaveDataMachineCommands In lstMachines

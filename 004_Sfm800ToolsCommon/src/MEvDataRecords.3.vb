@@ -308,8 +308,8 @@ Partial Public Class MEvDataRecords
     End Function
 
     '
-    '   Verify or create the target database, clean the stale rows of each machine and run the
-    '   commands, reporting the saved points
+    '   Verify the target database or create it (an evaluation: its tables), clean the stale rows
+    '   of each machine and run the commands, reporting the saved points
     '
     Private Function BuildPreprocessOEESaveData(cps As ChartParameters,
                                                 uf As UserFeedback,
@@ -331,12 +331,13 @@ Partial Public Class MEvDataRecords
             Using oDbCnn As New OleDbConnection(strConnectionString)
                 bCreated = False
                 If Not BuildPreprocessOEESaveDataVerifyDb(uf, strConnectionString, oDbCnn) Then
-                    If Not BuildPreprocessOEESaveDataCreateDb(uf, strConnectionString, oDbCnn) Then Return False
+                    If Not bWithBasePoints AndAlso Not BuildPreprocessOEESaveDataCreateDb(uf, strConnectionString, oDbCnn) Then Return False
                     bCreated = True
                 End If
                 oDbCnn.Open()
-                ' A new database gets the machine event table too, when its rows are saved.
-                If bCreated AndAlso bWithBasePoints Then MyStructureOEEDataMachEv.CreateTable(oDbCnn)
+                ' An evaluation (rows with base points) saves into the history database, which is
+                ' never replaced: its missing tables are created in it.
+                If bCreated AndAlso bWithBasePoints Then MyStructureOEE.CreateTable(oDbCnn) : MyStructureOEEDataMachEv.CreateTable(oDbCnn)
                 For Each oMC As SaveDataMachineCommands In lstMachines
                     BuildPreprocessOEEDataSaveData_CleanStaleData(uf, oMC.MachineTool, oMC.FirstDataPoint)
                     If Not SaveDataExecuteCommands(uf, oDbCnn, oMC, iSaved, iTotal) Then Return False

@@ -203,7 +203,7 @@ Partial Public Class MainWindow
                 Using ConUsers
                     ' OleDb binds ? placeholders by position, so the parameter name is ignored,
                     ' and the order of the AddWithValue calls must match the placeholders.
-                    Using DaUser As New OleDb.OleDbDataAdapter("SELECT * FROM [UsersZENLETIX] WHERE [Id] = ?", ConUsers)
+                    Using DaUser As New OleDb.OleDbDataAdapter("SELECT * FROM [UsersCCI] WHERE [Id] = ?", ConUsers)
                         DaUser.SelectCommand.Parameters.AddWithValue("@Id", GlobalData.MyRoot.Configuration.UserId)
                         Using DsUsers As New DataSet
                             Try

@@ -1,6 +1,6 @@
 ''' <summary>
-''' The start on a command file made here, for each function up to its first database call, where
-''' Mono's OleDb throws NotImplementedException.
+''' The start on a command file made here, for each function up to its first database call (the chart
+''' window: up to ChartAreas.Add), where Mono throws NotImplementedException.
 ''' </summary>
 Public Class StartChartTests
     Implements IDisposable
