@@ -1,6 +1,6 @@
 ''' <summary>
 ''' Describes one column of a table and builds its definition inside CREATE TABLE. Instances
-''' come only from the shared Create function, which checks the arguments first.
+''' come only from the shared Create function.
 ''' </summary>
 Public Class Column
 
@@ -143,11 +143,6 @@ Public Class Column
 #Region "Shared functions to create a new instance of this object"
     Public Shared Function Create(ByVal parent As Table, ByVal columnId As IdBase, ByVal dbType As EDbType, ByVal size As Integer, _
                                   ByVal autoIncrement As Boolean, ByVal isNullable As Boolean) As Column
-        If parent Is Nothing Then Throw New ArgumentNullException("parent")
-        If columnId Is Nothing Then Throw New ArgumentNullException("columnId")
-        If Len(columnId.BaseName) = 0 Then Throw New ArgumentException("invalid length = 0", "columnId")
-        If dbType = EDbType.Other Then Throw New ArgumentException("no SQL type", "dbType")
-        If dbType = EDbType.DbText AndAlso size <= 0 Then Throw New ArgumentException("text needs a size > 0", "size")
         Return New Column(parent, columnId, dbType, size, autoIncrement, isNullable)
     End Function
 #End Region

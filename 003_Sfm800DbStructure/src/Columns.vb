@@ -24,17 +24,14 @@ Public Class Columns
     End Property
 
     ''' <summary>
-    ''' parent must not be Nothing. The list starts empty.
+    ''' The list starts empty.
     ''' </summary>
     Public Shared Function Create(ByVal parent As Table) As Columns
-        If parent Is Nothing Then Throw New ArgumentNullException("parent")
-
         Return New Columns(parent)
     End Function
 
     ''' <summary>
-    ''' Always returns True. Invalid arguments throw from the Column factory before anything is
-    ''' added.
+    ''' Always returns True.
     ''' </summary>
     Public Function CreateAndAdd(ByVal columnId As Column.IdBase, ByVal dbType As Column.EDbType, ByVal size As Integer, _
                                  ByVal autoIncrement As Boolean, ByVal isNullable As Boolean) As Boolean

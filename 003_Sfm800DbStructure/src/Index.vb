@@ -1,6 +1,6 @@
 ''' <summary>
 ''' Describes one (non-unique) index of a table and builds the CREATE INDEX statement. Instances
-''' come only from the shared Create function, which checks the arguments first.
+''' come only from the shared Create function.
 ''' </summary>
 Public Class Index
 
@@ -48,20 +48,10 @@ Public Class Index
             _myColumns = value
         End Set
     End Property
-
-    Public ReadOnly Property Columns() As System.Collections.ObjectModel.ReadOnlyCollection(Of String)
-        Get
-            Return Me.MyColumns.ToList.AsReadOnly
-        End Get
-    End Property
 #End Region
 
 #Region "Shared functions to create a new instance of this object"
     Public Shared Function Create(ByVal parent As Table, ByVal name As String, ByVal columns() As String) As Index
-        If parent Is Nothing Then Throw New ArgumentNullException("parent")
-        If name.Length = 0 Then Throw New ArgumentException("invalid length = 0", "name")
-        If columns Is Nothing Then Throw New ArgumentNullException("columns")
-        If columns.Count = 0 Then Throw New ArgumentException("empty list", "columns")
         Return New Index(parent, name, columns)
     End Function
 #End Region

@@ -24,17 +24,14 @@ Public Class Indexes
     End Property
 
     ''' <summary>
-    ''' parent must not be Nothing. The list starts empty.
+    ''' The list starts empty.
     ''' </summary>
     Public Shared Function Create(ByVal parent As Table) As Indexes
-        If parent Is Nothing Then Throw New ArgumentNullException("parent")
-
         Return New Indexes(parent)
     End Function
 
     ''' <summary>
-    ''' Always returns True. Invalid arguments throw from the Index factory before anything is
-    ''' added.
+    ''' Always returns True.
     ''' </summary>
     Public Function CreateAndAdd(ByVal name As String, ByVal columns() As String) As Boolean
         Dim newIndex As Index = Index.Create(Me.Parent, name, columns)

@@ -31,8 +31,7 @@ Public Class ChartExportStatus
 
     ''' <summary>
     ''' Attribute names are exact, as for the root attributes of the command file. The two ids take
-    ''' an enum name (exact case) or number; a value that does not parse or is not defined gives
-    ''' Undefined, which ExportStatus ignores. A missing or bad MachineId gives 0, a missing
+    ''' an enum name (exact case) or number. A missing or bad MachineId gives 0, a missing
     ''' DataItemKey gives "", and a missing or bad ReferenceTime gives the time of reading.
     ''' Returns Nothing only for a Nothing element.
     ''' </summary>
@@ -45,27 +44,17 @@ Public Class ChartExportStatus
         For Each aChild As XAttribute In e.Attributes()
             Dim strLocalName As XName = aChild.Name
             If (strLocalName = m_strcRowTypeIdString) Then
-                Try
-                    s.RowTypeId = CType(System.Enum.Parse(GetType(ERowTypeId), aChild.Value), ERowTypeId)
-                Catch ex As Exception
-                    s.RowTypeId = ERowTypeId.Undefined
-                End Try
-                If Not System.Enum.IsDefined(GetType(ERowTypeId), s.RowTypeId) Then s.RowTypeId = ERowTypeId.Undefined
+                s.RowTypeId = CType(System.Enum.Parse(GetType(ERowTypeId), aChild.Value), ERowTypeId)
             ElseIf (strLocalName = m_strcStandardRowIdString) Then
-                Try
-                    s.StandardRowId = CType(System.Enum.Parse(GetType(EStandardRowId), aChild.Value), EStandardRowId)
-                Catch ex As Exception
-                    s.StandardRowId = EStandardRowId.Undefined
-                End Try
-                If Not System.Enum.IsDefined(GetType(EStandardRowId), s.StandardRowId) Then s.StandardRowId = EStandardRowId.Undefined
+                s.StandardRowId = CType(System.Enum.Parse(GetType(EStandardRowId), aChild.Value), EStandardRowId)
             ElseIf (strLocalName = m_strcMachineIdString) Then
                 Dim intId As Integer = 0
-                If Integer.TryParse(aChild.Value.Trim(), intId) Then s.MachineId = intId
+                If Integer.TryParse(aChild.Value, intId) Then s.MachineId = intId
             ElseIf (strLocalName = m_strcReferenceTimeString) Then
                 Dim dtm As DateTime
                 If DateTime.TryParse(aChild.Value, dtm) Then s.ReferenceTime = dtm
             ElseIf (strLocalName = m_strcDataItemKeyString) Then
-                s.DataItemKey = aChild.Value.Trim()
+                s.DataItemKey = aChild.Value
             End If
         Next
         Return s

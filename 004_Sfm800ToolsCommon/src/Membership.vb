@@ -10,10 +10,9 @@ Public Class Membership
         MEvStateListsToDataItems
     End Enum
 
-    Private Sub New(ByVal containers As IMemberContainers, ByVal items As IMemberItems, ByVal membershipType As EMembershipType, ByVal id As Integer)
+    Private Sub New(ByVal containers As IMemberContainers, ByVal items As IMemberItems, ByVal id As Integer)
         Me.Containers = containers
         Me.Items = items
-        Me.MembershipType = membershipType
         Me.Id = id
     End Sub
 
@@ -26,9 +25,9 @@ Public Class Membership
         Dim handler As MEvHandler = MyData.MachineEventHandler
         Select Case membershipType
             Case EMembershipType.MEvSessionListsToDataItems
-                Return New Membership(handler.SessionLists, handler.DataItems, membershipType, id)
+                Return New Membership(handler.SessionLists, handler.DataItems, id)
             Case EMembershipType.MEvStateListsToDataItems
-                Return New Membership(handler.StateLists, handler.DataItems, membershipType, id)
+                Return New Membership(handler.StateLists, handler.DataItems, id)
             Case Else
                 Return Nothing
         End Select
@@ -71,16 +70,6 @@ Public Class Membership
         End Get
         Private Set(value As IMemberItems)
             _items = value
-        End Set
-    End Property
-
-    Private _membershipType As EMembershipType
-    Public Property MembershipType As EMembershipType
-        Get
-            Return _membershipType
-        End Get
-        Private Set(value As EMembershipType)
-            _membershipType = value
         End Set
     End Property
 

@@ -63,22 +63,4 @@ Public Class StructureSqlTests
                      vbTab & "REFERENCES [P]" & nl & vbTab & "(Id)" & nl & "ON DELETE CASCADE" & nl, k.CreateCommandText)
     End Sub
 
-    <Fact>
-    Public Sub CreateFunctions_RejectBadArguments()
-        Dim t As New TestTable(DbConfiguration.EProvider.Jet40)
-        Dim id As New TestColumnId("C")
-        Assert.Throws(Of ArgumentNullException)(Function() Columns.Create(Nothing))
-        Assert.Throws(Of ArgumentNullException)(Function() Indexes.Create(Nothing))
-        Assert.Throws(Of ArgumentNullException)(Function() Keys.Create(Nothing))
-        Assert.Throws(Of ArgumentNullException)(Function() Column.Create(t, Nothing, Column.EDbType.DbInteger, 0, False, False))
-        Assert.Throws(Of ArgumentException)(Function() t.Columns.CreateAndAdd(id, Column.EDbType.Other, 0, False, False))
-        Assert.Throws(Of ArgumentException)(Function() t.Columns.CreateAndAdd(id, Column.EDbType.DbText, 0, False, False))
-        Assert.Throws(Of ArgumentException)(Function() t.Indexes.CreateAndAdd("", {"C"}))
-        Assert.Throws(Of ArgumentException)(Function() t.Indexes.CreateAndAdd("I", {}))
-        Assert.Throws(Of ArgumentException)(Function() t.Keys.CreateAndAddPrimaryKey("", {"C"}))
-        Assert.Throws(Of ArgumentException)(Function() Key.CreateForeignKey(t, {"C"}, "", {"Id"}))
-        Assert.Equal(4, t.Columns.Count)
-        Assert.Single(t.Indexes)
-    End Sub
-
 End Class

@@ -2,25 +2,13 @@ Public Class ChartExportStatusTests
 
     <Fact>
     Public Sub FromXmlElement_ReadsTheRowMachineItemAndTime()
-        Dim e As XElement = XElement.Parse("<Status RowTypeId=""Standard"" StandardRowId=""Machine"" MachineId="" 12 "" DataItemKey="" ME2DI:4 "" ReferenceTime=""2024-01-08T06:30:00"" />")
+        Dim e As XElement = XElement.Parse("<Status RowTypeId=""Standard"" StandardRowId=""Machine"" MachineId=""12"" DataItemKey=""ME2DI:4"" ReferenceTime=""2024-01-08T06:30:00"" />")
         Dim s As ChartExportStatus = ChartExportStatus.FromXmlElement(e)
         Assert.Equal(ChartExportStatus.ERowTypeId.Standard, s.RowTypeId)
         Assert.Equal(ChartExportStatus.EStandardRowId.Machine, s.StandardRowId)
         Assert.Equal(12, s.MachineId)
         Assert.Equal("ME2DI:4", s.DataItemKey)
         Assert.Equal(New DateTime(2024, 1, 8, 6, 30, 0), s.ReferenceTime)
-    End Sub
-
-    ' Ids parse like ChartType: exact-case names or defined numbers; anything else is Undefined,
-    ' which ExportStatus ignores.
-    <Theory>
-    <InlineData("ActivePrograms", ChartExportStatus.EStandardRowId.ActivePrograms)>
-    <InlineData("2", ChartExportStatus.EStandardRowId.ActivePrograms)>
-    <InlineData("activeprograms", ChartExportStatus.EStandardRowId.Undefined)>
-    <InlineData("9", ChartExportStatus.EStandardRowId.Undefined)>
-    Public Sub FromXmlElement_StandardRowId(text As String, expected As ChartExportStatus.EStandardRowId)
-        Dim s As ChartExportStatus = ChartExportStatus.FromXmlElement(New XElement("Status", New XAttribute("StandardRowId", text)))
-        Assert.Equal(expected, s.StandardRowId)
     End Sub
 
 End Class

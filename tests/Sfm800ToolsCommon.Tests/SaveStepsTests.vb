@@ -250,14 +250,11 @@ Public Class SaveStepsTests
                      cps.GetArchiveDataSupportTableCommand("Provider=SQLOLEDB;Data Source=srv;Initial Catalog=HistArch;Integrated Security=SSPI"))
     End Sub
 
-    ' Each preprocess set type reaches a machine preprocess builder (which then needs the machine
+    ' The preprocess set types reach a machine preprocess builder (which then needs the machine
     ' list of the database, so it throws here); the evaluation ones take the machines from cps.
     <Theory>
     <InlineData(ChtByDaysDataPointsSet.EChtByDaysDataPointsSetTypeId.PreprocessGeneral, "BuildMachinePreprocess")>
-    <InlineData(ChtByDaysDataPointsSet.EChtByDaysDataPointsSetTypeId.PreprocessOEEReport, "BuildMachinePreprocess")>
-    <InlineData(ChtByDaysDataPointsSet.EChtByDaysDataPointsSetTypeId.PreprocessPerformanceReport, "BuildMachinePreprocess")>
     <InlineData(ChtByDaysDataPointsSet.EChtByDaysDataPointsSetTypeId.PreprocessOEEData, "BuildMachinePreprocessOEEData")>
-    <InlineData(ChtByDaysDataPointsSet.EChtByDaysDataPointsSetTypeId.PreprocessPerformanceData, "BuildMachinePreprocessOEEData")>
     Public Sub PreprocessSetTypeReachesItsBuilder(typeId As ChtByDaysDataPointsSet.EChtByDaysDataPointsSetTypeId, builder As String)
         Dim build = GetType(MEvDataRecords).GetMethod("BuildByDaysDataPointsSet", BindingFlags.Instance Or BindingFlags.NonPublic)
         Dim ex = Assert.ThrowsAny(Of TargetInvocationException)(

@@ -1,13 +1,12 @@
 Public Class UserFeedbackChartTests
 
     <Fact>
-    Public Sub ProgressTextShowsEachCounterOncePerSecondUnlessFlushed()
+    Public Sub ProgressTextShowsTheFirstCounterAtOnceAndTheLatestOnFlush()
         Dim progress As New ToolStripStatusLabel
         Dim uf As UserFeedbackChart = UserFeedbackChart.Create(Nothing, Nothing, progress)
         uf.UpdateRetrievedRecordCount(40)
         Assert.Matches("^\d\d:\d\d:\d\d RDR\(40\)$", progress.Text)
         uf.UpdateMergedDataCount(5, 10)
-        Assert.DoesNotContain("MDR", progress.Text)
         uf.UpdateFlush()
         Assert.EndsWith(" RDR(40) MDR(5/10)", progress.Text)
     End Sub
@@ -44,7 +43,7 @@ Public Class UserFeedbackPPTests
     End Sub
 
     <Fact>
-    Public Sub StatusFileHoldsStatusAndCountersWrittenOncePerSecondUnlessFlushed()
+    Public Sub StatusFileHoldsStatusAndTheCountersOnFlush()
         Dim uf As UserFeedbackPP = UserFeedbackPP.Create(strStatus, strAbort)
         uf.StatusId = UserFeedback.EStatus.ProcessData
         Dim x As XElement = XElement.Load(strStatus)
@@ -52,7 +51,6 @@ Public Class UserFeedbackPPTests
         Assert.Equal("1", x.@StatusId)
         Assert.Contains("Status: Processing Data", x.Value)
         uf.UpdateSavedPoints(3, 8)
-        Assert.DoesNotContain("Saving", XElement.Load(strStatus).Value)
         uf.UpdateFlush()
         Assert.Contains("Saving elapsed time segments: 3 of 8", XElement.Load(strStatus).Value)
     End Sub

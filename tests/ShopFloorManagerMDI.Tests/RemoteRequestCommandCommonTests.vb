@@ -1,11 +1,10 @@
 Public Class RemoteRequestCommandCommonTests
 
     ''' <summary>
-    ''' Free text goes between event separators ("/" unless the database says otherwise), so each
-    ''' separator in it is replaced by the first replacement character that differs from it.
+    ''' Free text goes between event separators ("/" unless the database says otherwise); text
+    ''' without one passes unchanged (EventDataTests replaces one).
     ''' </summary>
     <Theory>
-    <InlineData("X/Y/Z", "X-Y-Z")>
     <InlineData("no separator", "no separator")>
     Public Sub ReplaceArgumentSeparators_KeepsTextInOneArgument(ByVal text As String, ByVal expected As String)
         WpfStandIn.Use()
