@@ -254,6 +254,7 @@ Public Class SaveStepsTests
     ' list of the database, so it throws here); the evaluation ones take the machines from cps.
     <Theory>
     <InlineData(ChtByDaysDataPointsSet.EChtByDaysDataPointsSetTypeId.PreprocessGeneral, "BuildMachinePreprocess")>
+    <InlineData(ChtByDaysDataPointsSet.EChtByDaysDataPointsSetTypeId.PreprocessOEEReport, "BuildMachinePreprocess")>
     <InlineData(ChtByDaysDataPointsSet.EChtByDaysDataPointsSetTypeId.PreprocessOEEData, "BuildMachinePreprocessOEEData")>
     Public Sub PreprocessSetTypeReachesItsBuilder(typeId As ChtByDaysDataPointsSet.EChtByDaysDataPointsSetTypeId, builder As String)
         Dim build = GetType(MEvDataRecords).GetMethod("BuildByDaysDataPointsSet", BindingFlags.Instance Or BindingFlags.NonPublic)
