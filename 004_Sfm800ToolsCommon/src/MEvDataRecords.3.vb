@@ -337,7 +337,10 @@ Partial Public Class MEvDataRecords
                 oDbCnn.Open()
                 ' An evaluation (rows with base points) saves into the history database, which is
                 ' never replaced: its missing tables are created in it.
-                If bCreated AndAlso bWithBasePoints Then MyStructureOEE.CreateTable(oDbCnn) : MyStructureOEEDataMachEv.CreateTable(oDbCnn)
+                If bCreated AndAlso bWithBasePoints Then
+                    MyStructureOEE.CreateTable(oDbCnn)
+                    MyStructureOEEDataMachEv.CreateTable(oDbCnn)
+                End If
                 For Each oMC As SaveDataMachineCommands In lstMachines
                     BuildPreprocessOEEDataSaveData_CleanStaleData(uf, oMC.MachineTool, oMC.FirstDataPoint)
                     If Not SaveDataExecuteCommands(uf, oDbCnn, oMC, iSaved, iTotal) Then Return False
