@@ -114,8 +114,9 @@ Public Class DateTimePickerForm
 
 
     Public Shared Function Pick(ByVal r As PickerRules) As PickDateTimeResult
-        Dim form As New DateTimePickerForm
-        Return form.PickDateTime(r)
+        Using form As New DateTimePickerForm
+            Return form.PickDateTime(r)
+        End Using
     End Function
 
     Private Sub dtpDate_ValueChanged(sender As Object, e As EventArgs) Handles dtpDate.ValueChanged
