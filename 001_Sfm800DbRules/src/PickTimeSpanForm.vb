@@ -97,7 +97,9 @@ Public Class PickTimeSpanForm
 
         p = New PickTimeSpanForm
 
-        Return p.PickTimeSpan(r)
+        Using p
+            Return p.PickTimeSpan(r)
+        End Using
     End Function
 
     Private Function PickTimeSpan(ByVal r As PickTimeSpanForm.PickerRules) As PickTimeSpanResult
