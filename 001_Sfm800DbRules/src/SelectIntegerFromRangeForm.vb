@@ -6,9 +6,11 @@ Partial Public Class SelectIntegerFromRangeForm
   ''' </summary>
   Public Shared Function SelectInteger(ByVal r As SelectRules) As SelectIntegerFromRangeResult
 
-    Dim obj As New SelectIntegerFromRangeForm()
+    Using obj As New SelectIntegerFromRangeForm()
 
-    Return obj.SelectFromRange(r)
+      Return obj.SelectFromRange(r)
+
+    End Using
 
   End Function
 
