@@ -125,7 +125,7 @@ Namespace CommandLineSwitches
         ''' <returns></returns>
         ''' <remarks>exceptions encountered while setting up the log are swallowed</remarks>
         Private Shared Function SetupLogging(ByVal logFolder As String) As Boolean
-            ' Return value - True only when logging was already active
+            ' Return value - True when logging is active after this call
             Dim logEnabled As Boolean
 
             ' Once logging is on, later calls ignore logFolder, so the first folder given stays in
@@ -212,6 +212,7 @@ Namespace CommandLineSwitches
                     ' Reached even when no writer or no folder was found. IsLogging means only
                     ' that setup ran without an exception, not that a file log is configured.
                     IsLogging = True
+                    logEnabled = True
                 Catch ex As Exception
                     ' Note - we don't bother logging exceptions here!
                 End Try
