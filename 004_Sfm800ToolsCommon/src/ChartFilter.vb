@@ -107,7 +107,7 @@ Public Class ChartFilter
 		Return f
 	End Function
 
-	Public Shared Function TryMakeExportEventStatus(ByVal chp As ChartParameters, ByVal enmEST As ChartParameters.EExportStatusTimespan, ByVal machineTool As MachineTool, ByRef f As ChartFilter) As Boolean
+	Public Shared Function TryMakeExportEventStatus(ByVal chp As ChartParameters, ByVal enmEST As ChartParameters.EExportStatusTimespan, ByRef machineTool As MachineTool, ByRef f As ChartFilter) As Boolean
 		f = New ChartFilter
 		Dim ts As ChartFilterTimeSpan = Nothing
 		Dim entry As MachineSelectionEntry
@@ -131,7 +131,7 @@ Public Class ChartFilter
 		Return True
 	End Function
 
-	Public Shared Function TryMakeEvaluateOEEDataPerformanceDataFilter(ByVal chp As ChartParameters, ByVal machineTool As MachineTool, ByRef f As ChartFilter) As Boolean
+	Public Shared Function TryMakeEvaluateOEEDataPerformanceDataFilter(ByVal chp As ChartParameters, ByRef machineTool As MachineTool, ByRef f As ChartFilter) As Boolean
 		Dim entry As MachineSelectionEntry
 		' An existing filter is reused and the entry is appended without clearing earlier
 		' selections. Calling this twice on the same filter adds the machine twice.
