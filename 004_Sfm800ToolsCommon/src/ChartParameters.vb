@@ -1103,10 +1103,11 @@ Partial Public Class ChartParameters
             ' path then stays at the function folder.
             Try
                 If ((strMachine.Length > 0)) Then
-                    strLogPath = fs.CombinePath(strLogPath, strMachine)
-                    If (Not fs.DirectoryExists(strLogPath)) Then
-                        fs.CreateDirectory(strLogPath)
+                    Dim strMachinePath As String = fs.CombinePath(strLogPath, strMachine)
+                    If (Not fs.DirectoryExists(strMachinePath)) Then
+                        fs.CreateDirectory(strMachinePath)
                     End If
+                    strLogPath = strMachinePath
                 End If
             Catch ex As Exception
 
