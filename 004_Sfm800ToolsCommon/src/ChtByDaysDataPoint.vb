@@ -555,6 +555,9 @@ Public Class ChtByDaysDataPoint
                 End If
 
             Next
+            If rangeStart < rangeEnd Then ' time after the last session not otherwise accounted for
+                results.Add(subType, rangeEnd.Subtract(rangeStart))
+            End If
             Return results
         Catch ex As Exception
             ' Any failure is shown in a message box and the function returns Nothing, so callers
