@@ -776,7 +776,7 @@ Public Class ChtMachineDaySummaryTimes
                 Return String.Format("{0}: {1} ({2})",
                                      ChtMachineDaySummaryTimes.GetSummaryElapsedTimeTypeName(t),
                                      sec.ToString,
-                                     (e.TotalSeconds / totalTime.TotalSeconds).ToString("0.###%"))
+                                     If(totalTime.TotalSeconds > 0, e.TotalSeconds / totalTime.TotalSeconds, 0.0).ToString("0.###%"))
         End Select
     End Function
 
