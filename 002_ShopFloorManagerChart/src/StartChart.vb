@@ -63,7 +63,8 @@ Public Module StartChart
                 intExitCode = 2
             End If
         Next
-        cps.UpdateSignal(InvokerSignalFile.EAutoProcessSignalStatusId.Completed, strResult, InvokerSignalFile.EUpdateMode.Always2)
+        ' The result stands alone, without the prefix of the last step.
+        cps.UpdateSignal(InvokerSignalFile.EAutoProcessSignalStatusId.Completed, strResult, InvokerSignalFile.EUpdateMode.Always2, InvokerSignalFile.EPrefixTypeId.Clear)
         Return intExitCode
     End Function
 

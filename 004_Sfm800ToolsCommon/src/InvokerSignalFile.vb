@@ -54,7 +54,7 @@ Public Class InvokerSignalFile
             Dim strFilename = rawFilename.Trim
             If strFilename.Length > 0 Then
                 Dim oResult As New InvokerSignalFile
-                If oResult.FromXML(rawFilename, dtmNow) Then
+                If oResult.FromXML(strFilename, dtmNow) Then
                     Return oResult
                 End If
             End If
@@ -100,8 +100,8 @@ Public Class InvokerSignalFile
     ''' <summary>
     ''' Elements are matched to ESignalDataFieldId ignoring case. Unknown ones are ignored,
     ''' missing ones keep their defaults, and a repeated element overwrites the earlier value.
-    ''' Unparseable values fall back: HasMachine to False, ids to 0, StatusId to Created and
-    ''' timestamps to dtmNow.
+    ''' HasMachine also reads "1", as ToXML writes it. Unparseable values fall back: HasMachine to
+    ''' False, ids to 0, StatusId to Created and timestamps to dtmNow.
     ''' </summary>
     Private Function FromXMLParse(ByVal root As XElement, ByVal dtmNow As DateTime) As Boolean
         Dim blnHasMachine As Boolean = True
@@ -117,7 +117,7 @@ Public Class InvokerSignalFile
                             If Boolean.TryParse(germ.Value, blnHasMachine) Then
                                 Me.HasMachine = blnHasMachine
                             Else
-                                Me.HasMachine = False
+                                Me.HasMachine = (germ.Value.Trim = "1")
                             End If
                         Case ESignalDataFieldId.InvocationTimestamp
                             ' DateTime.TryParse uses the current culture, as does ToString in
@@ -310,6 +310,7 @@ Public Class InvokerSignalFile
         Select Case prefixId
             Case EPrefixTypeId.Update
                 Me.Prefix = statusDescription
+                Me.HasPrefix = True
         End Select
 
         ' UpdateTimestamp advances only when the write succeeds, so a failed write is

@@ -61,6 +61,19 @@ Public Class StartChartTests
         Assert.StartsWith("Failed", x.<StatusDescription>.Value)
     End Sub
 
+    ' The signal file is found by its trimmed name and keeps the machine flag that ToXML writes.
+    <Fact>
+    Public Sub ExportKeepsTheMachineOfItsSignalFile()
+        Dim strSignal As String = InFolder("signal.xml")
+        IO.File.WriteAllText(strSignal, "<SfmChartExecutionSignal><SignalId>7</SignalId><HasMachine>1</HasMachine><MachineId>1</MachineId><MachineName>M1</MachineName></SfmChartExecutionSignal>")
+        Run(String.Format("<ShopExportEventStatus DbProviderId=""SqlServer"">{0}<SignalFilename> {1} </SignalFilename>" &
+                          "<Status RowTypeId=""Standard"" StandardRowId=""Status"" MachineId=""1"" DataItemKey=""ME2DI:1"" /></ShopExportEventStatus>",
+                          strcDbs, strSignal))
+        Dim x As XElement = XElement.Load(strSignal)
+        Assert.Equal("-1", x.<StatusId>.Value)
+        Assert.Equal("1", x.<HasMachine>.Value)
+    End Sub
+
     <Fact>
     Public Sub DisplayChartShowsItsWindowAndTheFailureThenEnds()
         Dim seen As New List(Of String)
