@@ -732,6 +732,7 @@ Public Class MEvDataRecord
             MsgBox(ex.ToString())
 
             rv = Nothing
+            Return rv
 
         End Try
 
@@ -1826,7 +1827,7 @@ Public Class MEvDataRecord
                 Select Case Me.Value.RoleId
 
                     Case MEvConstants.EMEvValueRoleId.SessionMark
-                        sb.AppendFormat(Me.Value.Description & vbCrLf)
+                        sb.Append(Me.Value.Description & vbCrLf)
                         ' Lines after the mark's description are indented by one tab.
                         prefix = vbTab
                         sb.AppendFormat(prefix & "Time: {0}" & vbCrLf, Me.DateTimeStamp.ToString())
