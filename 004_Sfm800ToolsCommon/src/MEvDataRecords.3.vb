@@ -808,9 +808,9 @@ Partial Public Class MEvDataRecords
                                 Case OEETableStructure.ColumnId.EColumnId.ExcessTimeSeconds
                                     Dim dX As Double
                                     ' Unlike the whole seconds used elsewhere, this keeps the
-                                    ' fraction, e.g. 95.5, formatted with the current culture.
+                                    ' fraction, e.g. 95.5, formatted with the invariant culture.
                                     dX = ts2X.TotalSeconds
-                                    strv = dX.ToString
+                                    strv = dX.ToString(System.Globalization.CultureInfo.InvariantCulture)
                                 Case OEETableStructure.ColumnId.EColumnId.ExceedsNominalTimeCount
                                     ' Points not flagged for the overrun count leave the column
                                     ' out altogether rather than writing 0.
