@@ -427,7 +427,10 @@ Partial Public Class MEvDataRecords
                     And (changes.HasChange(PendingChange.EChangeId.StartTime) _
                          Or changes.HasChange(PendingChange.EChangeId.NextIdleStart)) Then
 
-                    newStartRecord = SaveChangesByType(uf, EChangeType.StartRecord, GetStart(originalItem.DataRecord), changes, ud)
+                    Dim startRecord = GetStart(originalItem.DataRecord)
+                    If startRecord IsNot Nothing Then
+                        newStartRecord = SaveChangesByType(uf, EChangeType.StartRecord, startRecord, changes, ud)
+                    End If
                 End If
         End Select
 
@@ -437,7 +440,8 @@ Partial Public Class MEvDataRecords
 
     ''' <summary>
     ''' Inserts the new version, marks the original replaced on the same open connection, then reads
-    ''' back the current record. An insert error is reported, not rethrown.
+    ''' back the current record. An insert error is reported, not rethrown, and returns Nothing with
+    ''' the original left current.
     ''' </summary>
     Private Function SaveChangesByType(uf As UserFeedback, changeType As EChangeType, originalRecord As MEvDataRecord, uv As MEvHistoryListItem.UpdatedValues, ud As EditingUserAndDate) As MEvDataRecord
         Dim sql = "SELECT * FROM " & TableName & vbCrLf & _
@@ -464,7 +468,11 @@ Partial Public Class MEvDataRecords
                         End Try
 
                         ' Mark the original record as replaced.
-                        MarkRecordAsReplaced(uf, cn, originalRecord, ud)
+                        If rowsReturned > 0 Then
+                            MarkRecordAsReplaced(uf, cn, originalRecord, ud)
+                        Else
+                            Return Nothing
+                        End If
                     End If
 
                 Catch ex As Exception
