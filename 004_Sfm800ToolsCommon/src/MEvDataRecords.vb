@@ -72,9 +72,9 @@ Partial Public Class MEvDataRecords
 				 lstDataItem, oFilter, _
 				 dtmUpdateTime, oShift, oInterval)
 				If Not mur Is Nothing Then
-					' SortedList.Add throws on a duplicate key, so two machine tools with the same
-					' name cannot both be listed.
-					oML.Add(mur.MachineTool.Name, mur)
+					' SortedList.Add throws on a duplicate key, so a repeated name is extended
+					' with the machine tool id.
+					oML.Add(mur.MachineTool.Name & If(oML.ContainsKey(mur.MachineTool.Name), " " & mur.MachineTool.Id.ToString, ""), mur)
 				End If
 			Next
 		Else
@@ -91,7 +91,7 @@ Partial Public Class MEvDataRecords
 				mur = GetMachineUtilizationRecordCombined(uf, cps, mt, lstDataItem, oFilter, dtmUpdateTime, oShift, _
 				 oInterval)
 				If Not mur Is Nothing Then
-					oML.Add(mur.MachineTool.Name, mur)
+					oML.Add(mur.MachineTool.Name & If(oML.ContainsKey(mur.MachineTool.Name), " " & mur.MachineTool.Id.ToString, ""), mur)
 				End If
 			Next
 		End If
@@ -127,7 +127,7 @@ Partial Public Class MEvDataRecords
 			For Each sscs As ChartFilter.MachineSelectionEntry In oFilter.MachineSelection
 				mur = GetMachineUtilizationRecord(MyData.MachineTools.ItemByKey(sscs.Key), oFilter, dtmUpdateTime)
 				If Not mur Is Nothing Then
-					oML.Add(mur.MachineName, mur)
+					oML.Add(mur.MachineName & If(oML.ContainsKey(mur.MachineName), " " & sscs.Key, ""), mur)
 				End If
 			Next
 		Else
@@ -143,7 +143,7 @@ Partial Public Class MEvDataRecords
 				mt = dtr
 				mur = GetMachineUtilizationRecord(mt, oFilter, dtmUpdateTime)
 				If Not mur Is Nothing Then
-					oML.Add(mur.MachineName, mur)
+					oML.Add(mur.MachineName & If(oML.ContainsKey(mur.MachineName), " " & mt.Id.ToString, ""), mur)
 				End If
 			Next
 		End If
@@ -168,21 +168,23 @@ Partial Public Class MEvDataRecords
 		' Debug.Print calls are dropped outside debug builds, but the loops below still run.
 		Debug.Print("-----")
 		Debug.Print(oMachineTool.Name)
-		Debug.Print(String.Format("DPS series count: {0}", dps.NumberOfSeries))
-		Debug.Print(String.Format("DPS set count: {0}", dps.DataPointsSet.Count))
-		Dim iSet As Integer = 0
-		For Each s As ChtByDaysDataPoints In dps.DataPointsSet
-			Dim s1 As Cht7DayDataPoints = TryCast(s, Cht7DayDataPoints)
-			iSet += 1
-			Debug.Print(String.Format("set {0} = {1}: from {2} to {3}, count = {4}", _
-			 iSet, s1.ToString, s1.BeginTime, s1.EndTime, s1.Points.Count))
-			Dim iPoint As Integer = 0
-			For Each p As ChtByDaysDataPoint In s1.Points
-				iPoint += 1
-				Debug.Print(String.Format("point {0}: {1} from {2} to {3}, length {4}", _
-				 iPoint, p.Category.Name, p.DisplayedStartTime, p.EndTime, p.DisplayedDuration))
+		If Not dps Is Nothing Then
+			Debug.Print(String.Format("DPS series count: {0}", dps.NumberOfSeries))
+			Debug.Print(String.Format("DPS set count: {0}", dps.DataPointsSet.Count))
+			Dim iSet As Integer = 0
+			For Each s As ChtByDaysDataPoints In dps.DataPointsSet
+				Dim s1 As Cht7DayDataPoints = TryCast(s, Cht7DayDataPoints)
+				iSet += 1
+				Debug.Print(String.Format("set {0} = {1}: from {2} to {3}, count = {4}", _
+				 iSet, s1.ToString, s1.BeginTime, s1.EndTime, s1.Points.Count))
+				Dim iPoint As Integer = 0
+				For Each p As ChtByDaysDataPoint In s1.Points
+					iPoint += 1
+					Debug.Print(String.Format("point {0}: {1} from {2} to {3}, length {4}", _
+					 iPoint, p.Category.Name, p.DisplayedStartTime, p.EndTime, p.DisplayedDuration))
+				Next
 			Next
-		Next
+		End If
 		Return oMU
 
 	End Function
@@ -364,7 +366,7 @@ Partial Public Class MEvDataRecords
 					 Common.SQLDelimit(MEvDataRecord.EFieldId.ValueRoleId.ToString) & _
 					 " = " & MEvConstants.EMEvValueRoleId.SessionClose & ")"
 					If bHasEndFilter Then
-						strQuery += " AND " + oFilter.StartDateTime.GetQueryClauseStartTime(MEvStartEndDateTime.EStartClauseTypeId.BeforeDateTimeStamp)
+						strQuery += " AND " + oFilter.EndDateTime.GetQueryClauseEndTime(MEvStartEndDateTime.EEndClauseTypeId.BeforeIdleTimeStartTime)
 					End If
 					strQuery += " ORDER BY " + Common.SQLDelimit(MEvDataRecord.EFieldId.Id.ToString) + " DESC"
 
