@@ -115,8 +115,8 @@ Public Class MEvSessionDataPoint
             If IsCalculatedSessionEnd Then Return CalculatedSessionEnd
             CalculatedSessionEnd = EvDataRecord.DateTimeStamp
             For Each dp As MEvSessionDataPoint In _ConsolidatedPoints
-                If CalculatedSessionEnd < dp.EvDataRecord.DateTimeStamp Then
-                    CalculatedSessionEnd = dp.EvDataRecord.DateTimeStamp
+                If CalculatedSessionEnd < dp.SessionEnd Then
+                    CalculatedSessionEnd = dp.SessionEnd
                 End If
             Next
             IsCalculatedSessionEnd = True
