@@ -145,13 +145,15 @@ Public Class MEvSessionLists
 
   ' Refresh
   Public Sub Refresh()
-    ' The flag is set before the query runs. If loading throws, later calls return at once and
-    ' keep whatever rows were read.
+    ' The flag is set before the query runs. If loading throws, the flag is cleared again so a
+    ' later call reloads the rows.
     If Me.IsRefreshed Then
       Exit Sub
     Else
       Me.IsRefreshed = True
     End If
+
+    Try
 
     ' The list and the dictionary are cleared together so they hold the same rows.
     Me.Clear()
@@ -202,6 +204,10 @@ Public Class MEvSessionLists
         Loop
       End Using     ' oDataReader
     End Using ' oDbConnection
+    Catch
+      Me.IsRefreshed = False
+      Throw
+    End Try
   End Sub
 
 #End Region   ' Refresh

@@ -98,4 +98,13 @@ Public Class SessionDataPointsTests
         Assert.Equal(2, primary.Items.Count)
     End Sub
 
+    ' A failed first load of the session lists (the database not reached) is tried again.
+    <Fact>
+    Public Sub SessionListsLoadAgainAfterAFailedLoad()
+        Utility.Parameters = SessionTestData.LoadChartParameters()
+        Dim lists As New MEvSessionLists()
+        Assert.Throws(Of NotImplementedException)(Sub() lists.Refresh())
+        Assert.Throws(Of NotImplementedException)(Sub() lists.Refresh())
+    End Sub
+
 End Class
