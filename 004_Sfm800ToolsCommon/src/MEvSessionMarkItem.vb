@@ -403,9 +403,10 @@ Public Class MEvSessionMarkItem
   ' ClearPendingChanges
   Public Sub ClearPendingChanges()
     ' Clearing goes through the property setter, so a DateTimeStamp change is raised.
-    ' HasPendingChanges is not signalled here.
+    ' HasPendingChanges is signalled afterwards.
     MyPendingChanges.Clear()
     Me.PendingChangeMarkTime = Nothing
+    SignalPropertyChanged(MEvSessionHistoryListViewData.ColumnDefinition.EBaseColumnId.HasPendingChanges)
   End Sub
 
 #End Region   ' ClearPendingChanges
