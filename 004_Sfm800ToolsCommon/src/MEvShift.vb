@@ -87,7 +87,7 @@ Public Class MEvShift
     Public Function TotalShiftTime() As System.TimeSpan
         If Enabled Then
             If SpansMidnight Then
-                Return TimeSpan.FromDays(1.0).Subtract(EndTime.Subtract(BeginTime))
+                Return TimeSpan.FromDays(1.0).Subtract(BeginTime.Subtract(EndTime))
             Else
                 Return EndTime.Subtract(BeginTime)
             End If
