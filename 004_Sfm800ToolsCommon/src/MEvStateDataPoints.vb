@@ -36,7 +36,7 @@ Public Class MEvStateDataPoints
                                  ByVal styleId As StyleId, _
                                ByVal dtmUpdateTime As System.DateTime, _
                                ByVal shift As MEvShift) As MEvStateDataPoints
-        System.Diagnostics.Debug.Print(TypeName(edi.Properties.ValueList))
+        If edi IsNot Nothing Then System.Diagnostics.Debug.Print(TypeName(edi.Properties.ValueList))
         Dim tsStartDate As System.DateTime
         If modUtility.Parameters.Filter.EnabledTimeSpanStartDate Then
             tsStartDate = modUtility.Parameters.Filter.TimeSpanStartDate
@@ -165,6 +165,7 @@ Public Class MEvStateDataPoints
                                                                           EMEvUtilizationRoleId.Production, dpEventlogged, _
                                                                           False, _
                                                                           MEvSessionDataPoints.GetInShiftStatusResult.InShift)
+                            dtmDpsStartTime = dtmDpsEndTime
                         End If 'otherwise no chart data point is appended to the data
                         ' so, there would be neither enough info nor time to build a chart data point
                         ' so... don't build not additional chart data point, just exit the loop
