@@ -22,7 +22,7 @@ Public Class MEvStateLists : Inherits List(Of MEvStateList) : Implements IMember
     ''' </summary>
     Private m_DictionaryRecordId As New Dictionary(Of Integer, MEvStateList)
     ''' <summary>
-    ''' Set once a load has started, so the table is read at most once per instance.
+    ''' Set once a load has started, and cleared again if that load fails.
     ''' </summary>
     Private IsRefreshed As Boolean = False
 
@@ -99,14 +99,15 @@ Public Class MEvStateLists : Inherits List(Of MEvStateList) : Implements IMember
     ''' </summary>
     Public Sub Refresh()
 
-        ' The flag is set before the query runs. If the connection or reader throws, later calls
-        ' return at once and keep whatever was loaded, without trying again.
+        ' The flag is set before the query runs. If the connection or reader throws, the flag is
+        ' cleared again so a later call tries the load again.
         If IsRefreshed Then Exit Sub
         IsRefreshed = True
         ' The list and the dictionary are cleared together so they always hold the same items.
         Clear()
         m_DictionaryRecordId.Clear()
 
+        Try
         Using cn As New OleDb.OleDbConnection(Common.DbConfig.ConnectionString)
 
             cn.Open()
@@ -159,6 +160,10 @@ Public Class MEvStateLists : Inherits List(Of MEvStateList) : Implements IMember
                 End Using   'Reader
             End Using   'Cmd
         End Using   'cn
+        Catch
+            IsRefreshed = False
+            Throw
+        End Try
         
     End Sub   'Refresh
 
