@@ -320,7 +320,7 @@ Public Class MachineTools : Inherits MachineToolsBase
 
             Debug.Print(command)
 
-            Dim dbCommand As OleDbCommand = dbConnection.CreateCommand
+            Using dbCommand As OleDbCommand = dbConnection.CreateCommand
 
             dbCommand.CommandText = command
 
@@ -406,6 +406,8 @@ Public Class MachineTools : Inherits MachineToolsBase
                     End If
 
                 Loop
+
+            End Using
 
             End Using
 
