@@ -259,7 +259,7 @@ Public Class NcFileHistoryRecords
 						oSbMsg.AppendFormat("Do you want to try displaying the data for {0} separated by hour?", oFileTransferDps.StartDate.ToString("D"))
 
 						Select Case MsgBox(oSbMsg.ToString(), _
-								MsgBoxStyle.OkCancel Or MsgBoxStyle.Critical Or MsgBoxStyle.Question Or MsgBoxStyle.DefaultButton2, _
+								MsgBoxStyle.OkCancel Or MsgBoxStyle.Question Or MsgBoxStyle.DefaultButton2, _
 								"Too Much Data")
 							Case MsgBoxResult.Cancel
 								Return Nothing
@@ -307,7 +307,7 @@ Public Class NcFileHistoryRecords
 							oSbMsg.AppendFormat("Do you still want to try to display this chart?")
 
 							Select Case MsgBox(oSbMsg.ToString(), _
-									MsgBoxStyle.OkCancel Or MsgBoxStyle.Critical Or MsgBoxStyle.Question Or MsgBoxStyle.DefaultButton2, _
+									MsgBoxStyle.OkCancel Or MsgBoxStyle.Question Or MsgBoxStyle.DefaultButton2, _
 									"Still Too Much Data")
 								Case MsgBoxResult.Cancel
 									Return Nothing
