@@ -265,7 +265,16 @@ Public Class OEEDataPerformanceDataInterval
       intMachineIndex += 1
       Parameters.UpdateSignal(InvokerSignalFile.EAutoProcessSignalStatusId.ExecutingDBQuery, String.Format("Get first affected data record: evaluate machine {0} of {1}, {2}", intMachineIndex, intMachineCount, M.Name), InvokerSignalFile.EUpdateMode.AfterElapsedTime, InvokerSignalFile.EPrefixTypeId.Use)
       uf.UpdateMachineCount(M, intMachineIndex, intMachineCount)
-      FoundFirstOEEDataRecord = GetFirstAffectedOEEDataRecord_Build7DayDataPointsSet(uf, diList, oEDI, M, enmStyleId)
+      Dim MachineFirstOEEDataRecord As OEEDataRecord = GetFirstAffectedOEEDataRecord_Build7DayDataPointsSet(uf, diList, oEDI, M, enmStyleId)
+      ' A machine tool without an affected record needs the full rebuild; otherwise keep the
+      ' earliest affected record found across all machine tools.
+      If MachineFirstOEEDataRecord Is Nothing Then
+        FoundFirstOEEDataRecord = Nothing
+        Exit For
+      End If
+      If FoundFirstOEEDataRecord Is Nothing OrElse MachineFirstOEEDataRecord.Start < FoundFirstOEEDataRecord.Start Then
+        FoundFirstOEEDataRecord = MachineFirstOEEDataRecord
+      End If
     Next M
     uf.UpdateFlush()
     '' Successful read and processing of data records.
