@@ -39,6 +39,7 @@ Public Class ProgramInstances
 		' Workstations are refreshed before instances are loaded, and UpdateInstances runs only if
 		' loading returns normally. An unsupported mode throws after Parent has already refreshed.
 		Me.Parent.Refresh()
+		_InstanceDictionary.Clear()
 		Select Case modUtility.Parameters.InstanceSemaphoreModeId
 			Case ChartParameters.EInstanceSemaphoreModeId.Database
 				RefreshDatabase()
