@@ -78,6 +78,7 @@ Partial Public Class SfRegistration
     Public Shared Function TryGetWorkstationRegistration(ByVal workstation As Workstation, ByVal connectionString As String, ByRef result As SfRegistration) As Boolean
         ' Succeeds only when both the registration row and its host row are found. Any exception,
         ' including one from a Nothing workstation, leaves result Nothing and returns False.
+        result = Nothing
         Try
             Dim regWorkstation As ComputerRegistration = Nothing
             If ComputerRegistration.TryGet(workstation.Id, connectionString, regWorkstation) Then
