@@ -140,9 +140,9 @@ Public Class Workstation
                 ' The comparison uses the current culture and ignores case.
                 If RegistrationKey.Equals(curr.LoginSessionKey, StringComparison.CurrentCultureIgnoreCase) Then
                     Debug.Print(Chr(9) & Chr(9) & "Matched: " & curr.InstanceKey)
-                    ' Add throws if two matching instances share a ProcessType. Instances added
-                    ' before that point stay, and the rest of the loop is skipped.
-                    MyInstances.Add(curr.ProcessType, curr)
+                    ' If two matching instances share a ProcessType, the later one replaces the
+                    ' earlier one, and the rest of the loop still runs.
+                    MyInstances(curr.ProcessType) = curr
                 Else
                     Debug.Print(Chr(9) & Chr(9) & "Not matched: " & curr.InstanceKey)
                 End If
