@@ -6,7 +6,7 @@ Friend Module modLog
 
         Dim strDirectoryPath As String = ""
 
-        If strName.Length > 0 Then
+        If Not String.IsNullOrEmpty(strName) Then
             strDirectoryPath = My.Computer.FileSystem.GetParentPath(strName)
         End If
 
@@ -111,7 +111,7 @@ Friend Module modLog
         sw.WriteLine("Application: " & GetAppNameAndVersion())
         sw.WriteLine("Date and time: " & CStr(Now))
         ' The Command File line is left out when no name was given.
-        If Not strName Is Nothing And strName.Length > 0 Then sw.WriteLine("Command File: " & strName)
+        If Not strName Is Nothing AndAlso strName.Length > 0 Then sw.WriteLine("Command File: " & strName)
         sw.WriteLine(strMessage)
         ' Flushed here, although the caller also closes the writer.
         sw.Flush()
