@@ -122,6 +122,7 @@ Partial Public Class SfRegistration
                     End Using
                 End Using
             Catch ex As Exception
+                result = Nothing
 
             End Try
 
@@ -287,6 +288,7 @@ Partial Public Class SfRegistration
                 End Using
             Catch ex As Exception
 
+                result = Nothing
             End Try
             If result IsNot Nothing Then
                 Return result.IsValid
@@ -404,6 +406,10 @@ Public Class SfUser
             Return False
         End If
         Return (castObj.UserId = UserId)
+    End Function
+
+    Public Overrides Function GetHashCode() As Integer
+        Return UserId.GetHashCode()
     End Function
 
 #End Region
@@ -651,8 +657,8 @@ Public MustInherit Class StatusPayload
     End Function
 
     Protected Shared Function Quote(text As String) As String
-        ' Adds surrounding quotes only. The text is inserted unchanged.
-        Return """" & text & """"
+        ' Adds surrounding quotes and escapes backslashes and quotes in the text.
+        Return """" & text.Replace("\", "\\").Replace("""", "\""") & """"
     End Function
 
     ''' <summary>
