@@ -108,6 +108,7 @@ Partial Public Class Application
     ''' Parse methods.
     ''' </summary>
     Public Function EvaluateCommandLineArguments(args() As String, enmSource As EvaluateCommandLineArgumentsSourceEnum) As EvaluateCommandLineArgumentsResultEnum
+        Dim enmResult As EvaluateCommandLineArgumentsResultEnum = EvaluateCommandLineArgumentsResultEnum.Failure
         InitializeDbRulesWrapper(Me)
         Me.IsReadyToRun = ValidateCommandLineArguments(args)
 
@@ -146,6 +147,7 @@ Partial Public Class Application
                     ' The instance refresh only runs once setup has succeeded and MainWindow
                     ' is showing.
                     SetupInstanceUpdateTimer()
+                    enmResult = EvaluateCommandLineArgumentsResultEnum.Success
                 Else
                     Dim win As New ErrorWindow
                     NotReadyToRunReason = strErrorMsg
@@ -161,6 +163,7 @@ Partial Public Class Application
         Else
             Debug.Print("Main window type = " & Me.MainWindow.GetType.Name)
         End If
+        Return enmResult
     End Function
 
     Private Function MyRulesClientInfo() As RulesClientInfo
