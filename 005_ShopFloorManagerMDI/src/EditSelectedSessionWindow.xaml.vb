@@ -780,10 +780,13 @@ Public Class EditSelectedSessionWindow
     Private Function ApplyChanges() As Boolean
         Try
             Dim uf As UserFeedbackMDI = UserFeedbackMDI.Create
-            ' Save first, then clear pending proxies, then rebuild the display from the items
-            ' SaveChanges replaced. Rebuilding before clearing would show stale pending values.
+            ' Save first, then clear pending proxies if the save succeeded, then rebuild the
+            ' display from the items SaveChanges replaced. Rebuilding before clearing would show
+            ' stale pending values.
             Dim result As Boolean = SaveChanges(uf)
-            ClearPendingChanges()
+            If result Then
+                ClearPendingChanges()
+            End If
             SetupDisplay()
             Return result
         Catch ex As Exception
@@ -801,7 +804,7 @@ Public Class EditSelectedSessionWindow
     ''' <param name="uf">User feedback interface.</param>
     ''' <returns>true -> success, false -> fails.</returns>
     Private Function SaveChanges(ByVal uf As UserFeedback) As Boolean
-        Dim result As Boolean
+        Dim result As Boolean = True
         Dim usa As MEvDataRecords.EditingUserAndDate = MEvDataRecords.EditingUserAndDate.Create(GlobalData.MyData.ActiveUser, DateTime.Now)
         Dim modifiedCurrentRecord As MEvDataRecord = Nothing
         Dim modifiedStartRecord As MEvDataRecord
@@ -825,6 +828,9 @@ Public Class EditSelectedSessionWindow
                 UpdateModifiedItem(EItemTypeId.CurrentItemStart, modifiedStartRecord, Nothing)
             End If
             UpdateModifiedItem(EItemTypeId.CurrentItemEnd, modifiedCurrentRecord, modifiedStartRecord)
+        ElseIf OriginalCurrentHistoryItemEnd.GetUpdatedValues.HasChanges Then
+            ' False with no pending changes only means there was nothing to save.
+            result = False
         End If
 
         'Update session marks
@@ -848,10 +854,11 @@ Public Class EditSelectedSessionWindow
                                               modifiedCurrentRecord, _
                                               modifiedStartRecord) Then
             UpdateModifiedItem(EItemTypeId.NextItem, modifiedCurrentRecord, modifiedStartRecord)
+        ElseIf OriginalNextHistoryItemEnd.GetUpdatedValues.HasChanges Then
+            result = False
         End If
         ' Marks are reloaded because the current item may have been replaced by the save above.
         SetupSessionMarksListView()
-        result = True
         Return result
     End Function
 
