@@ -87,8 +87,7 @@ Public Class FormInfoClient
                 If oData Is Nothing Then
                     Return Sfm800DbRules.FormInfoClientInterface.MousePointerConstants.vbDefault
                 End If
-                If GetType(System.Windows.Input.CursorType).Equals(oData) Then
-                    oData_enumType = DirectCast(oData, System.Windows.Input.CursorType)
+                If [Enum].TryParse(Of System.Windows.Input.CursorType)(oData.ToString(), oData_enumType) Then
                     ' Hand, None and Pen all map to vbCustom. ArrowCD and No both map to vbNoDrop.
                     Select Case oData_enumType
                         Case System.Windows.Input.CursorType.AppStarting
