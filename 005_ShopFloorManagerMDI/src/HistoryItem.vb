@@ -396,9 +396,9 @@ Public Class HistoryItem
             Return True
         ElseIf (TypeOf dataObject Is [Double]) Then
             dataTypeId = EDataTypeId.[Double]
-            ' Uses the current culture's default format, and ParseDataDetails also reads with the
-            ' current culture.
-            dataValue = CType(dataObject, [Double]).ToString()
+            ' Uses the round-trip format with the current culture, and ParseDataDetails also reads
+            ' with the current culture.
+            dataValue = CType(dataObject, [Double]).ToString("R")
             Return True
         ElseIf (TypeOf dataObject Is String) Then
             dataTypeId = EDataTypeId.String
