@@ -42,6 +42,19 @@ Public Class EventDataTests
             Assert.Equal(Path.Combine(mdiData, "1A", "20240305_140709_250_0.sfmdid"), mt.MdiDataOutputFileName(eventTime))
             Assert.Equal(Path.Combine(mdiData, "signal", "1A.20240305_140709_250_1.sfmdis"), mt.MdiDataSignalFileName(eventTime))
             Assert.True(Directory.Exists(Path.Combine(mdiData, "1A")))
+
+            ' The job number of an Open has its separators replaced, as the other typed texts.
+            Dim si As New DataItem(8, "Production", 4, "PROD", MdiValue.ValueTypeIdEnum.Session,
+                                   False, "", IdentifierObjectInterface.TypeIdEnum.Text, DataItem.DataItemTypeIdEnum.Singleton,
+                                   False, False, IdentifierObjectInterface.ModeIdEnum.Id,
+                                   False, DataItem.ItemDataTypeIdEnum.IntegerValue, "", DataItem.UtilizationRoleIdEnum.Production,
+                                   True, "", False, 0, "")
+            Dim open As New EventData
+            open.MachineTool = mt
+            open.DataItem = si
+            open.SessionValue = SessionValue.Create(1, 1, 1, "Start", SessionValue.RoleEnum.Open, "OPEN", True, False, ValueBase.ValueDataTypeIdEnum.Text, "", False)
+            open.JobNumber = "J/1"
+            Assert.Equal("( MDI, EVT PROD/OPEN/J-1/20240305 140709)", open.toString(EventData.ToStringFormatEnum.Submit, eventTime))
         Finally
             Directory.Delete(folder, True)
         End Try

@@ -399,7 +399,7 @@ Namespace MachineEvent
                     If (oSession IsNot Nothing) Then
                         If (oSession.Role = SessionValue.RoleEnum.Open) Then
                             If (dataItem.RequiresJobNumber = True) Then
-                                sb.AppendFormat("{0}{1}", common.ArgumentSeparatorEvent, Me.JobNumber)
+                                sb.AppendFormat("{0}{1}", common.ArgumentSeparatorEvent, common.ReplaceArgumentSeparators(Me.JobNumber))
                             Else
                                 ' Sent as whole minutes rounded up, so 90 seconds goes out as 2.
                                 sb.AppendFormat("{0}{1}", common.ArgumentSeparatorEvent, Me.CycleTimeToMinutes())
@@ -863,7 +863,7 @@ Namespace MachineEvent
 
             Catch ex As Exception
                 Me.IdentifierObject = Nothing
-                Me.IdentifierText2 = Nothing
+                Me.IdentifierText2 = ""
 
             End Try
         End Sub
