@@ -140,6 +140,7 @@ Public Class Picklist
                                 ' emptied. A failed load looks like an empty picklist to callers.
                                 System.Windows.MessageBox.Show(ex.ToString)
                                 Clear()
+                                Me.ById.Clear()
                             End Try
                         End Using
                     End Using
