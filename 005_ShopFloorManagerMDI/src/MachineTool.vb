@@ -76,7 +76,7 @@ Partial Public Class MachineTool
         If currentUser IsNot Nothing Then
             s = String.Format(My.Resources.Resources.LoggedInUserFormat, currentUser.Name)
         End If
-        Return String.Concat(String.Format(My.Resources.Resources.MachineNameUserNameFormat, Name, s), ControlChars.NewLine, "Checking in ", Math.Ceiling(CType(GetLoggedInUserLastUpdateTimeout().Subtract(Now).Seconds, Decimal)), " seconds")
+        Return String.Concat(String.Format(My.Resources.Resources.MachineNameUserNameFormat, Name, s), ControlChars.NewLine, "Checking in ", Math.Ceiling(CType(GetLoggedInUserLastUpdateTimeout().Subtract(Now).TotalSeconds, Decimal)), " seconds")
     End Function
 
     ''' <summary>
