@@ -81,8 +81,10 @@ Public Class MachineTools
                         Next ' for each Machine Tool row
                     Catch ex As Exception
                         ' Any failure leaves everything empty, never partly loaded. _lastUpdate is
-                        ' already set, so the next reload waits the full 300 seconds.
+                        ' reset to the default, so the next Refresh loads again.
+                        Debug.Print("MDI: Machine tools Refresh failed: " + ex.ToString)
                         Me.Clear()
+                        _lastUpdate = _defaultDate
                     End Try
                 End Using 'ds
             End Using 'da
