@@ -105,7 +105,7 @@ Partial Public Class MainWindow
     Private Function GetWorkingArea() As System.Drawing.Rectangle
 
         ' get the top left corner of the window
-        Dim ptTL As System.Windows.Point = New System.Windows.Point(Me.Top, Me.Left)
+        Dim ptTL As System.Windows.Point = New System.Windows.Point(0, 0)
         ' PointToScreen throws InvalidOperationException when the window has no presentation
         ' source; every caller here runs from Loaded or a later user action.
         Dim ptPointTemp As System.Windows.Point = PointToScreen(ptTL)
@@ -131,7 +131,7 @@ Partial Public Class MainWindow
     End Sub
 
     ''' <summary>
-    ''' Saving happens only when the user confirms; CleanupTimer runs after either answer.
+    ''' Saving happens only when the user confirms; CleanupTimer runs only when the window closes.
     ''' </summary>
     Private Sub MainWindow_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles Me.Closing
         My.Application.DbRulesWrapper.LogMessage("MainWindow_Closing: start", Sfm800DbRules.DbRulesWrapper.EMessageLevel.DEBUG)
@@ -156,7 +156,9 @@ Partial Public Class MainWindow
         End If
 
         ' do most of ending the event by stopping the timers.
-        CleanupTimer()
+        If Not e.Cancel Then
+            CleanupTimer()
+        End If
 
         My.Application.DbRulesWrapper.LogMessage("MainWindow_Closing: end")
     End Sub
@@ -691,7 +693,10 @@ Partial Public Class MainWindow
                 If sv IsNot Nothing Then
                     s1 = Me.SessionValueWarningTextBlock.Text & vbNewLine & vbNewLine & "Are you sure you want to submit this " & sv.Role.ToString & " event?"
                 End If
-                Dim s2 As String = "Confirm submit event: " & EventData.SessionValue.Description
+                Dim s2 As String = "Confirm submit event"
+                If EventData.SessionValue IsNot Nothing Then
+                    s2 = "Confirm submit event: " & EventData.SessionValue.Description
+                End If
                 Dim m As MessageBoxResult = MessageBox.Show(s1, s2, MessageBoxButton.OKCancel, MessageBoxImage.Warning, MessageBoxResult.Cancel)
                 If m = MessageBoxResult.Cancel Then
                     Return
@@ -787,9 +792,9 @@ Partial Public Class MainWindow
             Debug.Print("Output file: " & outputFileName)
             Debug.Print(data)
             ' StreamWriter without an explicit encoding writes UTF-8 without a byte order mark.
-            Dim f As New System.IO.StreamWriter(outputFileName, False)
-            f.WriteLine(data)
-            f.Close()
+            Using f As New System.IO.StreamWriter(outputFileName, False)
+                f.WriteLine(data)
+            End Using
 
             blnOutputFileSuccess = True
         Catch ex As Exception
@@ -802,11 +807,11 @@ Partial Public Class MainWindow
             ' to start work immediately
             Try
                 Debug.Print("Signal file: " & signalFileName)
-                Dim f As New System.IO.StreamWriter(signalFileName, False)
-                ' WriteLine(vbNewLine) writes vbNewLine plus its own line terminator, two line
-                ' breaks in all.
-                f.WriteLine(vbNewLine)
-                f.Close()
+                Using f As New System.IO.StreamWriter(signalFileName, False)
+                    ' WriteLine(vbNewLine) writes vbNewLine plus its own line terminator, two line
+                    ' breaks in all.
+                    f.WriteLine(vbNewLine)
+                End Using
             Catch ex As Exception
                 ' could not write to special output file
                 Throw New ApplicationException(String.Format("Cannot open signal file '{0}'", signalFileName))
@@ -869,10 +874,11 @@ Partial Public Class MainWindow
                 ResultText.Visibility = Windows.Visibility.Hidden
             End If
         Catch ex As Exception
-
+            SubmitButton.IsEnabled = False
+            My.Application.DbRulesWrapper.LogMessage(ex.ToString, Sfm800DbRules.DbRulesWrapper.EMessageLevel.ERROR)
         End Try
-        ' After the empty Catch above, a failing IsValid property leaves Submit in whatever state
-        ' it had. The flag is still cleared here, so later refreshes are not blocked.
+        ' After the Catch above, a failing IsValid property leaves Submit disabled. The flag is
+        ' still cleared here, so later refreshes are not blocked.
         IsUpdatingSubmitButton = False
     End Sub
 
@@ -1275,7 +1281,7 @@ Partial Public Class MainWindow
                     Me.ItemDataTextBox.Visibility = Windows.Visibility.Hidden
                     Me.ItemDataPicklistComboBox.Visibility = Windows.Visibility.Visible
                     FillPicklistComboBox(pl.SelectedPicklist, Me.ItemDataPicklistComboBox)
-                    Me.ItemDataPicklistComboBox.Text = itemData.ToString
+                    Me.ItemDataPicklistComboBox.Text = If(itemData Is Nothing, "", itemData.ToString)
                 End If
 
             End If
@@ -2007,7 +2013,7 @@ Partial Public Class MainWindow
 
                 ' When mt.RRCMdiWarnsOnManualProductionEvent is set for a Production item, its
                 ' text goes in front of any earlier text and always shows and prompts.
-                If (di.UtilizationRoleId = MachineEvent.DataItem.UtilizationRoleIdEnum.Production) AndAlso (mt IsNot Nothing) AndAlso (mt.RRCMdiWarnsOnManualProductionEvent) Then
+                If (di IsNot Nothing) AndAlso (di.UtilizationRoleId = MachineEvent.DataItem.UtilizationRoleIdEnum.Production) AndAlso (mt IsNot Nothing) AndAlso (mt.RRCMdiWarnsOnManualProductionEvent) Then
                     msg = MakeWarningForRRCMdiWarnsOnManualProductionEvent(msg)
                     IsEnabledWarnOnSubmit = True
                     vis = Windows.Visibility.Visible
