@@ -86,7 +86,11 @@ Namespace My
                     End If
                     s_WindowBeingCreated.Add(GetType(T), Nothing)
                     ' The New constraint on T is what allows the parameterless construction here.
-                    Return New T()
+                    Try
+                        Return New T()
+                    Finally
+                        s_WindowBeingCreated.Remove(GetType(T))
+                    End Try
                 Else
                     Return Instance
                 End If
