@@ -159,13 +159,14 @@ Partial Public Class MEvSessionValues
     If Me.IsRefreshed Then
       Exit Sub
     Else
-      ' Loads once per instance. The flag is set before the query, so a failed load is not
-      ' retried.
+      ' Loads once per instance. The flag is set before the query and cleared again if the
+      ' load fails, so a failed load is retried.
       Me.IsRefreshed = True
     End If
 
     ClearAll()
 
+    Try
     Using oDbConnection As New OleDbConnection(Sfm800DbStructure.Common.DbConfig.ConnectionString())
       oDbConnection.Open()
 
@@ -188,6 +189,10 @@ Partial Public Class MEvSessionValues
         Loop
       End Using ' oDataReader
     End Using ' oDbConnection
+    Catch
+      Me.IsRefreshed = False
+      Throw
+    End Try
   End Sub
 
 #End Region   ' Refresh

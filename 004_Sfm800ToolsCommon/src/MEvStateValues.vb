@@ -54,8 +54,8 @@ Public Class MEvStateValues : Inherits MEvValueCollection
 
     Private m_DefaultValue As MEvStateValue = Nothing
     ''' <summary>
-    ''' Set before the query runs, so values are read at most once per instance. ClearAll does not
-    ''' reset it.
+    ''' Set before the query runs, and cleared again if that load fails. ClearAll does not reset
+    ''' it.
     ''' </summary>
     Private IsRefreshed As Boolean = False
 
@@ -115,6 +115,7 @@ Public Class MEvStateValues : Inherits MEvValueCollection
         IsRefreshed = True
         ClearAll()
 
+        Try
         Using cn As New OleDb.OleDbConnection(Common.DbConfig.ConnectionString)
             cn.Open()
 
@@ -182,6 +183,10 @@ Public Class MEvStateValues : Inherits MEvValueCollection
                 End Using
             End Using
         End Using
+        Catch
+            IsRefreshed = False
+            Throw
+        End Try
 
     End Sub   'Refresh
 
