@@ -810,15 +810,15 @@ Partial Public Class MEvDataRecords
                     Case PerformanceTableStructure.ColumnId.EColumnId.NominalCycleTimeInSeconds
                         strValue = iNominalCycleTimeSeconds.ToString()
                     Case PerformanceTableStructure.ColumnId.EColumnId.ActualCycleTimeInSeconds
-                        strValue = dblActualProductionSeconds.ToString()
+                        strValue = dblActualProductionSeconds.ToString(Globalization.CultureInfo.InvariantCulture)
                     Case PerformanceTableStructure.ColumnId.EColumnId.TotalCycleTimeInSeconds
-                        strValue = sdp.EvDataRecord.ElapsedTime.Span.TotalSeconds.ToString()
+                        strValue = sdp.EvDataRecord.ElapsedTime.Span.TotalSeconds.ToString(Globalization.CultureInfo.InvariantCulture)
                     Case PerformanceTableStructure.ColumnId.EColumnId.NonProductionCycleTimeInSeconds
-                        strValue = sdp.NonProductionSecondsReported.ToString()
+                        strValue = sdp.NonProductionSecondsReported.ToString(Globalization.CultureInfo.InvariantCulture)
                     Case PerformanceTableStructure.ColumnId.EColumnId.Performance
                         ' Keeps one to four decimals: 80 becomes "80.0" and 83.333333 becomes
                         ' "83.3333".
-                        strValue = dblPerformance.ToString("0.0###")
+                        strValue = dblPerformance.ToString("0.0###", Globalization.CultureInfo.InvariantCulture)
                     Case PerformanceTableStructure.ColumnId.EColumnId.NcFileNameVersion
                         ' Composite keys join the parts with ':'. File "P100" version 3 on machine
                         ' "M1" gives 'P100:3', 'M1:P100:3' and 'P100:3:M1' for the three key

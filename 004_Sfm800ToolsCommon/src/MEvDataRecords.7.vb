@@ -102,7 +102,7 @@ Partial Public Class MEvDataRecords
                   Case MEvDataRecord.EFieldId.ElapsedTimeTotalSeconds
                     ' TotalSeconds is a Double, so fractional seconds are written as they are,
                     ' for example 1800.5.
-                    value = newRunElapsedTime.TotalSeconds.ToString
+                    value = newRunElapsedTime.TotalSeconds.ToString(Globalization.CultureInfo.InvariantCulture)
                   Case MEvDataRecord.EFieldId.ElapsedTimeTotalDays
                     value = newRunElapsedTime.Days.ToString
                   ' Adding the span to today's midnight keeps only the time of day, and whole
@@ -123,7 +123,7 @@ Partial Public Class MEvDataRecords
                     newIdleElapsedTime = newStartTime.Subtract(newIdleStartTime)
                     value = Common.SQLDateTime(newIdleStartTime)
                   Case MEvDataRecord.EFieldId.IdleTimeTotalSeconds
-                    value = newIdleElapsedTime.TotalSeconds.ToString
+                    value = newIdleElapsedTime.TotalSeconds.ToString(Globalization.CultureInfo.InvariantCulture)
                   Case MEvDataRecord.EFieldId.IdleTimeTotalDays
                     value = newIdleElapsedTime.Days.ToString
                   Case MEvDataRecord.EFieldId.IdleTimeFractionOfDay
@@ -407,7 +407,7 @@ Partial Public Class MEvDataRecords
         Case MEvDataRecord.EFieldId.StepId
           value = "0"
         Case MEvDataRecord.EFieldId.DrawingNumber
-          value = newIdleElapsedTime2.TotalSeconds.ToString
+          value = newIdleElapsedTime2.TotalSeconds.ToString(Globalization.CultureInfo.InvariantCulture)
         Case MEvDataRecord.EFieldId.DrawingRevisionNumber
           value = newIdleElapsedTime2.Days.ToString
         Case MEvDataRecord.EFieldId.DrawingImageFilePath

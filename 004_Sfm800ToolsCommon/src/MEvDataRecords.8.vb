@@ -353,7 +353,7 @@ Partial Public Class MEvDataRecords
                                         tsIdleTime = dtmMarkTime.Subtract(dtmStartTime)
                                         sNewValue = Common.SQLDateTime(dtmStartTime)
                                     Case MEvDataRecord.EFieldId.IdleTimeTotalSeconds
-                                        sNewValue = tsIdleTime.TotalSeconds.ToString
+                                        sNewValue = tsIdleTime.TotalSeconds.ToString(Globalization.CultureInfo.InvariantCulture)
                                     Case MEvDataRecord.EFieldId.IdleTimeTotalDays
                                         sNewValue = tsIdleTime.Days.ToString
                                     Case MEvDataRecord.EFieldId.IdleTimeFractionOfDay
@@ -492,7 +492,7 @@ Partial Public Class MEvDataRecords
                                         tsIdleTime = dtmStartTime.Subtract(dtmNextIdleStart)
                                         sNewValue = Common.SQLDateTime(dtmNextIdleStart)
                                     Case MEvDataRecord.EFieldId.IdleTimeTotalSeconds
-                                        sNewValue = tsIdleTime.TotalSeconds.ToString
+                                        sNewValue = tsIdleTime.TotalSeconds.ToString(Globalization.CultureInfo.InvariantCulture)
                                     Case MEvDataRecord.EFieldId.IdleTimeTotalDays
                                         sNewValue = tsIdleTime.Days.ToString
                                     Case MEvDataRecord.EFieldId.IdleTimeFractionOfDay

@@ -191,6 +191,24 @@ Public Class SaveStepsTests
         Assert.Equal("42", link("DataRecordId"))
     End Sub
 
+    ' SQL literals take a decimal point whatever the culture.
+    <Fact>
+    Public Sub PerformanceWritesItsDecimalsWithAPointInACommaCulture()
+        Dim culture = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
+        Try
+            Dim s = Session(42, 480, 600, "J7")
+            Dim saves = New MEvDataRecords().BuildPreprocessPerformanceSaveDataCommands(New ChartParameters(), New Feedback(),
+                            MakeSet(Period(480, 600, MEvConstants.EMEvUtilizationRoleId.Production, s)), Nothing, True)
+
+            Dim table As String = Nothing
+            Dim row = ParseInsert(Assert.Single(Assert.Single(saves).Points)(0), table)
+            Assert.Matches("^\d+\.\d+$", row("Performance"))
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = culture
+        End Try
+    End Sub
+
     <Fact>
     Public Sub IncrementalIntervalSavesOnlyPointsEndingAfterItsStart()
         Dim drs As New MEvDataRecords()
