@@ -1967,7 +1967,7 @@ Partial Public Class ChartParameters
                     Return Me.PrimaryConnectionString
                 ' Both target database kinds map to the single TargetConnectionString. An
                 ' evaluation file has none: its OEE and performance tables are read beside MachEv2
-                ' (MEvDataRecords.5), in the history database. Any other EDbType throws.
+                ' (MEvDataRecords.SevenDayDataPoints), in the history database. Any other EDbType throws.
                 Case DbConfiguration.EDbType.TargetDb1, DbConfiguration.EDbType.TargetDb2
                     If Me.FunctionId = EFunction.EvaluateOEEDataPerformanceData Then Return Me.HistoryConnectionString
                     Return Me.TargetConnectionString

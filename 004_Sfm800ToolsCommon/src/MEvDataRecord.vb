@@ -132,7 +132,8 @@ Public Class MEvDataRecord
         EstimatedCycleTimeSeconds
         EstimatedCycleTimeDays
         EstimatedCycleTimePartOfDay
-        ' MachEv2 columns that the edit-save INSERT builders copy or recalculate (MEvDataRecords.7/.8).
+        ' MachEv2 columns that the edit-save INSERT builders copy or recalculate
+        ' (MEvDataRecords.EndInsertQuery and .TypesAndMarkStartQueries).
         EndTime
         EndDate
         EndTimeOnly
