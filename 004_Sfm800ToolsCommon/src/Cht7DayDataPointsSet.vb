@@ -29,7 +29,7 @@ Public Class Cht7DayDataPointsSet
         MyBase.New(oCategories, styleId, dtmStart, dtmEnd, shift)
         Dim dtmBegin, dtmFinish As DateTime
         Dim intDay, intOffset, intRowBase As Integer
-        Dim eChartCategory As ChartFilter.EDisplayMode
+        Dim enmDisplayMode As ChartFilter.EDisplayMode
 
         ' The list is replaced, not appended. A null oItems leaves it empty, so every session
         ' count is zero.
@@ -39,8 +39,8 @@ Public Class Cht7DayDataPointsSet
         End If
         DataClass = enmDataClass
         ' The Special_1Day display mode overrides styleId: 24 series of one hour each.
-        eChartCategory = modUtility.Parameters.Filter.DisplayMode
-        If (eChartCategory = ChartFilter.EDisplayMode.Special_1Day) Then
+        enmDisplayMode = modUtility.Parameters.Filter.DisplayMode
+        If (enmDisplayMode = ChartFilter.EDisplayMode.Special_1Day) Then
             NumberOfDaySegments = Cht7DayDataPointsSet.m_intcHoursPerDay
             NumberOfSeries = Me.NumberOfDaySegments
         Else

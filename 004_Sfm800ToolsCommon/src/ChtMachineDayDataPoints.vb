@@ -167,7 +167,7 @@ Public Class ChtMachineDayDataPoints
   ''' </summary>
   Private Function InitializeBarIdentifierDataItem() As Boolean
     Dim sumTimeRunChangeoverException As TimeSpan = TimeSpan.Zero
-    Dim sumTimeScheduledDowntime As TimeSpan = TimeSpan.Zero
+    Dim sumTimeOutsideScheduledDowntime As TimeSpan = TimeSpan.Zero
     Dim blnHasException As Boolean = False
     Dim blnHasNotException As Boolean = False
     Dim hasRunChangeoverScheduledDowntimePoints As Boolean = False
@@ -189,7 +189,7 @@ Public Class ChtMachineDayDataPoints
         ' points.
         Case MEvDataPoints.ESeriesCategory.ScheduledDowntime, MEvDataPoints.ESeriesCategory.ExceptionScheduledDowntime
         Case Else
-          sumTimeScheduledDowntime = sumTimeScheduledDowntime.Add(current.ActualDuration)
+          sumTimeOutsideScheduledDowntime = sumTimeOutsideScheduledDowntime.Add(current.ActualDuration)
       End Select
     Next
     ' Drops the fractional seconds and then rounds half up. For example, 1:02:03.600 becomes
@@ -212,7 +212,7 @@ Public Class ChtMachineDayDataPoints
     sb.AppendFormat( _
       "{0} ({1})", _
       scheduledTime.ToString(), _
-      (sumTimeRunChangeoverException.TotalSeconds / sumTimeScheduledDowntime.TotalSeconds).ToString("0.0##%") _
+      (sumTimeRunChangeoverException.TotalSeconds / sumTimeOutsideScheduledDowntime.TotalSeconds).ToString("0.0##%") _
     )
     BarIdentifierDataItem = sb.ToString
     Return True
@@ -275,10 +275,10 @@ Public Class ChtMachineDayDataPoints
   ''' </summary>
   Private Function InitializeBarIdentifierMachineTool() As Boolean
     Dim sb As New System.Text.StringBuilder()
-    Dim machineNameOperator As String = MachineTool.Name
+    Dim machineName As String = MachineTool.Name
     Select Case ReportTypeId
       Case EReportTypeId.Chart
-        sb.AppendLine(machineNameOperator & " (OEE: " & SummaryTimes.EquipmentEffectiveness.ToString("00.00%") & ")")
+        sb.AppendLine(machineName & " (OEE: " & SummaryTimes.EquipmentEffectiveness.ToString("00.00%") & ")")
       Case Else
     End Select
     If Parameters.IsUpdateable Then

@@ -108,52 +108,52 @@ Public Class InvokerSignalFile
         Dim dtmTimestamp As DateTime = Nothing
         Dim intId As Integer = 0
 
-        For Each germ In root.Elements
-            Dim strElementName = germ.Name.ToString
+        For Each oElement In root.Elements
+            Dim strElementName = oElement.Name.ToString
             For Each eValue As ESignalDataFieldId In [Enum].GetValues(GetType(ESignalDataFieldId))
                 If eValue.ToString.Equals(strElementName, StringComparison.InvariantCultureIgnoreCase) Then
                     Select Case eValue
                         Case ESignalDataFieldId.HasMachine
-                            If Boolean.TryParse(germ.Value, blnHasMachine) Then
+                            If Boolean.TryParse(oElement.Value, blnHasMachine) Then
                                 Me.HasMachine = blnHasMachine
                             Else
-                                Me.HasMachine = (germ.Value.Trim = "1")
+                                Me.HasMachine = (oElement.Value.Trim = "1")
                             End If
                         Case ESignalDataFieldId.InvocationTimestamp
                             ' DateTime.TryParse uses the current culture, as does ToString in
                             ' ToXML, so a file written under another culture may fall back to
                             ' dtmNow.
-                            If DateTime.TryParse(germ.Value, dtmTimestamp) Then
+                            If DateTime.TryParse(oElement.Value, dtmTimestamp) Then
                                 Me.InvocationTimestamp = dtmTimestamp
                             Else
                                 Me.InvocationTimestamp = dtmNow
                             End If
                         Case ESignalDataFieldId.MachineId
-                            If Integer.TryParse(germ.Value, intId) Then
+                            If Integer.TryParse(oElement.Value, intId) Then
                                 Me.MachineId = intId
                             Else
                                 Me.MachineId = 0
                             End If
                         Case ESignalDataFieldId.MachineName
-                            Me.MachineName = germ.Value.Trim
+                            Me.MachineName = oElement.Value.Trim
                         Case ESignalDataFieldId.SignalId
-                            If Integer.TryParse(germ.Value, intId) Then
+                            If Integer.TryParse(oElement.Value, intId) Then
                                 Me.SignalId = intId
                             Else
                                 Me.SignalId = 0
                             End If
                         Case ESignalDataFieldId.StatusDescription
-                            Me.StatusDescription = germ.Value.Trim
+                            Me.StatusDescription = oElement.Value.Trim
                         Case ESignalDataFieldId.StatusId
                             Try
                                 ' Enum.Parse accepts both the numeric form written by ToXML,
                                 ' such as "-1" for Completed, and member names.
-                                Me.StatusId = CType([Enum].Parse(GetType(EAutoProcessSignalStatusId), germ.Value), EAutoProcessSignalStatusId)
+                                Me.StatusId = CType([Enum].Parse(GetType(EAutoProcessSignalStatusId), oElement.Value), EAutoProcessSignalStatusId)
                             Catch ex As Exception
                                 Me.StatusId = EAutoProcessSignalStatusId.Created
                             End Try
                         Case ESignalDataFieldId.UpdateTimestamp
-                            If DateTime.TryParse(germ.Value, dtmTimestamp) Then
+                            If DateTime.TryParse(oElement.Value, dtmTimestamp) Then
                                 Me.UpdateTimestamp = dtmTimestamp
                             Else
                                 Me.UpdateTimestamp = dtmNow

@@ -63,7 +63,7 @@ Partial Public Class MEvDataRecords
               Dim fieldId As MEvDataRecord.EFieldId = [Enum].Parse(GetType(MEvDataRecord.EFieldId), sFieldName, True)
               Dim allowField As Boolean = True
               Dim value As String = ""
-              Dim skipField As Boolean = False
+              Dim copyField As Boolean = False
 
               ' Columns that are null in the original row are left out of the insert unless
               ' IsRecordModifyingFieldEnd forces them in. The edit metadata and the recalculated
@@ -147,27 +147,27 @@ Partial Public Class MEvDataRecords
                   ' and the notes are cleared. ToString("d") writes the enum's numeric value.
                   Case MEvDataRecord.EFieldId.EditStatus
                     If isChangingEndTime Then
-                      skipField = True
+                      copyField = True
                     Else
                       value = MEvConstants.EMEvValueStatusId.Normal.ToString("d") ' Set to Normal
                     End If
                   Case MEvDataRecord.EFieldId.EditStatusNotes
 
                     If isChangingEndTime Then
-                      skipField = True
+                      copyField = True
                     Else
                       ' NULL is written as a bare SQL keyword, not as quoted text.
                       value = "NULL"
                     End If
 
                   Case Else
-                    skipField = True
+                    copyField = True
                 End Select
 
                 ' Every field not recalculated above is copied by the helper. The run elapsed
                 ' argument passed is zero, so role-dependent duration columns there get 0 when
                 ' their role matches.
-                If skipField Then
+                If copyField Then
                   allowField = SaveChangedBuildInsertQueryCopyFieldValue(d, i, fieldId, originalRecord, newIdleElapsedTime, TimeSpan.Zero, ud, value)
                 End If
 

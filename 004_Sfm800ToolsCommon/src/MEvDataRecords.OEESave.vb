@@ -537,7 +537,7 @@ Partial Public Class MEvDataRecords
 
     ''' <summary>
     ''' Builds matching "(col, ...)" and "(val, ...)" lists for one OEE row. A column is included
-    ''' only while bBoolean stays True, so an omitted column takes whatever the table gives it.
+    ''' only while bInclude stays True, so an omitted column takes whatever the table gives it.
     ''' Values come back already quoted or formatted by the Common helpers, and numbers are bare.
     ''' Returns False when no column was included, and the lists are then "()".
     ''' </summary>
@@ -561,47 +561,47 @@ Partial Public Class MEvDataRecords
         bNeedComma = False
         bRv = False
         Dim iCount As Integer
-        Dim oDP2 As ChtDataPoint
+        Dim oNewestDataPoint As ChtDataPoint
         Dim odi As MEvDataItem
-        Dim o52DR As MEvDataRecord
+        Dim oDataRecord As MEvDataRecord
         Dim oPD As OEEProductionData
-        Dim bActive As Boolean
-        Dim ts2 As TimeSpan
-        Dim ts2X As TimeSpan
-        Dim iDurX2 As Integer
-        Dim ts2SmallStopLimit As TimeSpan
-        Dim iDurX2_SmallStopLimit As Integer
+        Dim bOverrun As Boolean
+        Dim tsDuration As TimeSpan
+        Dim tsOverrun As TimeSpan
+        Dim iDurationSeconds As Integer
+        Dim tsSmallStopLimit As TimeSpan
+        Dim iSmallStopMaxSeconds As Integer
         Dim eUtilizationRole As MEvConstants.EMEvUtilizationRoleId
         '
         '   Set up locals to reflect candidate values
         '
         iCount = dp.BaseDataPoints.Points.Count
         oPD = dp.ProductionData
-        ts2 = dp.DisplayedDuration
+        tsDuration = dp.DisplayedDuration
         ' Convert.ToInt32 on a Double rounds to the nearest whole second, with halves to even:
         ' 90.5 s gives 90 and 91.5 s gives 92. A span too large for Int32 seconds throws
         ' OverflowException.
-        iDurX2 = System.Convert.ToInt32(ts2.TotalSeconds)
-        ts2SmallStopLimit = cps.EventSmallStopMaxTime
-        iDurX2_SmallStopLimit = System.Convert.ToInt32(ts2SmallStopLimit.TotalSeconds)
+        iDurationSeconds = System.Convert.ToInt32(tsDuration.TotalSeconds)
+        tsSmallStopLimit = cps.EventSmallStopMaxTime
+        iSmallStopMaxSeconds = System.Convert.ToInt32(tsSmallStopLimit.TotalSeconds)
         eUtilizationRole = dp.UtilizationRoleId
         '
         '   Retrieve the most recently done Data Point (hopefully there's just one at this point)
         '
-        oDP2 = GetNewestBaseDataPoint(dp)
+        oNewestDataPoint = GetNewestBaseDataPoint(dp)
         odi = Nothing
-        o52DR = Nothing
-        If oDP2 IsNot Nothing Then
-            odi = oDP2.GetDataItem
-            o52DR = TryCast(oDP2.DataRecord, MEvDataRecord)
+        oDataRecord = Nothing
+        If oNewestDataPoint IsNot Nothing Then
+            odi = oNewestDataPoint.GetDataItem
+            oDataRecord = TryCast(oNewestDataPoint.DataRecord, MEvDataRecord)
         End If
         '
-        Dim iNCTX As Integer
+        Dim iNominalCycleTimeSeconds As Integer
         ' dp.ProductionData is read with no null check, so every data point handled here must
         ' carry production data.
-        iNCTX = oPD.NominalCycleTimeInSeconds
-        bActive = (eUtilizationRole = MEvConstants.EMEvUtilizationRoleId.Overrun)
-        ts2X = ts2
+        iNominalCycleTimeSeconds = oPD.NominalCycleTimeInSeconds
+        bOverrun = (eUtilizationRole = MEvConstants.EMEvUtilizationRoleId.Overrun)
+        tsOverrun = tsDuration
         '
         Dim LoggedInUser As User = Nothing
         Dim bUserLoggedIn As Boolean = dp.TryGetLoggedInUser(LoggedInUser)
@@ -610,13 +610,13 @@ Partial Public Class MEvDataRecords
         '
         '   Iterate over each column in the table and build the create command
         '
-        Dim iEnum As Integer
-        iEnum = 0
+        Dim iColumnCount As Integer
+        iColumnCount = 0
         ' The order of ts.Columns sets the order of both lists.
         For Each col In ts.Columns
             Dim oTSC As OEETableStructure.ColumnId
             Dim strv As String
-            Dim bBoolean As Boolean
+            Dim bInclude As Boolean
             '
             '   Confirm that this is a column with an entry
             '
@@ -628,7 +628,7 @@ Partial Public Class MEvDataRecords
             '   Initialize some test values
             '
             strv = ""
-            bBoolean = True
+            bInclude = True
             Dim strDisplayName As String
             strDisplayName = "" : Dim strOverrunInfoText As String : strOverrunInfoText = ""
             Dim strVersion As String
@@ -646,7 +646,7 @@ Partial Public Class MEvDataRecords
                     Case OEETableStructure.ColumnId.EColumnId.ActiveSessionCount
                         strv = iCount.ToString
                     Case OEETableStructure.ColumnId.EColumnId.ElapsedSeconds
-                        strv = iDurX2.ToString
+                        strv = iDurationSeconds.ToString
                     Case OEETableStructure.ColumnId.EColumnId.TotalParts
                         iV = oPD.TotalParts : strv = iV.ToString
                         If eUtilizationRole = MEvConstants.EMEvUtilizationRoleId.Production Then
@@ -660,28 +660,28 @@ Partial Public Class MEvDataRecords
                     Case OEETableStructure.ColumnId.EColumnId.HasIdentifier
                         strv = Common.SQLBoolean(oPD.Identifier.HasIdentifier)
                     Case OEETableStructure.ColumnId.EColumnId.IdentifierRawText
-                        bBoolean = oPD.Identifier.HasIdentifier
-                        If bBoolean Then strv = Common.SQLQuote(oPD.Identifier.RawText)
+                        bInclude = oPD.Identifier.HasIdentifier
+                        If bInclude Then strv = Common.SQLQuote(oPD.Identifier.RawText)
                     Case OEETableStructure.ColumnId.EColumnId.IdentifierTypeId
-                        bBoolean = oPD.Identifier.HasIdentifier
-                        If bBoolean Then strv = oPD.Identifier.TypeId.ToString("D")
+                        bInclude = oPD.Identifier.HasIdentifier
+                        If bInclude Then strv = oPD.Identifier.TypeId.ToString("D")
                     Case OEETableStructure.ColumnId.EColumnId.IdentifierTypeName
-                        bBoolean = oPD.Identifier.HasIdentifier
-                        If bBoolean Then strv = Common.SQLQuote(oPD.Identifier.TypeName)
+                        bInclude = oPD.Identifier.HasIdentifier
+                        If bInclude Then strv = Common.SQLQuote(oPD.Identifier.TypeName)
                     Case OEETableStructure.ColumnId.EColumnId.IdentifierDescription
-                        bBoolean = oPD.Identifier.HasIdentifier
-                        If bBoolean Then strv = Common.SQLQuote(oPD.Identifier.Description)
+                        bInclude = oPD.Identifier.HasIdentifier
+                        If bInclude Then strv = Common.SQLQuote(oPD.Identifier.Description)
                     Case OEETableStructure.ColumnId.EColumnId.IdentifierText
-                        bBoolean = oPD.Identifier.HasIdentifier
-                        If bBoolean Then strv = Common.SQLQuote(oPD.Identifier.Text)
+                        bInclude = oPD.Identifier.HasIdentifier
+                        If bInclude Then strv = Common.SQLQuote(oPD.Identifier.Text)
                     Case OEETableStructure.ColumnId.EColumnId.IdentifierVersion
-                        bBoolean = oPD.Identifier.HasIdentifier And oPD.Identifier.HasVersion
+                        bInclude = oPD.Identifier.HasIdentifier And oPD.Identifier.HasVersion
                         ' In a single-line If, every statement after Then, colons included,
-                        ' belongs to the Then part, so iV and strv are both set only when bBoolean
+                        ' belongs to the Then part, so iV and strv are both set only when bInclude
                         ' is True.
-                        If bBoolean Then iV = oPD.Identifier.Version : strv = iV.ToString
+                        If bInclude Then iV = oPD.Identifier.Version : strv = iV.ToString
                     Case OEETableStructure.ColumnId.EColumnId.NominalCycleTimeInSeconds
-                        strv = iNCTX.ToString
+                        strv = iNominalCycleTimeSeconds.ToString
                         '
                     Case OEETableStructure.ColumnId.EColumnId.NewestSessionItemId
                         If odi Is Nothing Then
@@ -708,8 +708,8 @@ Partial Public Class MEvDataRecords
                         strv = Common.SQLQuote("")
                         If (odi IsNot Nothing) AndAlso
                        (odi.Properties.RequiresJobNumber) AndAlso
-                       (o52DR IsNot Nothing) Then
-                            strv = Common.SQLQuote(o52DR.JobNumber)
+                       (oDataRecord IsNot Nothing) Then
+                            strv = Common.SQLQuote(oDataRecord.JobNumber)
                         End If
                     Case OEETableStructure.ColumnId.EColumnId.NewestSessionHasEstimatedCycleTime ' Cycle time is requested in this MTC for this job
                         If odi Is Nothing Then
@@ -724,8 +724,8 @@ Partial Public Class MEvDataRecords
                         strv = "0"
                         If (odi IsNot Nothing) AndAlso
                         (odi.Properties.RequiresCycleTime) AndAlso
-                        (o52DR IsNot Nothing) Then
-                            iV = o52DR.EstimatedCycleTimeSeconds : strv = iV.ToString
+                        (oDataRecord IsNot Nothing) Then
+                            iV = oDataRecord.EstimatedCycleTimeSeconds : strv = iV.ToString
                         End If
                     Case OEETableStructure.ColumnId.EColumnId.Finish
                         strv = Common.SQLDateTime(dp.EndTime)
@@ -754,18 +754,18 @@ Partial Public Class MEvDataRecords
                     Case OEETableStructure.ColumnId.EColumnId.IsUserLoggedIn
                         strv = Common.SQLBoolean(bUserLoggedIn)
                     Case OEETableStructure.ColumnId.EColumnId.UserLoginId
-                        bBoolean = bUserLoggedIn
+                        bInclude = bUserLoggedIn
                         ' LoggedInUser is read only when TryGetLoggedInUser succeeded; both
                         ' assignments sit inside the single-line If.
-                        If bBoolean Then iV = LoggedInUser.Id : strv = iV.ToString
+                        If bInclude Then iV = LoggedInUser.Id : strv = iV.ToString
                     Case OEETableStructure.ColumnId.EColumnId.UserLoginName
-                        bBoolean = bUserLoggedIn
-                        If bBoolean Then strv = Common.SQLQuote(LoggedInUser.Name)
+                        bInclude = bUserLoggedIn
+                        If bInclude Then strv = Common.SQLQuote(LoggedInUser.Name)
                     Case OEETableStructure.ColumnId.EColumnId.HasJobNumber
                         strv = Common.SQLBoolean(bHasJobNumber)
                     Case OEETableStructure.ColumnId.EColumnId.JobNumber
-                        bBoolean = bHasJobNumber
-                        If bBoolean Then strv = Common.SQLQuote(strJobNumber)
+                        bInclude = bHasJobNumber
+                        If bInclude Then strv = Common.SQLQuote(strJobNumber)
                         '
                         '   Display name and overrun information texts
                         '
@@ -793,23 +793,23 @@ Partial Public Class MEvDataRecords
                      OEETableStructure.ColumnId.EColumnId.ExceedsNominalTimeCount,
                      OEETableStructure.ColumnId.EColumnId.ExcessTimeSeconds
                         ' The overrun columns are included only when the role is Overrun.
-                        ' Information gives bActive = False, so for Information and every other
+                        ' Information gives bOverrun = False, so for Information and every other
                         ' role the columns are omitted from the INSERT, not written as zero.
                         Select Case eUtilizationRole
                             Case MEvConstants.EMEvUtilizationRoleId.Information, MEvConstants.EMEvUtilizationRoleId.Overrun
-                                bBoolean = bActive
+                                bInclude = bOverrun
                             Case Else
-                                bBoolean = False
+                                bInclude = False
                         End Select
-                        If bBoolean Then
+                        If bInclude Then
                             Select Case oTSC.Id
                                 Case OEETableStructure.ColumnId.EColumnId.ExceedsNominalTime
-                                    strv = Common.SQLBoolean(bActive)
+                                    strv = Common.SQLBoolean(bOverrun)
                                 Case OEETableStructure.ColumnId.EColumnId.ExcessTimeSeconds
                                     Dim dX As Double
                                     ' Unlike the whole seconds used elsewhere, this keeps the
                                     ' fraction, e.g. 95.5, formatted with the invariant culture.
-                                    dX = ts2X.TotalSeconds
+                                    dX = tsOverrun.TotalSeconds
                                     strv = dX.ToString(System.Globalization.CultureInfo.InvariantCulture)
                                 Case OEETableStructure.ColumnId.EColumnId.ExceedsNominalTimeCount
                                     ' Points not flagged for the overrun count leave the column
@@ -818,7 +818,7 @@ Partial Public Class MEvDataRecords
                                         Debug.Print("Recorded overrun count = 1")
                                         strv = "1"
                                     Else
-                                        bBoolean = False
+                                        bInclude = False
                                     End If
                                 Case Else
                             End Select
@@ -846,11 +846,11 @@ Partial Public Class MEvDataRecords
                         If iCount = 0 Then
                             Select Case oTSC.Id
                                 Case OEETableStructure.ColumnId.EColumnId.IdleElapsedSeconds
-                                    strv = iDurX2.ToString
+                                    strv = iDurationSeconds.ToString
                                 Case OEETableStructure.ColumnId.EColumnId.IdleSmallStopElapsedSeconds
-                                    If ts2 <= ts2SmallStopLimit Then strv = iDurX2.ToString Else strv = "0"
+                                    If tsDuration <= tsSmallStopLimit Then strv = iDurationSeconds.ToString Else strv = "0"
                                 Case OEETableStructure.ColumnId.EColumnId.IdleLongStopElapsedSeconds
-                                    If ts2 > ts2SmallStopLimit Then strv = iDurX2.ToString Else strv = "0"
+                                    If tsDuration > tsSmallStopLimit Then strv = iDurationSeconds.ToString Else strv = "0"
                             End Select
                         Else
                             ' With base points, the period's seconds go to the columns picked by
@@ -864,39 +864,39 @@ Partial Public Class MEvDataRecords
                                 Case OEETableStructure.ColumnId.EColumnId.InformationElapsedSeconds
                                     Select Case eUtilizationRole
                                         Case MEvConstants.EMEvUtilizationRoleId.Information
-                                            strv = iDurX2.ToString
+                                            strv = iDurationSeconds.ToString
                                     End Select
                                 Case OEETableStructure.ColumnId.EColumnId.InterruptedProductionElapsedSeconds
                                     Select Case eUtilizationRole
                                         Case MEvConstants.EMEvUtilizationRoleId.InterruptedProduction
-                                            strv = iDurX2.ToString
+                                            strv = iDurationSeconds.ToString
                                     End Select
                                 Case OEETableStructure.ColumnId.EColumnId.NotScheduledForWorkElapsedSeconds
                                     Select Case eUtilizationRole
                                         Case MEvConstants.EMEvUtilizationRoleId.NotScheduledForWork
-                                            strv = iDurX2.ToString
+                                            strv = iDurationSeconds.ToString
                                     End Select
                                 Case OEETableStructure.ColumnId.EColumnId.PlannedDowntimeElapsedSeconds
                                     Select Case eUtilizationRole
                                         Case MEvConstants.EMEvUtilizationRoleId.PlannedDowntime
-                                            strv = iDurX2.ToString
+                                            strv = iDurationSeconds.ToString
                                     End Select
                                 Case OEETableStructure.ColumnId.EColumnId.ProductionElapsedSeconds
                                     Select Case eUtilizationRole
                                         Case MEvConstants.EMEvUtilizationRoleId.Information, MEvConstants.EMEvUtilizationRoleId.Overrun
-                                            strv = iDurX2.ToString
+                                            strv = iDurationSeconds.ToString
                                     End Select
                                 Case OEETableStructure.ColumnId.EColumnId.ProductionElapsedOverrunSeconds
                                     Select Case eUtilizationRole
                                         Case MEvConstants.EMEvUtilizationRoleId.Overrun
-                                            strv = iDurX2.ToString
+                                            strv = iDurationSeconds.ToString
                                         Case Else
                                             strv = "0"
                                     End Select
                                 Case OEETableStructure.ColumnId.EColumnId.ProductionElapsedNominalSeconds
                                     Select Case eUtilizationRole
                                         Case MEvConstants.EMEvUtilizationRoleId.Production
-                                            strv = iDurX2.ToString
+                                            strv = iDurationSeconds.ToString
                                         Case Else
                                             strv = "0"
                                     End Select
@@ -909,10 +909,10 @@ Partial Public Class MEvDataRecords
             '
             '   Save the column name and Value
             '
-            If bBoolean Then
+            If bInclude Then
                 ' The counter only numbers the trace lines.
-                iEnum = iEnum + 1
-                Debug.Print(String.Format("{0}: {1} = {2}", iEnum, oTSC.Name, strv))
+                iColumnCount = iColumnCount + 1
+                Debug.Print(String.Format("{0}: {1} = {2}", iColumnCount, oTSC.Name, strv))
                 ' The separator goes before every entry but the first, so skipped columns leave no
                 ' gaps. Both lists are appended together, which keeps each value aligned with its
                 ' column name.
@@ -970,51 +970,51 @@ Partial Public Class MEvDataRecords
         bNeedComma = False
         bRv = False
         Dim iCount As Integer
-        Dim oDP2 As ChtDataPoint
+        Dim oNewestDataPoint As ChtDataPoint
         Dim odi As MEvDataItem
-        Dim o52DR As MEvDataRecord
+        Dim oDataRecord As MEvDataRecord
         Dim oPD As OEEProductionData
-        Dim bActive As Boolean
-        Dim ts2 As TimeSpan
-        Dim ts2X As TimeSpan
-        Dim iDurX2 As Integer
-        Dim ts2SmallStopLimit As TimeSpan
-        Dim iDurX2_SmallStopLimit As Integer
+        Dim bOverrun As Boolean
+        Dim tsDuration As TimeSpan
+        Dim tsOverrun As TimeSpan
+        Dim iDurationSeconds As Integer
+        Dim tsSmallStopLimit As TimeSpan
+        Dim iSmallStopMaxSeconds As Integer
         Dim eUtilizationRole As MEvConstants.EMEvUtilizationRoleId
         '
         '   Set up locals to reflect candidate values
         '
         iCount = dp.BaseDataPoints.Points.Count
         oPD = dp.ProductionData
-        ts2 = dp.DisplayedDuration
-        iDurX2 = System.Convert.ToInt32(ts2.TotalSeconds)
-        ts2SmallStopLimit = cps.EventSmallStopMaxTime
-        iDurX2_SmallStopLimit = System.Convert.ToInt32(ts2SmallStopLimit.TotalSeconds)
+        tsDuration = dp.DisplayedDuration
+        iDurationSeconds = System.Convert.ToInt32(tsDuration.TotalSeconds)
+        tsSmallStopLimit = cps.EventSmallStopMaxTime
+        iSmallStopMaxSeconds = System.Convert.ToInt32(tsSmallStopLimit.TotalSeconds)
         eUtilizationRole = dp.UtilizationRoleId
         '
         '   Retrieve the most recently done Data Point (hopefully there's just one at this point)
         '
-        oDP2 = GetNewestBaseDataPoint(dp)
+        oNewestDataPoint = GetNewestBaseDataPoint(dp)
         odi = Nothing
-        o52DR = Nothing
-        If oDP2 IsNot Nothing Then
-            odi = oDP2.GetDataItem
-            o52DR = TryCast(oDP2.DataRecord, MEvDataRecord)
+        oDataRecord = Nothing
+        If oNewestDataPoint IsNot Nothing Then
+            odi = oNewestDataPoint.GetDataItem
+            oDataRecord = TryCast(oNewestDataPoint.DataRecord, MEvDataRecord)
         End If
         '
-        Dim iNCTX As Integer
-        iNCTX = oPD.NominalCycleTimeInSeconds
-        bActive = (eUtilizationRole = MEvConstants.EMEvUtilizationRoleId.Overrun)
-        ts2X = ts2
+        Dim iNominalCycleTimeSeconds As Integer
+        iNominalCycleTimeSeconds = oPD.NominalCycleTimeInSeconds
+        bOverrun = (eUtilizationRole = MEvConstants.EMEvUtilizationRoleId.Overrun)
+        tsOverrun = tsDuration
         '
         '   Iterate over each column in the table and build the create command
         '
-        Dim iEnum As Integer
-        iEnum = 0
+        Dim iColumnCount As Integer
+        iColumnCount = 0
         For Each col In ts.Columns
             Dim oTSC As PerformanceMachEvTableStructure.ColumnId
             Dim strv As String
-            Dim bBoolean As Boolean
+            Dim bInclude As Boolean
             '
             '   Confirm that this is a column with an entry
             '
@@ -1024,7 +1024,7 @@ Partial Public Class MEvDataRecords
             '   Initialize some test values
             '
             strv = ""
-            bBoolean = True
+            bInclude = True
             Dim strDisplayName As String
             strDisplayName = "" : Dim strOverrunInfoText As String : strOverrunInfoText = ""
             Dim strVersion As String
@@ -1054,9 +1054,9 @@ Partial Public Class MEvDataRecords
             '
             '   Save the column name and Value
             '
-            If bBoolean Then
-                iEnum = iEnum + 1
-                Debug.Print(String.Format("{0}: {1} = {2}", iEnum, oTSC.Name, strv))
+            If bInclude Then
+                iColumnCount = iColumnCount + 1
+                Debug.Print(String.Format("{0}: {1} = {2}", iColumnCount, oTSC.Name, strv))
                 If bNeedComma Then
                     strvl.Append(", ")
                     strcl.Append(", ")

@@ -12,7 +12,7 @@ Partial Public Class MEvDataRecords
                                                  styleId As MEvDataPoints.StyleId,
                                                  dtmUpdateTime As Date,
                                                  oShift As MEvShift) As MEvStateDataPoints
-        Dim nextState = MEvStateDataPoints.Create(edi, styleId, dtmUpdateTime, oShift)
+        Dim statePoints = MEvStateDataPoints.Create(edi, styleId, dtmUpdateTime, oShift)
         ' Shared by all three queries. The machine id and data item number are numeric and
         ' concatenated as is.
         Dim baseSql = "SELECT * FROM " & Common.SQLDelimit(TableName) &
@@ -21,8 +21,8 @@ Partial Public Class MEvDataRecords
         ' Current-role records bounded by the chart window, in ascending time order, so the last
         ' item added is the latest state.
         Dim sql = baseSql & " AND " & Common.SQLDelimit(MEvDataRecord.EFieldId.ValueRoleId.ToString) & " = " & MEvConstants.EMEvValueRoleId.Current &
-                  " AND " & nextState.EndDateTime.GetQueryClauseEndTime(MEvStartEndDateTime.EEndClauseTypeId.BeforeElapsedTimeStartTime) &
-                  " AND " & nextState.StartDateTime.GetQueryClauseStartTime(MEvStartEndDateTime.EStartClauseTypeId.AfterDateTimeStamp) &
+                  " AND " & statePoints.EndDateTime.GetQueryClauseEndTime(MEvStartEndDateTime.EEndClauseTypeId.BeforeElapsedTimeStartTime) &
+                  " AND " & statePoints.StartDateTime.GetQueryClauseStartTime(MEvStartEndDateTime.EStartClauseTypeId.AfterDateTimeStamp) &
                   " ORDER BY " & Common.SQLDelimit(MEvDataRecord.EFieldId.DateTimeStamp.ToString)
 
         Using cn As New OleDbConnection(Common.DbConfig.ConnectionString(DbConfiguration.EDbType.ModalSfmAccess))
@@ -36,15 +36,15 @@ Partial Public Class MEvDataRecords
                     ' The record count passed is the 1-based position of the row in this result.
                     Dim sdp = FetchStateDataPoint(dr, edi, oShift, recordcount)
                     If sdp IsNot Nothing Then
-                        nextState.Add(sdp)
+                        statePoints.Add(sdp)
                     End If
                 Loop
             End Using
             ' No Current record falls in the window, so the state carried into the window is taken
             ' from the single newest record before the window end.
-            If nextState.Items.Count = 0 Then
+            If statePoints.Items.Count = 0 Then
                 sql = baseSql & " AND " & Common.SQLDelimit(MEvDataRecord.EFieldId.ValueRoleId.ToString) & " = " & MEvConstants.EMEvValueRoleId.Current &
-                      " AND " & nextState.EndDateTime.GetQueryClauseEndTime(MEvStartEndDateTime.EEndClauseTypeId.BeforeDateTimeStamp) &
+                      " AND " & statePoints.EndDateTime.GetQueryClauseEndTime(MEvStartEndDateTime.EEndClauseTypeId.BeforeDateTimeStamp) &
                       " ORDER BY " & Common.SQLDelimit(MEvDataRecord.EFieldId.DateTimeStamp.ToString) & " DESC"
                 ' The same command and connection are reused. The previous reader has already been
                 ' closed by its Using block, which must happen before another ExecuteReader on
@@ -56,7 +56,7 @@ Partial Public Class MEvDataRecords
                         recordcount += 1
                         Dim sdp = FetchStateDataPoint(dr1, edi, oShift, recordcount)
                         If sdp IsNot Nothing Then
-                            nextState.Add(sdp)
+                            statePoints.Add(sdp)
                         End If
                         ' Rows come newest first, so only the first row is used and the rest are
                         ' skipped.
@@ -64,14 +64,14 @@ Partial Public Class MEvDataRecords
                     Loop
                 End Using
             Else 'check if the most recent state needs to be ended
-                Dim lastState = nextState.Items.Last
-                If lastState.HasStateEnd And DateTime.Compare(lastState.StateEnd, nextState.EndDateTime.DateTimeStamp) < 0 Then
+                Dim lastState = statePoints.Items.Last
+                If lastState.HasStateEnd And DateTime.Compare(lastState.StateEnd, statePoints.EndDateTime.DateTimeStamp) < 0 Then
                     ' The last state ended inside the window. The earliest State-role record at or
                     ' after that end time closes the gap; >= includes a record stamped exactly at
                     ' the end.
                     sql = baseSql & " AND " & Common.SQLDelimit(MEvDataRecord.EFieldId.ValueRoleId.ToString) & " = " & MEvConstants.EMEvValueRoleId.State &
                           " AND " & Common.SQLDelimit(MEvDataRecord.EFieldId.DateTimeStamp.ToString) & " >= " & Common.SQLDateTime(lastState.StateEnd) &
-                          " AND " & nextState.EndDateTime.GetQueryClauseEndTime(MEvStartEndDateTime.EEndClauseTypeId.BeforeDateTimeStamp) &
+                          " AND " & statePoints.EndDateTime.GetQueryClauseEndTime(MEvStartEndDateTime.EEndClauseTypeId.BeforeDateTimeStamp) &
                           " ORDER BY " & Common.SQLDelimit(MEvDataRecord.EFieldId.DateTimeStamp.ToString)
                     cm.CommandText = sql
                     Using dr2 As OleDbDataReader = cm.ExecuteReader
@@ -80,7 +80,7 @@ Partial Public Class MEvDataRecords
                             recordcount += 1
                             Dim sdp = FetchStateDataPoint(dr2, edi, oShift, recordcount)
                             If sdp IsNot Nothing Then
-                                nextState.Add(sdp)
+                                statePoints.Add(sdp)
                             End If
                             ' Rows are in ascending time order, so only the earliest following
                             ' record is added.
@@ -91,7 +91,7 @@ Partial Public Class MEvDataRecords
             End If
         End Using
 
-        Return nextState
+        Return statePoints
     End Function
 
     Public ReadOnly Property TableName As String
@@ -146,16 +146,16 @@ Partial Public Class MEvDataRecords
             Dim cmd As OleDbCommand = cn.CreateCommand
             cmd.CommandText = sql
             Using dr1 As OleDbDataReader = cmd.ExecuteReader
-                Dim readSuccess As MEvDataRecord = Nothing
+                Dim previousRecord As MEvDataRecord = Nothing
                 Dim recordNumber As Integer = 0
                 Do While dr1.Read
                     recordNumber += 1
                     ' The loop returns on the first record that reads successfully, so the
                     ' previous-record argument passed here is always Nothing.
-                    Dim newRecord As MEvDataRecord = MEvDataRecord.ReadFromDataRecord(dr1, dr.DataItemObject, readSuccess, recordNumber)
-                    readSuccess = newRecord
+                    Dim newRecord As MEvDataRecord = MEvDataRecord.ReadFromDataRecord(dr1, dr.DataItemObject, previousRecord, recordNumber)
+                    previousRecord = newRecord
                     If newRecord IsNot Nothing Then
-                        Return readSuccess
+                        Return previousRecord
                     End If
                 Loop
             End Using

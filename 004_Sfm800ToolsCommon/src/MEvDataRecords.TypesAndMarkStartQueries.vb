@@ -464,7 +464,7 @@ Partial Public Class MEvDataRecords
                             Dim fModify As Boolean = True
 
                             Dim sNewValue As String = ""
-                            Dim fModifyNextField As Boolean = False
+                            Dim fCopyField As Boolean = False
                             If fIsNull = False Or IsRecordModifyingFieldStart(enmFieldId, uv) Then
                                 Select Case enmFieldId
                                     Case MEvDataRecord.EFieldId.StartDateOnly, MEvDataRecord.EFieldId.DateTimeStamp
@@ -503,7 +503,7 @@ Partial Public Class MEvDataRecords
                                     Case MEvDataRecord.EFieldId.LeftOvernightPrevId
                                         ' let the user delete the (copied over) pointer link to a record in a previous session
                                         If fFoundStart Then
-                                            fModifyNextField = True
+                                            fCopyField = True
                                         Else
                                             sNewValue = MEvConstants.EMEvValueStatusId.Normal.ToString("d")
                                         End If
@@ -512,16 +512,16 @@ Partial Public Class MEvDataRecords
                                     Case MEvDataRecord.EFieldId.LeftOvernightNextId
                                         ' let the user delete the (copied over) pointer link to a record in a later session
                                         If fFoundStart Then
-                                            fModifyNextField = True
+                                            fCopyField = True
                                         Else
                                             sNewValue = "NULL"
                                         End If
                                     Case Else
                                         ' Any other field is copied through the helper, with
                                         ' the next idle span passed in.
-                                        fModifyNextField = True
+                                        fCopyField = True
                                 End Select
-                                If fModifyNextField Then
+                                If fCopyField Then
                                     fModify = SaveChangedBuildInsertQueryCopyFieldValue(oReader, ixRecordField,
                                                                                         enmFieldId, originalRecord, tsIdleTime, TimeSpan.Zero, ud, sNewValue)
                                 End If

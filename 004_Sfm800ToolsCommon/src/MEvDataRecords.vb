@@ -198,7 +198,7 @@ Partial Public Class MEvDataRecords
 
 		' Only the first data item decides the handling. State changes use that item alone,
 		' session data gets the whole list, and any other value type yields Nothing.
-		Dim dp As MEvDataPoints.StyleId = MEvDataPoints.StyleId.Utilization
+		Dim enmStyleId As MEvDataPoints.StyleId = MEvDataPoints.StyleId.Utilization
 
 		'--- If we got more than 1 Data Item, this must be a Version 8 database.
 		'---	In these the data is different, different treatment
@@ -207,11 +207,11 @@ Partial Public Class MEvDataRecords
 
 		Select Case di.Properties.ValueTypeId
 			Case MEvConstants.EMEvValueTypeId.OpStateChange
-				Dim oDps As Cht7DayDataPointsSet = Build7DayStateDataPointsSet(dtmUpdateTime, di, oMachineTool, dp, oShift)
+				Dim oDps As Cht7DayDataPointsSet = Build7DayStateDataPointsSet(dtmUpdateTime, di, oMachineTool, enmStyleId, oShift)
 				Return oDps
 
 			Case MEvConstants.EMEvValueTypeId.SessionData
-				Return Build7DaySessionDataPointsSet(uf, cps, dtmUpdateTime, diList, oMachineTool, dp, oShift, oInterval)
+				Return Build7DaySessionDataPointsSet(uf, cps, dtmUpdateTime, diList, oMachineTool, enmStyleId, oShift, oInterval)
 
 			Case Else
 				Return Nothing
@@ -308,13 +308,13 @@ Partial Public Class MEvDataRecords
 			 "SELECT TOP 1 *  FROM " + Common.SQLDelimit(TableName) + _
 			 strQueryRecordFields + strOrderBy
 			Dim oCnn As OleDbConnection = New OleDbConnection(Common.DbConfig.ConnectionString(CType(1, EDbType)))
-			Dim da As OleDbCommand
+			Dim cmd As OleDbCommand
 			Using oCnn
 				oCnn.Open()
-				da = oCnn.CreateCommand
-				da.CommandText = strQuery
-				Debug.Print(da.CommandText)
-				Using dr As OleDbDataReader = da.ExecuteReader
+				cmd = oCnn.CreateCommand
+				cmd.CommandText = strQuery
+				Debug.Print(cmd.CommandText)
+				Using dr As OleDbDataReader = cmd.ExecuteReader
 					Dim i As Integer = 0
 					While (dr.Read())
 						i += 1
@@ -337,8 +337,8 @@ Partial Public Class MEvDataRecords
 		oShift = MEvDataRecords.Shift.Create(oFilter, dtmShiftStart, dtmShiftEnd)
 		' The shift queries run only when a shift could be built and it starts before the report
 		' end.
-		Dim bFoundRecord As Boolean = (Not oShift Is Nothing AndAlso oShift.ShiftStart < oShift.ReportEnd)
-		If bFoundRecord Then
+		Dim bHasShiftWindow As Boolean = (Not oShift Is Nothing AndAlso oShift.ShiftStart < oShift.ReportEnd)
+		If bHasShiftWindow Then
 			Dim oCnn As OleDbConnection = New OleDbConnection(Common.DbConfig.ConnectionString(CType(1, EDbType)))
 			Using oCnn
 				oCnn.Open()
@@ -433,14 +433,14 @@ Partial Public Class MEvDataRecords
 		If strQuery.Trim.Length = 0 Then Return
 
 		Debug.Print(strQuery)
-		Dim da As OleDbCommand = oCnn.CreateCommand
-		da.CommandText = strQuery
+		Dim cmd As OleDbCommand = oCnn.CreateCommand
+		cmd.CommandText = strQuery
 		Dim bShiftInLoopValid As Boolean
 		' Nothing is read when the shift window is already empty.
 		bShiftInLoopValid = (oShift.ShiftStart < oShift.ReportEnd)
 		If Not bShiftInLoopValid Then Return
 
-		Using dr As OleDbDataReader = da.ExecuteReader
+		Using dr As OleDbDataReader = cmd.ExecuteReader
 			Dim iRecordCount As Integer = 0
 			While (dr.Read())
 				iRecordCount += 1

@@ -180,17 +180,17 @@ Public Class MEvSessionDataPoints
         Next
 
         'then pad with nulls
-        Dim intNotifyCount As Integer
+        Dim intMaxPointCount As Integer
         For Each dp As ChtByDaysDataPoints In dps.DataPointsSet
             If dp Is Nothing Then Continue For
-            If intNotifyCount < dp.Points.Count Then
-                intNotifyCount = dp.Points.Count
+            If intMaxPointCount < dp.Points.Count Then
+                intMaxPointCount = dp.Points.Count
             End If
         Next
         For Each dp As ChtByDaysDataPoints In dps.DataPointsSet
             Dim cht7DayDp As Cht7DayDataPoints = TryCast(dp, Cht7DayDataPoints)
             If cht7DayDp Is Nothing Then Continue For
-            While cht7DayDp.Points.Count < intNotifyCount
+            While cht7DayDp.Points.Count < intMaxPointCount
                 cht7DayDp.AddEmpty()
             End While
         Next

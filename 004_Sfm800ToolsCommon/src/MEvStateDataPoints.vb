@@ -285,18 +285,18 @@ Public Class MEvStateDataPoints
         Next
 
         'then pad with nulls
-        Dim intNotifyCount As Integer
+        Dim intMaxPointCount As Integer
         ' Every day is padded with empty points up to the longest day's count, so series line up
         ' across days. Example: counts 3, 5 and 2 all become 5.
         For Each dp As ChtByDaysDataPoints In dps.DataPointsSet
             Dim intPtsCount As Integer = dp.Points.Count
-            If intNotifyCount < intPtsCount Then
-                intNotifyCount = intPtsCount
+            If intMaxPointCount < intPtsCount Then
+                intMaxPointCount = intPtsCount
             End If
         Next
         For Each dp As ChtByDaysDataPoints In dps.DataPointsSet
             Dim cht7DayDp As Cht7DayDataPoints = TryCast(dp, Cht7DayDataPoints)
-            While cht7DayDp.Points.Count < intNotifyCount
+            While cht7DayDp.Points.Count < intMaxPointCount
                 cht7DayDp.AddEmpty()
             End While
         Next

@@ -225,7 +225,7 @@ Public Class MEvStatusRow
         '
         'Static Creator for a machine status payload
         '
-        Public Shared Function CreateOOEPayload(ByVal updateTime As Date, _
+        Public Shared Function CreateOEEPayload(ByVal updateTime As Date, _
                                                 ByVal machineTool As MachineTool, _
                                                 ByVal oPointsSets As ChtByDaysDataPointsSets, _
                                                 ByVal payloadType As EOEEPayloadType, _
@@ -595,7 +595,7 @@ Public Class MEvStatusRow
     'Nothing when they cannot be made.
     '
     Friend Function SaveOEEDataQueries(ByVal updateTime As Date, ByVal machineTool As MachineTool, ByVal oPointsSets As ChtByDaysDataPointsSets) As String()
-        Dim payload As MachineStatusPayload = MachineStatusPayload.CreateOOEPayload(updateTime, machineTool, oPointsSets, EOEEPayloadType.baserecord, Columns)
+        Dim payload As MachineStatusPayload = MachineStatusPayload.CreateOEEPayload(updateTime, machineTool, oPointsSets, EOEEPayloadType.baserecord, Columns)
         Dim queryExists As String = ""
         Dim queryInsert As String = ""
         Dim queryUpdate As String = ""

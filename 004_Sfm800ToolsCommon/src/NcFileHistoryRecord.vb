@@ -279,7 +279,7 @@ Public Class NcFileHistoryRecord
     Private m_intLocationId As Integer = 0
     Private m_strLocationName As String = ""
     Private m_intMachineId As Integer = 0
-    Private m_intMachineName As String = ""
+    Private m_strMachineName As String = ""
     Private m_strOSFileName As String = ""
     Private m_intPacketId As Integer = 0
     Private m_strPacketName As String = ""
@@ -661,11 +661,11 @@ Public Class NcFileHistoryRecord
     Public Property MachineName() As String
 
         Get
-            Return m_intMachineName
+            Return m_strMachineName
         End Get
 
         Private Set(ByVal value As String)
-            m_intMachineName = value
+            m_strMachineName = value
         End Set
 
     End Property

@@ -410,7 +410,7 @@ Public Class NcFileHistoryRecords
 
 				intIterCnt = 0
 				While (dr.Read())
-					Dim oNcSwap As NcFileTransferDataPoint
+					Dim oFileTransferDp As NcFileTransferDataPoint
 
 					intIterCnt += 1
 					Dim dtmCurr As Date = Date.Now
@@ -418,9 +418,9 @@ Public Class NcFileHistoryRecords
 						itemStatus.Text = "Read " & intIterCnt & " items"
 						dtmLast = dtmCurr
 					End If
-					oNcSwap = Me.FetchDataPoint(dr, oShift)
-					If (oNcSwap IsNot Nothing) Then
-						oFileTransferDps.Add(oNcSwap)
+					oFileTransferDp = Me.FetchDataPoint(dr, oShift)
+					If (oFileTransferDp IsNot Nothing) Then
+						oFileTransferDps.Add(oFileTransferDp)
 					End If
 				End While
 			End With
@@ -499,7 +499,7 @@ Public Class NcFileHistoryRecords
 					' The loop stops at the first row carrying a non-empty FileTransferId; rows
 					' with an empty id are read and passed over.
 					While ((Not blnHaveFileTransferId) AndAlso drPriorDownload.Read())
-						Dim oNcSwap As NcFileTransferDataPoint
+						Dim oFileTransferDp As NcFileTransferDataPoint
 
 						intIterCnt += 1
 						Dim dtmCurr As Date = Date.Now
@@ -509,9 +509,9 @@ Public Class NcFileHistoryRecords
 							itemStatus.Text = "Read " & intIterCnt & " items"
 							dtmLast = dtmCurr
 						End If
-						oNcSwap = FetchDataPoint(drPriorDownload, oShift)
-						If (oNcSwap IsNot Nothing) Then
-							strFileTransferId = oNcSwap.HistoryRecord.FileTransferId
+						oFileTransferDp = FetchDataPoint(drPriorDownload, oShift)
+						If (oFileTransferDp IsNot Nothing) Then
+							strFileTransferId = oFileTransferDp.HistoryRecord.FileTransferId
 							blnHaveFileTransferId = (strFileTransferId.Length > 0)
 						End If
 
@@ -555,7 +555,7 @@ Public Class NcFileHistoryRecords
 
 					Try
 						While (drFileTransfer.Read())
-							Dim oNcSwap As NcFileTransferDataPoint
+							Dim oFileTransferDp As NcFileTransferDataPoint
 
 							intIterCnt += 1
 							Dim dtmCurr As Date = Date.Now
@@ -563,11 +563,11 @@ Public Class NcFileHistoryRecords
 								itemStatus.Text = "Read " & intIterCnt & " items"
 								dtmLast2 = dtmCurr
 							End If
-							oNcSwap = Me.FetchDataPoint(drFileTransfer, oShift)
-							If (oNcSwap IsNot Nothing) Then
-								oFileTransferDps.Add(oNcSwap)
-								If (intSerialId < oNcSwap.HistoryRecord.SerialPosition) Then
-									intSerialId = oNcSwap.HistoryRecord.SerialPosition
+							oFileTransferDp = Me.FetchDataPoint(drFileTransfer, oShift)
+							If (oFileTransferDp IsNot Nothing) Then
+								oFileTransferDps.Add(oFileTransferDp)
+								If (intSerialId < oFileTransferDp.HistoryRecord.SerialPosition) Then
+									intSerialId = oFileTransferDp.HistoryRecord.SerialPosition
 								End If
 							End If
 						End While
@@ -619,7 +619,7 @@ Public Class NcFileHistoryRecords
 
 				Try
 					While (drOther.Read())
-						Dim oNcSwap As NcFileTransferDataPoint
+						Dim oFileTransferDp As NcFileTransferDataPoint
 
 						intIterCnt += 1
 						Dim dtmCurr As Date = Date.Now
@@ -627,9 +627,9 @@ Public Class NcFileHistoryRecords
 							itemStatus.Text = "Read " & intIterCnt & " items"
 							dtmLast3 = dtmCurr
 						End If
-						oNcSwap = Me.FetchDataPoint(drOther, oShift)
-						If (oNcSwap IsNot Nothing) Then
-							oFileTransferDps.Add(oNcSwap)
+						oFileTransferDp = Me.FetchDataPoint(drOther, oShift)
+						If (oFileTransferDp IsNot Nothing) Then
+							oFileTransferDps.Add(oFileTransferDp)
 						End If
 					End While
 				Finally

@@ -121,16 +121,16 @@ Public Class NcFileTransferDataPoints
             Dim blnAddCategory As Boolean
             Dim enmAssociatedDataRule As Cht7DayDataCategory.EShowAssociatedDataRule
             Dim sName As String
-            Dim enmCategory As Cht7DayDataCategory.EStandardMissingValueRule
+            Dim enmStandardMissingValueRule As Cht7DayDataCategory.EStandardMissingValueRule
 
             blnAddCategory = False
-            enmCategory = Cht7DayDataCategory.EStandardMissingValueRule.NotStandardValue
+            enmStandardMissingValueRule = Cht7DayDataCategory.EStandardMissingValueRule.NotStandardValue
             enmAssociatedDataRule = Cht7DayDataCategory.EShowAssociatedDataRule.DoesNotShow
             Select Case enmSeriesCategory
 
             Case NcFileTransferDataPoint.ESeriesCategory.NotTransferring
                 blnAddCategory = True
-                enmCategory = Cht7DayDataCategory.EStandardMissingValueRule.IsStandardValue
+                enmStandardMissingValueRule = Cht7DayDataCategory.EStandardMissingValueRule.IsStandardValue
 
             Case _
                     NcFileTransferDataPoint.ESeriesCategory.DownloadThisMemory, _
@@ -186,7 +186,7 @@ Public Class NcFileTransferDataPoints
                 sName = CategoryName(enmSeriesCategory, blnEnabled)
                 oCategories.AddCategoryOther( _
                             enmSeriesCategory, sName, _
-                            enmCategory, enmAssociatedDataRule)
+                            enmStandardMissingValueRule, enmAssociatedDataRule)
             End If
 
         Next

@@ -150,7 +150,7 @@ Public Class PerformanceMachEvTableStructure
         Dim dbType = Column.EDbType.DbBit
         Dim size As Integer = 0
         Dim autoIncrement As Boolean = False
-        Dim defaultIsCurrentTimestamp As Boolean = False
+        Dim isNullable As Boolean = False
         Select Case cid.Id
             Case ColumnId.EColumnId.DataRecordId
                 dbType = Column.EDbType.DbInteger
@@ -164,7 +164,7 @@ Public Class PerformanceMachEvTableStructure
             Case Else
                 Return False
         End Select
-        Return Me.Columns.CreateAndAdd(cid, dbType, size, autoIncrement, defaultIsCurrentTimestamp)
+        Return Me.Columns.CreateAndAdd(cid, dbType, size, autoIncrement, isNullable)
     End Function
     ''' <summary>
     ''' The primary key spans every EColumnId member. A row matches an existing row only when all

@@ -163,7 +163,7 @@ Partial Public Class PerformanceTableStructure
         ' Size matters only for text columns, which all use 127 here. Other types keep 0.
         Dim size As Integer = 0
         Dim autoIncrement As Boolean = False
-        Dim defaultIsCurrentTimestamp As Boolean = False
+        Dim isNullable As Boolean = False
         Select Case cid.Id
             ' The database generates this value. It is the only primary key column.
             Case ColumnId.EColumnId.Id
@@ -186,14 +186,14 @@ Partial Public Class PerformanceTableStructure
                 dbType = Sfm800DbStructure.Column.EDbType.DbBit
             Case ColumnId.EColumnId.NcFileId
                 dbType = Sfm800DbStructure.Column.EDbType.DbInteger
-                defaultIsCurrentTimestamp = True
+                isNullable = True
             Case ColumnId.EColumnId.NcFileName
                 dbType = Sfm800DbStructure.Column.EDbType.DbText
                 size = 127
-                defaultIsCurrentTimestamp = True
+                isNullable = True
             Case ColumnId.EColumnId.NcFileVersion
                 dbType = Sfm800DbStructure.Column.EDbType.DbInteger
-                defaultIsCurrentTimestamp = True
+                isNullable = True
             Case ColumnId.EColumnId.TotalCycleTimeInSeconds
                 dbType = Sfm800DbStructure.Column.EDbType.DbInteger
             Case ColumnId.EColumnId.NonProductionCycleTimeInSeconds
@@ -230,18 +230,18 @@ Partial Public Class PerformanceTableStructure
                 dbType = Sfm800DbStructure.Column.EDbType.DbBit
             Case ColumnId.EColumnId.UserLoginId
                 dbType = Sfm800DbStructure.Column.EDbType.DbInteger
-                defaultIsCurrentTimestamp = True
+                isNullable = True
             Case ColumnId.EColumnId.UserLoginName
                 dbType = Sfm800DbStructure.Column.EDbType.DbText
                 size = 127
-                defaultIsCurrentTimestamp = True
+                isNullable = True
             Case ColumnId.EColumnId.HasJobNumber
                 dbType = Sfm800DbStructure.Column.EDbType.DbBit
             ' A new EColumnId member without a case here makes Create return Nothing.
             Case Else
                 Return False
         End Select
-        Return Me.Columns.CreateAndAdd(cid, dbType, size, autoIncrement, defaultIsCurrentTimestamp)
+        Return Me.Columns.CreateAndAdd(cid, dbType, size, autoIncrement, isNullable)
     End Function
     ''' <summary>
     ''' Each index covers exactly one column and is named after its EIndexId member.

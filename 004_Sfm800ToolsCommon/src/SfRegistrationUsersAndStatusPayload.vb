@@ -639,16 +639,16 @@ Public MustInherit Class StatusPayload
     ''' entries give {}.
     ''' </summary>
     Public Overrides Function ToString() As String
-        Dim first As Boolean = False
+        Dim hasEntry As Boolean = False
         Dim sb As New System.Text.StringBuilder
 
         GeneratePayload()
 
         For Each curr As PayloadEntry In Entries
-            If first Then
+            If hasEntry Then
                 sb.Append(",")
             Else
-                first = True
+                hasEntry = True
             End If
             sb.Append(curr.ToString)
         Next

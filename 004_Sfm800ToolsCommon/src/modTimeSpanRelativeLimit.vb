@@ -239,18 +239,18 @@ Module modTimeSpanRelativeLimit
 
         Dim intQuarter As Integer = intOffsetMonth \ m_intcMonthsPerQuarter
         Dim intMonthInQuarter As Integer = intOffsetMonth Mod m_intcMonthsPerQuarter
-        Dim strThisLong4th As Boolean
+        Dim blnThisLong4th As Boolean
         Dim intResult As Integer
 
         ' Only the fourth quarter (months 9 to 11) can hold the extra week. The first three
         ' quarters are always 13 weeks.
         If intQuarter < 3 Then
-            strThisLong4th = False
+            blnThisLong4th = False
         Else
-            strThisLong4th = blnIsLongYear
+            blnThisLong4th = blnIsLongYear
         End If
 
-        If strThisLong4th Then
+        If blnThisLong4th Then
             intResult = MonthInQuarterToLongFiscal4thQuarterMonthFirstWeekOffset(intMonthInQuarter, enmL4QML)
         Else
             intResult = MonthInQuarterToFiscalQuarterMonthFirstWeekOffset(intMonthInQuarter, enmQML)
