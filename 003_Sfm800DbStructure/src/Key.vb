@@ -391,15 +391,15 @@ Public Class Key
         If columns.Count = 0 Then Throw New ArgumentException("columns is empty")
 
         Dim result As String = ""
-        Dim isFirst As Boolean = False
+        Dim notFirstTime As Boolean = False
 
         For Each column As String In columns
             ' The flag turns True after the first name, so the separator goes before every
             ' later one. {"A", "B"} gives "(A, B)".
-            If isFirst Then
+            If notFirstTime Then
                 result &= ", "
             Else
-                isFirst = True
+                notFirstTime = True
             End If
 
             result &= column

@@ -150,9 +150,9 @@ Namespace CommandLineSwitches
 
                     Else
                         ' Set up the log file
-                        Dim logBasePath As Boolean = logFolder.Trim.Length > 0
+                        Dim hasLogFolder As Boolean = logFolder.Trim.Length > 0
                         Dim logPath As String = ""
-                        If logBasePath Then
+                        If hasLogFolder Then
                             Debug.Print("LogPath: " & logFolder)
 
                             Dim fileName As String = logWriter.BaseFileName
