@@ -206,16 +206,16 @@ Public Class EditSelectedSessionWindow
     ''' Set controls to display original or modified values.
     ''' </summary>
     Private Sub SetupDisplay()
-        Dim djp As MEvDataItemProperties = OriginalCurrentHistoryItemEnd.DataItem.Properties
+        Dim dataItemProperties As MEvDataItemProperties = OriginalCurrentHistoryItemEnd.DataItem.Properties
         Title = String.Format("Edit Machine Event Record: {0} ({1})", _
-                                     djp.DataItemName, _
-                                     djp.UtilizationRoleName)
+                                     dataItemProperties.DataItemName, _
+                                     dataItemProperties.UtilizationRoleName)
         SetupTimeLimitLabels()
         SetupSessionListView(SessionIdentityListView, MEvSessionHistoryListViewData.ColumnDefinitions.TypeId.Identity)
         SetupSessionListView(SessionDataListView, MEvSessionHistoryListViewData.ColumnDefinitions.TypeId.Observed)
         SetupSessionMarksListView()
 
-        Select Case djp.UtilizationRoleId
+        Select Case dataItemProperties.UtilizationRoleId
             Case EMEvUtilizationRoleId.Production
                 ' Hidden rather than Collapsed keeps the button row laid out the same for every
                 ' utilization role.

@@ -855,7 +855,7 @@ Partial Public Class MainWindow
         Try
             ' VB And does not short-circuit, so every IsValid property below runs on each pass,
             ' even after one has failed. Those properties are not pure: they clear and refill
-            ' EventData.IdentifierObject, IdentifierText2, ItemData, SessionValue, StateValue and
+            ' EventData.IdentifierObject, IdentifierText, ItemData, SessionValue, StateValue and
             ' ValueData from the controls. The preview and the submitted line are built from what
             ' they leave there.
             Dim IsEnabled As Boolean = IsValidMachineTool
@@ -893,7 +893,7 @@ Partial Public Class MainWindow
         End Get
     End Property
     ''' <summary>
-    ''' IdentifierObject and IdentifierText2 are cleared before testing, so after every refresh they
+    ''' IdentifierObject and IdentifierText are cleared before testing, so after every refresh they
     ''' hold only what the current controls provide. NcFile and User identifiers are valid only when
     ''' SelectedIdentifier holds an object of that type; typed text never satisfies them. Any other
     ''' type takes the picklist item's Value, the picklist text or the trimmed text box, and is
@@ -905,7 +905,7 @@ Partial Public Class MainWindow
             ' initialize
             ' results
             EventData.IdentifierObject = Nothing
-            EventData.IdentifierText2 = ""
+            EventData.IdentifierText = ""
             '
             Dim di As MachineEvent.DataItem = EventData.DataItem
             If (di IsNot Nothing) Then
@@ -923,14 +923,14 @@ Partial Public Class MainWindow
                             If (IdentifierPicklistComboBox.Visibility = Windows.Visibility.Visible) Then
                                 Dim pv As MachineEvent.PicklistValue = TryCast(IdentifierPicklistComboBox.SelectedItem, MachineEvent.PicklistValue)
                                 If (pv IsNot Nothing) Then
-                                    EventData.IdentifierText2 = pv.Value
+                                    EventData.IdentifierText = pv.Value
                                 Else
-                                    EventData.IdentifierText2 = IdentifierPicklistComboBox.Text
+                                    EventData.IdentifierText = IdentifierPicklistComboBox.Text
                                 End If
                             Else
-                                EventData.IdentifierText2 = IdentifierValueText.Text.Trim
+                                EventData.IdentifierText = IdentifierValueText.Text.Trim
                             End If
-                            Return (EventData.IdentifierText2.Length > 0)
+                            Return (EventData.IdentifierText.Length > 0)
                     End Select
                 End If
             End If
@@ -1155,7 +1155,7 @@ Partial Public Class MainWindow
             ' UpdateSubmitButton. When the update flag is clear, that refresh rewrites these
             ' EventData fields from half-built controls, so they are captured here and written
             ' back once the controls are rebuilt.
-            Dim strIdentifier2 As String = EventData.IdentifierText2
+            Dim strIdentifierText As String = EventData.IdentifierText
             Dim itemData As Object = EventData.ItemData
 
             ' for follow-on processing, determine if we're
@@ -1163,15 +1163,15 @@ Partial Public Class MainWindow
             ' are not represented by an identifier object
             ' but represented by text instead
             Dim IsIdentifierRequired As Boolean = (di IsNot Nothing) AndAlso (di.RequiresIdentifier)
-            ' IsIndentifierUsedDesptieBeingText is True only for the NcFile and User type ids.
+            ' IsIdentifierAnObject is True only for the NcFile and User type ids.
             ' Those identifiers are objects shown in IdentifierValueLabel; every other type is
             ' typed text or a picklist entry.
-            Dim IsIndentifierUsedDesptieBeingText As Boolean = False
+            Dim IsIdentifierAnObject As Boolean = False
             If IsIdentifierRequired Then
                 Select Case di.IdentifierObjectTypeId
                     Case MachineEvent.IdentifierObjectInterface.TypeIdEnum.NcFile, _
                         MachineEvent.IdentifierObjectInterface.TypeIdEnum.User
-                        IsIndentifierUsedDesptieBeingText = True
+                        IsIdentifierAnObject = True
                 End Select
             End If
             '
@@ -1199,13 +1199,13 @@ Partial Public Class MainWindow
             ' This puts the captured values back over anything the rebuilt controls wrote in the
             ' meantime.
             Me.EventData.IdentifierObject = mdiIdentifierObject
-            Me.EventData.IdentifierText2 = strIdentifier2
+            Me.EventData.IdentifierText = strIdentifierText
             Me.EventData.ItemData = itemData
 
             ' do this section of coding only if we need one
             ' and set it to the previous value
             If IsIdentifierRequired Then
-                If IsIndentifierUsedDesptieBeingText Then
+                If IsIdentifierAnObject Then
                     ' For object identifiers, the restored object becomes the remembered selection
                     ' for this data item and for its type id.
                     Me.SelectedIdentifier(di) = EventData.IdentifierObject
@@ -1221,7 +1221,7 @@ Partial Public Class MainWindow
                     If mdiIdentifierObject Is Nothing Then
                         Dim pl As MachineEvent.PicklistSelection = EventData.DataItem.PicklistSelectionIdentifer
                         If (pl Is Nothing) OrElse (pl.SelectedPicklist Is Nothing) Then
-                            Me.SelectedIdentifier(di) = EventData.IdentifierText2
+                            Me.SelectedIdentifier(di) = EventData.IdentifierText
                             Me.IdentifierValueText.Text = Me.SelectedIdentifier(di)
 
                             Me.IdentifierValueText.Visibility = Windows.Visibility.Visible
@@ -1235,7 +1235,7 @@ Partial Public Class MainWindow
                             FillPicklistComboBox(pl.SelectedPicklist, Me.IdentifierPicklistComboBox)
                             ' The editable combo box shows the stored text even when it matches no
                             ' list entry.
-                            Me.IdentifierPicklistComboBox.Text = strIdentifier2
+                            Me.IdentifierPicklistComboBox.Text = strIdentifierText
                         End If
                     Else
                         Me.SelectedIdentifier(di) = EventData.IdentifierObject
@@ -1410,17 +1410,17 @@ Partial Public Class MainWindow
     Private Sub UpdateDataEntryItemsIdentifier(ByVal di As MachineEvent.DataItem)
 
         ' initialize
-        Dim IsAnIdentifierOrDataItem As Boolean = (di IsNot Nothing) AndAlso (di.RequiresIdentifier = True)
+        Dim IsIdentifierRequired As Boolean = (di IsNot Nothing) AndAlso (di.RequiresIdentifier = True)
         ' Text entry (IdentifierLabel and IdentifierValueText) is shown only when an identifier is
         ' required and there is no IdentifierHandler. With a handler, the value label and the
         ' Select button are shown instead. The item data controls follow HasItemData.
-        Dim IsAnIdentiferWithSpecialSelectionObject As Boolean = (IsAnIdentifierOrDataItem) AndAlso (di.IdentifierHandler IsNot Nothing)
+        Dim HasIdentifierHandler As Boolean = (IsIdentifierRequired) AndAlso (di.IdentifierHandler IsNot Nothing)
         Dim IsAnItemDataDataItem As Boolean = (di IsNot Nothing) AndAlso (di.HasItemData = True)
 
         ' set identifier object elements
-        Me.IdentifierLabel.Visibility = BooleanToVisibility(IsAnIdentifierOrDataItem AndAlso Not IsAnIdentiferWithSpecialSelectionObject)
-        Me.IdentifierValueText.Visibility = BooleanToVisibility(IsAnIdentifierOrDataItem AndAlso Not IsAnIdentiferWithSpecialSelectionObject)
-        Me.IdentifierValueLabel.Visibility = BooleanToVisibility(IsAnIdentiferWithSpecialSelectionObject)
+        Me.IdentifierLabel.Visibility = BooleanToVisibility(IsIdentifierRequired AndAlso Not HasIdentifierHandler)
+        Me.IdentifierValueText.Visibility = BooleanToVisibility(IsIdentifierRequired AndAlso Not HasIdentifierHandler)
+        Me.IdentifierValueLabel.Visibility = BooleanToVisibility(HasIdentifierHandler)
         Me.SelectIdentifierButton.Visibility = Me.IdentifierValueLabel.Visibility
 
         ' originally the label was set to 75, we'll use this as the starting place
@@ -1431,11 +1431,11 @@ Partial Public Class MainWindow
         Me.IdentifierLabel.Width = Double.NaN
 
         ' update the other controls if the handler and the data item requires identifiers
-        If IsAnIdentifierOrDataItem AndAlso Not IsAnIdentiferWithSpecialSelectionObject Then
+        If IsIdentifierRequired AndAlso Not HasIdentifierHandler Then
             Me.IdentifierLabel.Content = FormatLabelAppendColon(di.IdentifierName)
         End If
 
-        If IsAnIdentiferWithSpecialSelectionObject Then
+        If HasIdentifierHandler Then
             Me.SelectIdentifierButton.Content = di.IdentifierHandler.SelectButtonCaption
             Me.SelectIdentifierButton.ToolTip = di.IdentifierHandler.SelectButtonTooltip
             Me.SelectIdentifierButton.Visibility = Windows.Visibility.Visible
@@ -1527,8 +1527,8 @@ Partial Public Class MainWindow
             Dim tviRole As TreeViewItem
 
             .Items.Clear()
-            Dim er As New MachineEvent.SessionValueRoles
-            For Each thisRole As MachineEvent.SessionValue.RoleEnum In er
+            Dim roles As New MachineEvent.SessionValueRoles
+            For Each thisRole As MachineEvent.SessionValue.RoleEnum In roles
                 tviRole = Nothing
 
                 ' Quality items list their Close values flat at the top level and mark each one
@@ -2123,12 +2123,12 @@ Partial Public Class MainWindow
         ' react based on the utilization type
         Dim hiPotentialConflict As HistoryItem = Nothing
         ' look for these items in sequence
-        Dim durStart As MachineEvent.DataItem.UtilizationRoleIdEnum = MachineEvent.DataItem.UtilizationRoleIdEnum.NotScheduledForWork
+        Dim roleToCheck As MachineEvent.DataItem.UtilizationRoleIdEnum = MachineEvent.DataItem.UtilizationRoleIdEnum.NotScheduledForWork
 
         Do While True
 
             ' get all of the dataitems in this class, user plan first
-            Dim diCandidates As List(Of MachineEvent.DataItem) = GlobalData.MyData.DataItems.ItemListByUtilizationRole(durStart)
+            Dim diCandidates As List(Of MachineEvent.DataItem) = GlobalData.MyData.DataItems.ItemListByUtilizationRole(roleToCheck)
             If diCandidates IsNot Nothing Then
                 For Each diCandidate As MachineEvent.DataItem In diCandidates
                     ' looking for the same item, but if different
@@ -2149,19 +2149,19 @@ Partial Public Class MainWindow
 
             ' short circuiting our walk down the list based on the differences
             ' in the current values
-            If (durStart.Equals(diSelected.UtilizationRoleId)) Then
+            If (roleToCheck.Equals(diSelected.UtilizationRoleId)) Then
                 ' we really do not need to search
                 Return Nothing
             End If
 
             ' all of the items for the current step have been examined.
-            Select Case durStart
+            Select Case roleToCheck
                 Case MachineEvent.DataItem.UtilizationRoleIdEnum.NotScheduledForWork
-                    durStart = MachineEvent.DataItem.UtilizationRoleIdEnum.PlannedDowntime
+                    roleToCheck = MachineEvent.DataItem.UtilizationRoleIdEnum.PlannedDowntime
                 Case MachineEvent.DataItem.UtilizationRoleIdEnum.PlannedDowntime
-                    durStart = MachineEvent.DataItem.UtilizationRoleIdEnum.InterruptProduction
+                    roleToCheck = MachineEvent.DataItem.UtilizationRoleIdEnum.InterruptProduction
                 Case MachineEvent.DataItem.UtilizationRoleIdEnum.InterruptProduction
-                    durStart = MachineEvent.DataItem.UtilizationRoleIdEnum.Production
+                    roleToCheck = MachineEvent.DataItem.UtilizationRoleIdEnum.Production
                 Case Else
                     Return Nothing
             End Select
@@ -2213,12 +2213,12 @@ Partial Public Class MainWindow
 
 
             Dim strIdentifierName As String = ""
-            Dim sngIdentifierVersion As Long = 0
+            Dim lngIdentifierVersion As Long = 0
             Select Case mdr.IdentifierObjectTypeId
                 Case Sfm800ToolsCommon.MEvConstants.EMEvIdentifierObjectTypeId.NCFileId
                     strIdentifierName = mdr.IdentifierObjectName
-                    If Not Long.TryParse(mdr.IdentifierObjectVersion, sngIdentifierVersion) Then
-                        sngIdentifierVersion = 0
+                    If Not Long.TryParse(mdr.IdentifierObjectVersion, lngIdentifierVersion) Then
+                        lngIdentifierVersion = 0
                     End If
                 Case Sfm800ToolsCommon.MEvConstants.EMEvIdentifierObjectTypeId.UserId
                     strIdentifierName = mdr.IdentifierObjectName
@@ -2238,7 +2238,7 @@ Partial Public Class MainWindow
                         valueData = mdr.Value.DataAsText
                 End Select
             End If
-            hi = HistoryItem.Create(eventName, eventTime, valueRoleId, itemData, strIdentifierName, sngIdentifierVersion, valueDescription, valueData)
+            hi = HistoryItem.Create(eventName, eventTime, valueRoleId, itemData, strIdentifierName, lngIdentifierVersion, valueDescription, valueData)
         Catch ex As Exception
             hi = Nothing
         End Try
@@ -2831,7 +2831,7 @@ Partial Public Class MainWindow
     ''' <summary>
     ''' The history row is built from EventData as last filled by UpdateSubmitButton. ValueRoleId
     ''' starts at -1 and stays there only for a session value whose role is none of Close, Mark or
-    ''' Open. NcFile and User identifiers fall back to IdentifierText2 when no object is held.
+    ''' Open. NcFile and User identifiers fall back to IdentifierText when no object is held.
     ''' </summary>
     Private Function MakeHistoryItem(ByVal outputTime As DateTime) As HistoryItem
 
@@ -2884,7 +2884,7 @@ Partial Public Class MainWindow
                     Case MachineEvent.IdentifierObjectInterface.TypeIdEnum.NcFile
                         Dim nc As NcFile = TryCast(.IdentifierObject, NcFile)
                         If nc Is Nothing Then
-                            IdentifierText = .IdentifierText2
+                            IdentifierText = .IdentifierText
                         Else
                             IdentifierText = nc.Name
                             IdentifierVersion = nc.Version
@@ -2892,12 +2892,12 @@ Partial Public Class MainWindow
                     Case MachineEvent.IdentifierObjectInterface.TypeIdEnum.User
                         Dim usr As User = TryCast(.IdentifierObject, User)
                         If usr Is Nothing Then
-                            IdentifierText = .IdentifierText2
+                            IdentifierText = .IdentifierText
                         Else
                             IdentifierText = usr.UserName
                         End If
                     Case Else
-                        IdentifierText = .IdentifierText2
+                        IdentifierText = .IdentifierText
                 End Select
             End If
 
@@ -3078,9 +3078,9 @@ Partial Public Class MainWindow
             Else
                 Dim IsSelectedCaptured As Boolean = False
                 For Each o As Object In ItemDataPicklistComboBox.Items
-                    Dim tvi As MachineEvent.PicklistValue = TryCast(o, MachineEvent.PicklistValue)
-                    If (tvi IsNot Nothing) Then
-                        If (tvi.Value.Equals(value, StringComparison.InvariantCultureIgnoreCase)) Then
+                    Dim pv As MachineEvent.PicklistValue = TryCast(o, MachineEvent.PicklistValue)
+                    If (pv IsNot Nothing) Then
+                        If (pv.Value.Equals(value, StringComparison.InvariantCultureIgnoreCase)) Then
                             ItemDataPicklistComboBox.SelectedItem = o
                             IsSelectedCaptured = True
                             Exit For

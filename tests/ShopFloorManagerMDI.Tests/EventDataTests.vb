@@ -33,7 +33,7 @@ Public Class EventDataTests
             Dim ev As New EventData
             ev.MachineTool = mt
             ev.DataItem = di
-            ev.IdentifierText2 = "A/B"
+            ev.IdentifierText = "A/B"
             ev.ItemData = 12
             Dim eventTime As New Date(2024, 3, 5, 14, 7, 9, 250)
 

@@ -19,9 +19,9 @@ Public Class DataItems : Inherits List(Of DataItem)
     ''' from the database at once.
     ''' </summary>
     Public Shared Function Create() As DataItems
-        Dim myType As New DataItems
-        myType.Refresh()
-        Return myType
+        Dim result As New DataItems
+        result.Refresh()
+        Return result
     End Function
 
 #End Region ' Constructors

@@ -37,7 +37,7 @@ Namespace MachineEvent
                 ' Every entry field depends on the data item, so all of them are cleared before
                 ' the new item is stored. This also happens when the same item is assigned again.
                 Me.IdentifierObject = Nothing
-                Me.IdentifierText2 = ""
+                Me.IdentifierText = ""
                 Me.ItemData = Nothing
                 Me.StateValue = Nothing
                 Me.SessionValue = Nothing
@@ -58,7 +58,7 @@ Namespace MachineEvent
             End Set
         End Property
 
-        Public Property IdentifierText2() As String
+        Public Property IdentifierText() As String
             Get
                 Return _identifierText
             End Get
@@ -359,7 +359,7 @@ Namespace MachineEvent
                     ' Free text passes through ReplaceArgumentSeparators before it goes between
                     ' separators. Identifier types other than these three add no field at all.
                     Case IdentifierObjectInterface.TypeIdEnum.Text
-                        sb.AppendFormat("{0}{1}", common.ArgumentSeparatorEvent, common.ReplaceArgumentSeparators(Me.IdentifierText2))
+                        sb.AppendFormat("{0}{1}", common.ArgumentSeparatorEvent, common.ReplaceArgumentSeparators(Me.IdentifierText))
                 End Select
             End If
 
@@ -541,7 +541,7 @@ Namespace MachineEvent
                         Case Else
                             ' Blank or whitespace-only text is neither saved nor deleted, so any
                             ' entry saved earlier stays in the profile.
-                            Dim sValue As String = Me.IdentifierText2.Trim
+                            Dim sValue As String = Me.IdentifierText.Trim
                             If (sValue.Length > 0) Then
                                 oProfile.SaveEntryString(sSection, Me.EntryName(EntryIdEnum.IdentifierText), sValue.ToString)
                             End If
@@ -854,16 +854,16 @@ Namespace MachineEvent
                             usersTemp = Nothing
 
                         Case Else
-                            Me.IdentifierText2 = oProfile.GetEntryString(sSection, Me.EntryName(EntryIdEnum.IdentifierText), "")
+                            Me.IdentifierText = oProfile.GetEntryString(sSection, Me.EntryName(EntryIdEnum.IdentifierText), "")
                     End Select
                 Else
                     Me.IdentifierObject = Nothing
-                    Me.IdentifierText2 = ""
+                    Me.IdentifierText = ""
                 End If
 
             Catch ex As Exception
                 Me.IdentifierObject = Nothing
-                Me.IdentifierText2 = ""
+                Me.IdentifierText = ""
 
             End Try
         End Sub

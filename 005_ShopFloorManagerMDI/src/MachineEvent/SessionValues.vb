@@ -116,7 +116,7 @@ Namespace MachineEvent
     ''' <summary>
     ''' Private alias that exposes TableName through the Members interface.
     ''' </summary>
-    Private ReadOnly Property TableName1 As String Implements Members.TableName
+    Private ReadOnly Property MembersTableName As String Implements Members.TableName
       Get
         Return TableName
       End Get

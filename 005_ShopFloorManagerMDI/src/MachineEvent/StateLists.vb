@@ -62,8 +62,8 @@ Public Class StateLists : Inherits List(Of StateList) : Implements Membership.Co
         If dr Is Nothing Then Return Nothing
         If dcs Is Nothing Then Return Nothing
         Dim dc As System.Data.DataColumn
-        Dim sessionListId As Integer = 0
-        Dim sessionListName As String = ""
+        Dim stateListId As Integer = 0
+        Dim stateListName As String = ""
         Dim number As Integer = 0
         Dim okToModify As Boolean = False
         Dim okToRemove As Boolean = False
@@ -74,9 +74,9 @@ Public Class StateLists : Inherits List(Of StateList) : Implements Membership.Co
                     If Not IsDBNull(value) Then
                         Select Case key
                             Case ColumnEnum.RecordId
-                                If IsNumeric(value) Then sessionListId = CInt(value)
+                                If IsNumeric(value) Then stateListId = CInt(value)
                             Case ColumnEnum.Name
-                                sessionListName = value.ToString
+                                stateListName = value.ToString
                             Case ColumnEnum.Number
                                 If IsNumeric(value) Then number = CInt(value)
                             Case ColumnEnum.OkToModify
@@ -90,7 +90,7 @@ Public Class StateLists : Inherits List(Of StateList) : Implements Membership.Co
                 End If
             Next key
         Next dc
-        Return StateList.Create(sessionListId, sessionListName, number, okToModify, okToRemove)
+        Return StateList.Create(stateListId, stateListName, number, okToModify, okToRemove)
     End Function
 End Class
 

@@ -44,10 +44,10 @@ Public Class StateValue : Inherits ValueBase
         If dr Is Nothing Then Return Nothing
         If dcs Is Nothing Then Return Nothing
         Dim dc As System.Data.DataColumn
-        Dim sessionAppliesToEventId As Integer = 0
-        Dim sessionListValueId As Integer = 0
-        Dim sessionSortPosition As Integer = 0
-        Dim sessionValueDescription As String = ""
+        Dim resultRecordId As Integer = 0
+        Dim resultListRecordId As Integer = 0
+        Dim resultSortPosition As Integer = 0
+        Dim resultDescription As String = ""
         Dim resultRrcLabel As String = ""
         Dim resultIsDefault As Boolean = False
         Dim resultHasData As Boolean = False
@@ -63,13 +63,13 @@ Public Class StateValue : Inherits ValueBase
                         Select Case key
                             Case ColumnEnum.RecordId
                                 ' The RecordId column feeds Create's recordId argument.
-                                If IsNumeric(value) Then sessionAppliesToEventId = CInt(value)
+                                If IsNumeric(value) Then resultRecordId = CInt(value)
                             Case ColumnEnum.ListRecordId
-                                If IsNumeric(value) Then sessionListValueId = CInt(value)
+                                If IsNumeric(value) Then resultListRecordId = CInt(value)
                             Case ColumnEnum.ValueNumber
-                                If IsNumeric(value) Then sessionSortPosition = CInt(value)
+                                If IsNumeric(value) Then resultSortPosition = CInt(value)
                             Case ColumnEnum.Description
-                                sessionValueDescription = value.ToString
+                                resultDescription = value.ToString
                             Case ColumnEnum.RrcLabel
                                 resultRrcLabel = value.ToString
                                 'new fields added per user request
@@ -91,7 +91,7 @@ Public Class StateValue : Inherits ValueBase
             Next key
         Next dc
         ' Arguments follow Create's parameter order; a row failing Create's checks yields Nothing.
-        Return Create(sessionAppliesToEventId, sessionListValueId, sessionSortPosition, sessionValueDescription, resultRrcLabel, resultIsDefault, resultHasData, resultDataTypeId, resultDataDescription, resultIsFixed)
+        Return Create(resultRecordId, resultListRecordId, resultSortPosition, resultDescription, resultRrcLabel, resultIsDefault, resultHasData, resultDataTypeId, resultDataDescription, resultIsFixed)
     End Function
     Public Overrides ReadOnly Property ValueTypeId() As MachineEvent.ValueBase.ValueTypeIdEnum
         Get

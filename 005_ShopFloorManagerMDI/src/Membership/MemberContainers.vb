@@ -74,16 +74,16 @@ Namespace Membership
           ' Selects the container rows whose id appears in the linking table for the active
           ' member. The member id goes in as an unquoted literal.
           Dim sql As String = "SELECT * FROM [{0}] WHERE [{1}] IN (SELECT [{2}] FROM [{3}] WHERE [{4}] = {5})"
-          Dim bcd As String = String.Format(sql,
+          Dim selectSql As String = String.Format(sql,
           Me.Containers.TableName,
           Me.Containers.IdFieldName,
           Me.Containers.ContainerIdFieldName,
           Me.TableName,
           Members.MemberIdFieldName,
           ActiveMember.Id)
-          Debug.Print(bcd)
+          Debug.Print(selectSql)
 
-          Using da As New OleDbDataAdapter(bcd, connection)
+          Using da As New OleDbDataAdapter(selectSql, connection)
             Using ds As New DataSet
               Try
                 da.Fill(ds)
