@@ -182,7 +182,7 @@ Public Class ChartFilterTimeSpan
                         ' TryParse reads the text with the current culture, so a file written
                         ' under one date format may fail to load under another.
                         blnParseOk = System.DateTime.TryParse(lmnt.Value, dtmTestParse)
-                        If CBool(blnParseOk) = True Then
+                        If blnParseOk = True Then
                             outObject.TimeSpanStartDate = dtmTestParse
                         Else
                             Return Nothing
@@ -192,7 +192,7 @@ Public Class ChartFilterTimeSpan
                     outObject.EnabledTimeSpanStartTime = GetAttributeEnabled(lmnt)
                     If outObject.EnabledTimeSpanStartTime = True Then
                         blnParseOk = System.DateTime.TryParse(lmnt.Value, dtmTestParse)
-                        If CBool(blnParseOk) = True Then
+                        If blnParseOk = True Then
                             outObject.TimeSpanStartTime = dtmTestParse
                         Else
                             Return Nothing
@@ -202,7 +202,7 @@ Public Class ChartFilterTimeSpan
                     outObject.EnabledTimeSpanEndDate = GetAttributeEnabled(lmnt)
                     If outObject.EnabledTimeSpanEndDate = True Then
                         blnParseOk = System.DateTime.TryParse(lmnt.Value, dtmTestParse)
-                        If CBool(blnParseOk) = True Then
+                        If blnParseOk = True Then
                             outObject.TimeSpanEndDate = dtmTestParse
                         Else
                             Return Nothing
@@ -212,7 +212,7 @@ Public Class ChartFilterTimeSpan
                     outObject.EnabledTimeSpanEndTime = GetAttributeEnabled(lmnt)
                     If outObject.EnabledTimeSpanEndTime = True Then
                         blnParseOk = System.DateTime.TryParse(lmnt.Value, dtmTestParse)
-                        If CBool(blnParseOk) = True Then
+                        If blnParseOk = True Then
                             outObject.TimeSpanEndTime = dtmTestParse
                         Else
                             Return Nothing

@@ -1069,7 +1069,7 @@ Partial Public Class ChartParameters
         End If
         ' The function folder is named after the enum member. Renaming an EFunction member moves
         ' where logs are written.
-        strFunc = CType(Me.FunctionId, ChartParameters.EFunction).ToString()
+        strFunc = Me.FunctionId.ToString()
         strMachine = Me.GetMachineName()
         Dim strLogPath As String = ""
         Try
@@ -1119,7 +1119,7 @@ Partial Public Class ChartParameters
     End Function
 
     Private Function GetMachineName() As String
-        Select Case CType(Me.FunctionId, EFunction)
+        Select Case Me.FunctionId
             Case EFunction.ArchivePurge
                 Return Me.GetMachineNameStatusArchivePurge()
             Case EFunction.DisplayChart

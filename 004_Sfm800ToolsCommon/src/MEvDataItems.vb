@@ -83,7 +83,7 @@ Public Class MEvDataItems
         Try
             ' A missing key raises KeyNotFoundException and a null key raises
             ' ArgumentNullException; the catch turns both into Nothing.
-            Return DirectCast(m_DictionaryByKey(strKey), MEvDataItem)
+            Return m_DictionaryByKey(strKey)
         Catch excpError As Exception
             Return Nothing
         End Try

@@ -114,7 +114,7 @@ Public Class MachineTool
             Dim decMarkup As Decimal = CDec(MarkupPercent)
             Dim decResult As Decimal = 1
             If decMarkup > 0 Then
-                decResult = decResult + CDec(decMarkup / 100)
+                decResult = decResult + decMarkup / 100
             End If
             Return decResult
         End Get

@@ -432,25 +432,25 @@ Public Class ProgramInstance
           Case EXmlFieldId.RunningTime
             ' Date.TryParse uses the current culture, so a date written in another culture's
             ' format may fail and leave the property at its default.
-            If Date.TryParse(xElement.Value.ToString, dateOut) Then
+            If Date.TryParse(xElement.Value, dateOut) Then
               i.RunningTime = dateOut
             End If
           Case EXmlFieldId.StartTime
-            If Date.TryParse(xElement.Value.ToString, dateOut) Then
+            If Date.TryParse(xElement.Value, dateOut) Then
               i.StartTime = dateOut
             End If
           Case EXmlFieldId.ThreadId
-            If int32.TryParse(xElement.Value.ToString, intOut)
+            If int32.TryParse(xElement.Value, intOut)
               i.ThreadId = intOut
             End If
           Case EXmlFieldId.WinStationName
             i.WinStationName = xElement.Value.Trim
           Case EXmlFieldId.WorkstationId
-            If int32.TryParse(xElement.Value.ToString, intOut)
+            If int32.TryParse(xElement.Value, intOut)
               i.WorkstationId = intOut
             End If
           Case EXmlFieldId.WorkstationName
-            i.WorkstationName = xElement.Value.ToString
+            i.WorkstationName = xElement.Value
         End Select
 			End If
 		Next

@@ -123,7 +123,7 @@ Partial Public Class Application
                 ' Arguments are positional, so their order must follow the SetupSfmFactoryDLL
                 ' parameter list. strErrorMsg is read afterwards as the reason shown on
                 ' failure.
-                Dim Result As Sfm800DbRules.DbRulesWrapper.SetupSfmFactoryDLLResult = wrapper.SetupSfmFactoryDLL(DirectCast(Me.MyRulesClientInfo, IRulesClientInfo), oConfig.LoginName, False _
+                Dim Result As Sfm800DbRules.DbRulesWrapper.SetupSfmFactoryDLLResult = wrapper.SetupSfmFactoryDLL(Me.MyRulesClientInfo, oConfig.LoginName, False _
                                         , Me._isTestMode _
                                         , oConfig.CCILogEnabled _
                                         , oConfig.FioLogEnabled _

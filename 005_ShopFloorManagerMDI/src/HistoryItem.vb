@@ -227,7 +227,7 @@ Public Class HistoryItem
                         Case EValueId.ValueRoleId
                             Dim iValueRoleId As Integer = 0
                             If System.Int32.TryParse(a.Value, iValueRoleId) Then
-                                If (System.Enum.IsDefined(GetType(Sfm800ToolsCommon.MEvConstants.EMEvValueRoleId), CType(iValueRoleId, Integer))) Then
+                                If (System.Enum.IsDefined(GetType(Sfm800ToolsCommon.MEvConstants.EMEvValueRoleId), iValueRoleId)) Then
                                     ValueRoleId = CType(iValueRoleId, Sfm800ToolsCommon.MEvConstants.EMEvValueRoleId)
                                     Return True
                                 End If

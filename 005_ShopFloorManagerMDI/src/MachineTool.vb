@@ -184,7 +184,7 @@ Partial Public Class MachineTool
     ''' The enum member name is the column name that FetchData matches.
     ''' </summary>
     Public Shared Function ColumnName(ByVal ec As ColumnEnum) As String
-        Return CType(ec, ColumnEnum).ToString
+        Return ec.ToString
     End Function
 
     Public Shared Function FetchData(ByVal dr As DataRow, ByVal dcc As DataColumnCollection) As MachineTool
@@ -206,7 +206,7 @@ Partial Public Class MachineTool
         ' ignored, and DBNull values leave the defaults above.
         For Each c As DataColumn In dcc
             For Each ec As ColumnEnum In [System].Enum.GetValues(GetType(ColumnEnum))
-                If CType(ec, ColumnEnum).ToString.Equals(c.ColumnName, System.StringComparison.InvariantCultureIgnoreCase) Then
+                If ec.ToString.Equals(c.ColumnName, System.StringComparison.InvariantCultureIgnoreCase) Then
                     Dim v As Object = dr(c)
                     If Not IsDBNull(v) Then
 

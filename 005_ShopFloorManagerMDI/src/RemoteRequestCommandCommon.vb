@@ -4,7 +4,7 @@ Imports System.Collections.ObjectModel
 Public Class RemoteRequestCommandCommon
     Private Const _tableName As String = "RemoteRequestCommandCommon"
 
-    Private _machineTool As MachineTool = DirectCast(Nothing, MachineTool)
+    Private _machineTool As MachineTool = Nothing
     Private _connectionId As Integer = 0
 
 
@@ -46,7 +46,7 @@ Public Class RemoteRequestCommandCommon
     Private _listDateFormat As ListDateFormatEnum = _listDateFormatDefault
     Private Const _defaultSenderIdDefault As Integer = 0
     Private _defaultSenderId As Integer = _defaultSenderIdDefault
-    Private _defaultSender As User = DirectCast(Nothing, User)
+    Private _defaultSender As User = Nothing
     Private Const _commandHandlingDefault As CommandHandlingEnum = CommandHandlingEnum.KeepCommandInSource
     Private _commandHandling As CommandHandlingEnum = _commandHandlingDefault
 

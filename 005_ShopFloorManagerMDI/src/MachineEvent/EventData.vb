@@ -543,7 +543,7 @@ Namespace MachineEvent
                             ' entry saved earlier stays in the profile.
                             Dim sValue As String = Me.IdentifierText.Trim
                             If (sValue.Length > 0) Then
-                                oProfile.SaveEntryString(sSection, Me.EntryName(EntryIdEnum.IdentifierText), sValue.ToString)
+                                oProfile.SaveEntryString(sSection, Me.EntryName(EntryIdEnum.IdentifierText), sValue)
                             End If
                     End Select
                 End If

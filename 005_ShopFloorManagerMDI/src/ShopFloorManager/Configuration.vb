@@ -527,7 +527,7 @@ Public Class Configuration
 					' Any defined id without its own case lands here. Its field name is the enum
 					' member name, its type String, and its default an empty String, which passes
 					' Create's checks where Nothing would not.
-					fieldName = CType(propertyId, PropertyIdEnum).ToString() : typeId = Sfm800DbRules.DbRulesWrapper.EDbDataTypeEnum.cciDataTypeString : defaultValue = String.Empty
+					fieldName = propertyId.ToString() : typeId = Sfm800DbRules.DbRulesWrapper.EDbDataTypeEnum.cciDataTypeString : defaultValue = String.Empty
 			End Select
 			Return True
 		End Function
