@@ -307,7 +307,7 @@ Partial Public Class MEvDataRecords
 			strQuery = _
 			 "SELECT TOP 1 *  FROM " + Common.SQLDelimit(TableName) + _
 			 strQueryRecordFields + strOrderBy
-			Dim oCnn As OleDbConnection = New OleDbConnection(Common.DbConfig.ConnectionString(CType(1, EDbType)))
+			Dim oCnn As OleDbConnection = New OleDbConnection(Common.DbConfig.ConnectionString(EDbType.History))
 			Dim cmd As OleDbCommand
 			Using oCnn
 				oCnn.Open()
@@ -339,7 +339,7 @@ Partial Public Class MEvDataRecords
 		' end.
 		Dim bHasShiftWindow As Boolean = (Not oShift Is Nothing AndAlso oShift.ShiftStart < oShift.ReportEnd)
 		If bHasShiftWindow Then
-			Dim oCnn As OleDbConnection = New OleDbConnection(Common.DbConfig.ConnectionString(CType(1, EDbType)))
+			Dim oCnn As OleDbConnection = New OleDbConnection(Common.DbConfig.ConnectionString(EDbType.History))
 			Using oCnn
 				oCnn.Open()
 

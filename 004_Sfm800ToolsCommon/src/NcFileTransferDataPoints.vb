@@ -381,7 +381,7 @@ Public Class NcFileTransferDataPoints
 
                                             ' Initialize the consolidated points.
                                             odpointsConsolidatedPoints = Nothing
-                                            If oCategory.Number > 0 Then odpointsConsolidatedPoints = ToBaseDataPoints(oHistoricalFileTransfers)
+                                            If oCategory.Number > NcFileTransferDataPoint.ESeriesCategory.NotTransferring Then odpointsConsolidatedPoints = ToBaseDataPoints(oHistoricalFileTransfers)
 
                                             odp = oHtCurrent.Add( _
                                                         dtmUpdateTime, _

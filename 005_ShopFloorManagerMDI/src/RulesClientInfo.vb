@@ -86,11 +86,11 @@ Public Class RulesClientInfo
   End Property
 
   ''' <summary>
-  ''' Always reports the EAppStartConstants member whose value is 0.
+  ''' Always reports Standalone.
   ''' </summary>
   Public ReadOnly Property StartModeId As Sfm800DbRules.IRulesClientInfo.EAppStartConstants Implements Sfm800DbRules.IRulesClientInfo.StartModeId
     Get
-      Return CType(0, Sfm800DbRules.IRulesClientInfo.EAppStartConstants)
+      Return Sfm800DbRules.IRulesClientInfo.EAppStartConstants.Standalone
     End Get
   End Property
 
