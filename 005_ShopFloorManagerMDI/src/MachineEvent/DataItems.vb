@@ -58,7 +58,7 @@ Public Class DataItems : Inherits List(Of DataItem)
         UseAlternateImage
         AlternateImageId
 
-        ' NEW FIELDS - 2009.07.22 - can only be appended to the table without migration
+        ' can only be appended to the table without migration
         RequiresJobNumber
         JobNumberDefault
         RequiresCycleTime
@@ -151,7 +151,6 @@ Public Class DataItems : Inherits List(Of DataItem)
                                 Dim itemDataDescription As String = ""
                                 Dim utilizationRoleId As DataItem.UtilizationRoleIdEnum = DataItem.UtilizationRoleIdEnum.Information
 
-                                ' ADDED REQUIREMENTS - 2009.07.22
                                 Dim requiresCycleTime As Boolean = DataItem.DefaultRequiresCycleTime
                                 Dim requiresJobNumber As Boolean = DataItem.DefaultRequiresCycleTime
                                 Dim jobNumberDefault As String = DataItem.DefaultJobNumberDefault
@@ -221,7 +220,6 @@ Public Class DataItems : Inherits List(Of DataItem)
                                                     Case ColumnEnum.UtilizationRoleId
                                                         utilizationRoleId = CType(objValue, DataItem.UtilizationRoleIdEnum)
 
-                                                        ' ADDED REQUIREMENTS - 2009.07.22
                                                     Case ColumnEnum.RequiresJobNumber
                                                         requiresJobNumber = CType(objValue, Boolean)
                                                     Case ColumnEnum.RequiresCycleTime

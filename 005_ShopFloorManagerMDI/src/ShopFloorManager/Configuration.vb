@@ -192,7 +192,7 @@ Public Class Configuration
 		EMailSendAuthenticationUsesSPA = 103
 		EMailSendAuthenticationUserName = 104
 		EMailSendAuthenticationPassword = 105
-		NcFileEnableFileTransferLogging = 106																	'// SFM PMS NcFile Enable File Transfer Logging, SFM-CO-1030
+		NcFileEnableFileTransferLogging = 106
 		ReportFilterPreferredStartOfDayTimeStyle = 107
 		ReportFilterStartOfDayTime = 108
 		ReportFilterFirstDayOfWeek = 109
@@ -476,7 +476,7 @@ Public Class Configuration
 				Case PropertyIdEnum.RRCVersionDownloadMode : fieldName = "CCL Version Download Mode" : typeId = Sfm800DbRules.DbRulesWrapper.EDbDataTypeEnum.cciDataTypeLong : defaultValue = RRCVersionDownloadModeEnum.LastAbsolute
 				Case PropertyIdEnum.RRCSendOnlyApproved : fieldName = "CCL Send Only Approved" : typeId = Sfm800DbRules.DbRulesWrapper.EDbDataTypeEnum.cciDataTypeBoolean : defaultValue = False
 				Case PropertyIdEnum.NcFileRightsIntersect : fieldName = "NcFile Rights Intersect" : typeId = Sfm800DbRules.DbRulesWrapper.EDbDataTypeEnum.cciDataTypeBoolean : defaultValue = False
-				Case PropertyIdEnum.NcFileEnableFileTransferLogging : fieldName = "NcFile Enable File Transfer Logging" : typeId = Sfm800DbRules.DbRulesWrapper.EDbDataTypeEnum.cciDataTypeBoolean : defaultValue = False									'// SFM PMS NcFile Enable File Transfer Logging, SFM-CO-1030
+				Case PropertyIdEnum.NcFileEnableFileTransferLogging : fieldName = "NcFile Enable File Transfer Logging" : typeId = Sfm800DbRules.DbRulesWrapper.EDbDataTypeEnum.cciDataTypeBoolean : defaultValue = False
 				Case PropertyIdEnum.DocumentRightsIntersect : fieldName = "Document Rights Intersect" : typeId = Sfm800DbRules.DbRulesWrapper.EDbDataTypeEnum.cciDataTypeBoolean : defaultValue = False
 				Case PropertyIdEnum.NcFileAllowDeleteOrPurgeFromArchive : fieldName = "NcFile Allow Delete Or Purge From Archive" : typeId = Sfm800DbRules.DbRulesWrapper.EDbDataTypeEnum.cciDataTypeBoolean : defaultValue = False
 				Case PropertyIdEnum.DocumentAllowDeleteOrPurgeFromArchive : fieldName = "Document Allow Delete Or Purge From Archive" : typeId = Sfm800DbRules.DbRulesWrapper.EDbDataTypeEnum.cciDataTypeBoolean : defaultValue = False
