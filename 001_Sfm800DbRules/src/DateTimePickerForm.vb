@@ -103,8 +103,7 @@ Public Class DateTimePickerForm
         Me.Location = New System.Drawing.Point(x, y)
 
         Me.ShowDialog()
-        Dim result As System.Windows.Forms.DialogResult = Me.DialogResult
-        If result = System.Windows.Forms.DialogResult.OK Then
+        If Me.DialogResult = System.Windows.Forms.DialogResult.OK Then
             Return PickDateTimeResult.Create(SpecifyValueResult.StatusCode.Valid, CurrentValue)
         Else
             ' Cancel or closing the window returns Invalid with the initial value unchanged.

@@ -331,11 +331,8 @@ Public Class PickTimeSpanForm
             End Select
         Next
 
-        Dim result As TimeSpan
         ' Units finer than Precision stay 0. For example, 1, 2, 3 and 4 give 1.02:03:04.
-        result = New TimeSpan(valDays, valHours, valMinutes, valSeconds)
-
-        Return result
+        Return New TimeSpan(valDays, valHours, valMinutes, valSeconds)
     End Function
 
     ''' <summary>

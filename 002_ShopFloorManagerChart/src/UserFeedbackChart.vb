@@ -51,8 +51,7 @@ Public Class UserFeedbackChart
                                           itemIssue As ToolStripItem,
                                           itemProgress As ToolStripItem) As UserFeedbackChart
 
-        Dim fb As UserFeedbackChart = New UserFeedbackChart(itemStatus, itemIssue, itemProgress)
-        Return fb
+        Return New UserFeedbackChart(itemStatus, itemIssue, itemProgress)
     End Function
 
 #End Region 'OBSERVATION - ESTADO, DATAMINE, TÉCNICO
