@@ -660,7 +660,6 @@ Public Class ChtByDaysDataPoint
     ''' </summary>
     Public Function TryGetLoggedInUser(ByRef loggedInUser As User) As Boolean
         ' Make sure there's a session and it has a logged in user
-        Dim points As ReadOnlyCollection(Of ChtDataPoint) = Me.BaseDataPoints.Points
         For Each item As ChtDataPoint In Me.BaseDataPoints.Points
             Dim dp As MEvSessionDataPoint = TryCast(item, MEvSessionDataPoint)
             If dp IsNot Nothing Then
@@ -681,7 +680,6 @@ Public Class ChtByDaysDataPoint
     ''' </summary>
     Public Function TryGetJobNumber(ByRef jobNumber As String) As Boolean
         ' Make sure there's a session and it has a job number
-        Dim points As ReadOnlyCollection(Of ChtDataPoint) = Me.BaseDataPoints.Points
         For Each item As ChtDataPoint In Me.BaseDataPoints.Points
             Dim dp As MEvSessionDataPoint = TryCast(item, MEvSessionDataPoint)
             If dp IsNot Nothing Then

@@ -124,18 +124,15 @@ Public MustInherit Class ChtByDaysDataPointsSet
   ''' entries in DataPointsSet for the given machine.
   ''' </summary>
   Public Function GetSummaryTimes(ByVal machineTool As MachineTool) As ChtMachineDaySummaryTimes
-    Dim summaryTimes As ChtMachineDaySummaryTimes = _
-      ChtMachineDaySummaryTimes.Create( _
+    Return ChtMachineDaySummaryTimes.Create( _
         machineTool, (DataPointsSet.AsReadOnly()), _
         BeginTime, EndTime, Shift _
       )
-    Return summaryTimes
   End Function
   Public Function GetSummaryText(machineTool As MachineTool) As ChtMachineDaySummaryText
-    Dim summaryTimes As ChtMachineDaySummaryTimes = GetSummaryTimes(machineTool)
     ' Recomputes the times before producing the text. Callers that need both should call
     ' GetSummaryTimes once and use its GetSummaryText.
-    Return summaryTimes.GetSummaryText
+    Return GetSummaryTimes(machineTool).GetSummaryText
   End Function
 End Class
 ''' <summary>

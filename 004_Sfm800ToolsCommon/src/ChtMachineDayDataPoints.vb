@@ -104,7 +104,7 @@ Public Class ChtMachineDayDataPoints
     If o7DDP Is Nothing Then Return Nothing
     ' Data class, window and shift come from the set's first entry only. The set itself becomes
     ' the parent.
-    Dim oObject As New ChtMachineDayDataPoints( _
+    Return New ChtMachineDayDataPoints( _
       o7DDPS, _
       o7DDP.DataClass, _
       intOffset, _
@@ -113,7 +113,6 @@ Public Class ChtMachineDayDataPoints
       o7DDP.Shift, _
       oMachineTool, o7DDPS, o7DDP, oDataItem, barIdentifierTypeId, reportTypeId _
     )
-    Return oObject
   End Function
 #End Region
   Public Enum EBarIdentifierTypeId As Integer

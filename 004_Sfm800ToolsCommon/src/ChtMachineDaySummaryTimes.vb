@@ -33,8 +33,7 @@ Public Class ChtMachineDaySummaryTimes
     Default Public ReadOnly Property PointCountByUtilizationRole(ByVal nurid As MEvDataItemProperties.NormalizedUtilizationRoleId) As Integer
         Get
             If Me.PointsSet.Count = 0 Then Return 0
-            Dim point As ChtByDaysDataPoints = Me.PointsSet.First
-            Return point.Parent.SessionCount(nurid)
+            Return Me.PointsSet.First.Parent.SessionCount(nurid)
         End Get
     End Property
     Private _BeginTime As Date = Date.MinValue

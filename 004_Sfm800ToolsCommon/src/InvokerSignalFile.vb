@@ -352,8 +352,7 @@ Public Class InvokerSignalFile
                     strValue = updateTimestamp.ToString
             End Select
 
-            Dim datum = New XElement(eId.ToString, strValue)
-            root.Add(datum)
+            root.Add(New XElement(eId.ToString, strValue))
         Next
         out.Add(root)
         Try

@@ -331,7 +331,6 @@ Partial Public Class MEvDataRecords
             ByVal dtmUpdateTime As Date,
             ByVal oShift As MEvShift,
             ByVal oInterval As OEEDataPerformanceDataInterval) As ChtMachineDayDataPointsSet
-        Dim mbySet As ChtMachineDayDataPointsSet
         Dim sb As New StringBuilder
         Dim MachineTools As List(Of MachineTool)
         MachineTools = MyData.MachineTools.GetSelection(
@@ -352,10 +351,8 @@ Partial Public Class MEvDataRecords
             uf.UpdateStatus("Missing machine tool connection specification")
             Return Nothing
         End If
-        mbySet = BuildMachineDaySummaryDataPointsSet(
+        Return BuildMachineDaySummaryDataPointsSet(
             uf, cps, MachineTools, dtmUpdateTime, MEvDataPoints.StyleId.Preprocess, oShift, ChtMachineDayDataPoints.EReportTypeId.Print, oInterval)
-
-        Return mbySet
     End Function
     ''' <summary>
     ''' The machine selection is read from cps.Filter, not from Parameters.Filter. The fallback to
@@ -367,8 +364,6 @@ Partial Public Class MEvDataRecords
           ByVal dtmUpdateTime As Date,
           ByVal oShift As MEvShift,
           ByVal oInterval As OEEDataPerformanceDataInterval) As ChtMachineDayDataPointsSet
-        Dim mbySet As ChtMachineDayDataPointsSet
-
         Dim sb As New StringBuilder
         Dim MachineTools As List(Of MachineTool)
         MachineTools = MyData.MachineTools.GetSelection(
@@ -389,10 +384,8 @@ Partial Public Class MEvDataRecords
             uf.UpdateStatus("Missing machine tool connection specification")
             Return Nothing
         End If
-        mbySet = BuildMachineDaySummaryDataPointsSet(
+        Return BuildMachineDaySummaryDataPointsSet(
             uf, cps, MachineTools, dtmUpdateTime, MEvDataPoints.StyleId.Preprocess, oShift, ChtMachineDayDataPoints.EReportTypeId.Print, oInterval)
-
-        Return mbySet
     End Function
 
     ''' <summary>

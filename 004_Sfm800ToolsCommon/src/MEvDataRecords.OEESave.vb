@@ -155,12 +155,10 @@ Partial Public Class MEvDataRecords
                                                               dp As ChtByDaysDataPoint)
         '
         Try
-            Dim oTS As OEETableStructure
             '
-            oTS = MyStructureOEE
             ' Errors are reported to the user and swallowed, so the caller goes on without knowing
             ' whether stale rows were removed.
-            oTS.CleanStaleData(mt, dp)
+            MyStructureOEE.CleanStaleData(mt, dp)
             '
         Catch ex As Exception
             uf.Message(Common.FormatMessage(ex), "")

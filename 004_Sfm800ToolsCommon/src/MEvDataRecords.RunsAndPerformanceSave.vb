@@ -501,8 +501,7 @@ Partial Public Class MEvDataRecords
 
                 Using oConnection As New OleDbConnection(connectionString)
                     oConnection.Open()
-                    Dim tsPerformance As PerformanceTableStructure = MyStructurePerformance
-                    tsPerformance.CreateTable(oConnection)
+                    MyStructurePerformance.CreateTable(oConnection)
                 End Using
             Catch ex As Exception
                 uf.Message(FormatMessage(ex), "")

@@ -227,8 +227,7 @@ Partial Public Class MEvDataRecords
         Dim thisDataItem = MyData.MachineEventHandler.DataItems.ItemByReference(idi)
         Dim sessionCount = GetSessionCount(uf, thisDataItem, im, editedFilter)
 
-        Dim ds = MEvDateRange.SQLFieldList
-        Dim sql = "SELECT " & ds &
+        Dim sql = "SELECT " & MEvDateRange.SQLFieldList &
                   " FROM " & Common.SQLDelimit(TableName) &
                   " WHERE " & Common.SQLDelimit(MEvDataRecord.EFieldId.ConnectionId.ToString) & " = " & im.Id &
                   " AND " & Common.SQLDelimit(MEvDataRecord.EFieldId.DataItemNumber.ToString) & " = " & thisDataItem.BaseDataItemNumber &
@@ -373,7 +372,6 @@ Partial Public Class MEvDataRecords
                                                   im As MachineToolBase, _
                                                   roleId As MEvConstants.EMEvValueRoleId, _
                                                   editedFilter As MEvDataRecords.EEditedFilter) As Integer
-        Dim ds = MEvDateRange.SQLFieldList
         Dim sql = "SELECT COUNT(*) " & " FROM " & Common.SQLDelimit(TableName) &
                   " WHERE " & Common.SQLDelimit(MEvDataRecord.EFieldId.ConnectionId.ToString) & " = " & im.Id &
                   " AND " & Common.SQLDelimit(MEvDataRecord.EFieldId.DataItemNumber.ToString) & " = " & di.BaseDataItemNumber &

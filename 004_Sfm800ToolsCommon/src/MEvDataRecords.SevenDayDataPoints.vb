@@ -417,8 +417,7 @@ Partial Public Class MEvDataRecords
         ByVal oShift As MEvShift, _
         ByVal recordNumber As Integer) As MEvSessionDataPoint
         Dim oRecord As MEvDataRecord = MEvDataRecord.ReadFromDataRecord(oReader, di, recordNumber)
-        Dim oDP As MEvSessionDataPoint = MEvSessionDataPoint.CreateUncategorized(oRecord, oShift)
-        Return oDP
+        Return MEvSessionDataPoint.CreateUncategorized(oRecord, oShift)
     End Function
 #End Region '7DayCharts
 #Region "State Time Charts and Lists"
@@ -445,8 +444,7 @@ Partial Public Class MEvDataRecords
         ByVal oShift As MEvShift, _
         ByVal recordNumber As Integer) As MEvStateDataPoint
         Dim oRecord As MEvDataRecord = MEvDataRecord.ReadFromDataRecord(oReader, di, recordNumber)
-        Dim oDP As MEvStateDataPoint = MEvStateDataPoint.CreateUncategorized(oRecord, oShift)
-        Return oDP
+        Return MEvStateDataPoint.CreateUncategorized(oRecord, oShift)
     End Function
 #End Region 'State Time Charts and Lists
 

@@ -207,8 +207,7 @@ Partial Public Class MEvDataRecords
 
 		Select Case di.Properties.ValueTypeId
 			Case MEvConstants.EMEvValueTypeId.OpStateChange
-				Dim oDps As Cht7DayDataPointsSet = Build7DayStateDataPointsSet(dtmUpdateTime, di, oMachineTool, enmStyleId, oShift)
-				Return oDps
+				Return Build7DayStateDataPointsSet(dtmUpdateTime, di, oMachineTool, enmStyleId, oShift)
 
 			Case MEvConstants.EMEvValueTypeId.SessionData
 				Return Build7DaySessionDataPointsSet(uf, cps, dtmUpdateTime, diList, oMachineTool, enmStyleId, oShift, oInterval)

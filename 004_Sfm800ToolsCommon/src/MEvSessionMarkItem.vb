@@ -31,8 +31,7 @@ Public Class MEvSessionMarkItem
     If (columnDefinitions Is Nothing) Or (parentEndRecord Is Nothing) Then
       Return Nothing
     Else
-      Dim item As New MEvSessionMarkItem(columnDefinitions, parentEndRecord, markRecord, startRecord)
-      Return item
+      Return New MEvSessionMarkItem(columnDefinitions, parentEndRecord, markRecord, startRecord)
     End If
   End Function
 

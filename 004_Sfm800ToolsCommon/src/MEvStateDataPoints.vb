@@ -59,8 +59,7 @@ Public Class MEvStateDataPoints
         If edi Is Nothing Then
             Return Nothing
         Else
-            Dim vt As EMEvValueTypeId = edi.Properties.ValueTypeId
-            Select Case vt
+            Select Case edi.Properties.ValueTypeId
                 Case EMEvValueTypeId.State
 
                 Case Else

@@ -231,9 +231,7 @@ Public Class MEvStatusRow
                                                 ByVal payloadType As EOEEPayloadType, _
                                                 ByVal cols As ReadOnlyCollection(Of MEvStatusColumn)) As MachineStatusPayload
             '
-            Dim oPayload As New MachineStatusPayload(updateTime, machineTool, oPointsSets, payloadType, cols)
-
-            Return oPayload
+            Return New MachineStatusPayload(updateTime, machineTool, oPointsSets, payloadType, cols)
         End Function
         '
         Friend Overrides Sub GeneratePayloadEntries()

@@ -765,10 +765,7 @@ Public Class NcFileHistoryRecords
 			ByVal oShift As MEvShift _
 			) As NcFileTransferDataPoint
 
-		Dim oFileTransferHistoryRecord As NcFileHistoryRecord
-
-		oFileTransferHistoryRecord = NcFileHistoryRecord.ReadFromDataRecord(oReader)
-		Return NcFileTransferDataPoint.CreateUncategorized(oFileTransferHistoryRecord, oShift)
+		Return NcFileTransferDataPoint.CreateUncategorized(NcFileHistoryRecord.ReadFromDataRecord(oReader), oShift)
 
 	End Function
 

@@ -281,9 +281,7 @@ Public Class NcFileTransferDataPoint
     ''' </summary>
     Public Overrides ReadOnly Property ConsolidatedPoints() As System.Collections.ObjectModel.ReadOnlyCollection(Of ChtDataPoint)
         Get
-            Dim listOfChtDataPoints As New List(Of ChtDataPoint)
-
-            Return listOfChtDataPoints.AsReadOnly
+            Return (New List(Of ChtDataPoint)).AsReadOnly
         End Get
     End Property
 

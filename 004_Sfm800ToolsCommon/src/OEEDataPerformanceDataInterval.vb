@@ -282,9 +282,7 @@ Public Class OEEDataPerformanceDataInterval
   End Function
 
   Private Function GetFirstAffectedOEEDataRecord_Build7DayDataPointsSet(uf As UserFeedback, diList As List(Of MEvDataItem), oEDI As MEvDataItem, machFilter As MachineTool, enmStyleId As MEvDataPoints.StyleId) As OEEDataRecord
-    Dim FoundFirstOEEDataRecord As OEEDataRecord
-    FoundFirstOEEDataRecord = GetFirstAffectedOEEDataRecord_Build7DaySessionDataPointsSet(uf, diList, machFilter, enmStyleId)
-    Return FoundFirstOEEDataRecord
+    Return GetFirstAffectedOEEDataRecord_Build7DaySessionDataPointsSet(uf, diList, machFilter, enmStyleId)
   End Function
 
   ''' <summary>
@@ -293,16 +291,13 @@ Public Class OEEDataPerformanceDataInterval
   Private Function GetFirstAffectedOEEDataRecord_Build7DaySessionDataPointsSet(uf As UserFeedback, diList As List(Of MEvDataItem), mt As MachineTool, styleId As MEvDataPoints.StyleId) As OEEDataRecord
     '' Get all of the primary data for this machine, Execute, Production, Preprocess.
     Dim oSDPs As MEvSessionDataPoints = Build7DaySessionDataPointsSetPrimaryAndSecondary(uf, diList, mt, styleId)
-    Dim FirstAffectedRecord As OEEDataRecord = GetFirstAffectedOEEDataRecord(oSDPs, uf, mt)
-    Return FirstAffectedRecord
+    Return GetFirstAffectedOEEDataRecord(oSDPs, uf, mt)
   End Function
 
   Private Function Build7DaySessionDataPointsSetPrimaryAndSecondary(uf As UserFeedback, diList As List(Of MEvDataItem), mt As MachineTool, styleId As MEvDataPoints.StyleId) As MEvSessionDataPoints
-    Dim oSDPs As MEvSessionDataPoints
     '' Add information from the Execute, and Production data items to the data structure, and the sub-date
     '' breakdown represented by executed, and production.
-    oSDPs = Build7DaySessionGetDataPointsPrimaryAndSecondary(uf, diList, mt, styleId)
-    Return oSDPs
+    Return Build7DaySessionGetDataPointsPrimaryAndSecondary(uf, diList, mt, styleId)
   End Function
 
   ''' <summary>

@@ -51,7 +51,7 @@ Public Class OEEMachEvTableStructure
     Public Function MakeQueryIdByMachine(ByVal mt As MachineTool) As String
         ' Selects the data record ids linked to one machine. mt must not be Nothing, and its Id is
         ' written into the SQL text as a plain number, for example "= 7".
-        Dim query As String = "SELECT " + _
+        Return "SELECT " + _
             Sfm800DbStructure.Common.SQLDelimit(ColumnId.EColumnId.DataRecordId.ToString()) + _
             " FROM " + _
             Sfm800DbStructure.Common.SQLDelimit(TableName) + _
@@ -59,7 +59,6 @@ Public Class OEEMachEvTableStructure
             Sfm800DbStructure.Common.SQLDelimit(ColumnId.EColumnId.MachineId.ToString()) + _
             " = " + _
             CStr(mt.Id)
-        Return query
     End Function
 
     Private Function AddColumn(ByVal cid As ColumnId) As Boolean

@@ -581,10 +581,8 @@ Public Class OEETableStructure
 
   Private Function GetQueryGetRecordCount(mt As MachineTool) As String
     ' mt.Id is concatenated as an unquoted numeric literal.
-    Dim oQuery As String = _
-      "SELECT COUNT(*) FROM " & Common.SQLDelimit(Me.Name) & _
+    Return "SELECT COUNT(*) FROM " & Common.SQLDelimit(Me.Name) & _
       " WHERE " & Common.SQLDelimit(ColumnId.EColumnId.MachineId.ToString) & " = " & mt.Id
-    Return oQuery
   End Function
 #End Region
 

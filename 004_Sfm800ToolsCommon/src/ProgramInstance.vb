@@ -277,8 +277,7 @@ Public Class ProgramInstance
   End Property
   Public Overloads Shared Function DbMakeSelectQuery() As String
     ' Every column is selected and FromDB maps them by name, so column order does not matter.
-    Dim query As String = String.Format("SELECT * FROM {0}", Sfm800DbStructure.Common.SQLDelimit(TableName))
-    Return query
+    Return String.Format("SELECT * FROM {0}", Sfm800DbStructure.Common.SQLDelimit(TableName))
   End Function
   '''<summary>Create a ProgramInstance object from a ResultSet</summary>
   '''<remarks>It's important to read all fields in the result set to avoid a bug in the OleDbDataReader, in which
