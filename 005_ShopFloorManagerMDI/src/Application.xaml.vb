@@ -98,8 +98,7 @@ Partial Public Class Application
         Try
             EvaluateCommandLineArguments(e.Args, EvaluateCommandLineArgumentsSourceEnum.DirectExecution)
         Catch ex As Exception
-            Dim strMessage As String = FormatMessage(ex)
-            MsgBox(strMessage, MsgBoxStyle.OkOnly, "Error during startup")
+            MsgBox(FormatMessage(ex), MsgBoxStyle.OkOnly, "Error during startup")
         End Try
     End Sub
 

@@ -352,8 +352,7 @@ Public Class EditSelectedSessionWindow
                 UpdateButtons()
             End If
         Catch ex As Exception
-            Dim msg As String = Common.FormatMessage(ex)
-            MsgBox(msg)
+            MsgBox(Common.FormatMessage(ex))
         End Try
     End Sub
 
@@ -385,8 +384,7 @@ Public Class EditSelectedSessionWindow
             End If
 
         Catch ex As Exception
-            Dim msg As String = Common.FormatMessage(ex)
-            MsgBox(msg)
+            MsgBox(Common.FormatMessage(ex))
         End Try
     End Sub
 
@@ -790,8 +788,7 @@ Public Class EditSelectedSessionWindow
             SetupDisplay()
             Return result
         Catch ex As Exception
-            Dim msg As String = Common.FormatMessage(ex)
-            MsgBox(msg)
+            MsgBox(Common.FormatMessage(ex))
             ' If an error leaves changes pending, this returns False, so OK keeps the window open
             ' and the edits can be retried or cancelled.
             Return Not HasPendingChanges

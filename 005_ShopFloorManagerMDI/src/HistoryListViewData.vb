@@ -272,9 +272,8 @@ Public Class HistoryListViewData
         Next
 
         For Each hi As HistoryItem In _items
-            Dim e As HistoryItem = hi
-            If e IsNot Nothing Then
-                Dim ee As XElement = e.ToXML
+            If hi IsNot Nothing Then
+                Dim ee As XElement = hi.ToXML
                 If ee IsNot Nothing Then
                     Xroot.Add(ee)
                 End If

@@ -82,8 +82,6 @@ Partial Public Class MachineToolSelectWindow
         End Try
 
         Try
-            Dim singlePress As Boolean = False
-
             Dim gv As New GridView()
             gv.AllowsColumnReorder = False
 
@@ -130,7 +128,7 @@ Partial Public Class MachineToolSelectWindow
                     t = TryCast(mtb, MachineTool)
                     If t IsNot Nothing Then
                         If t.IsRemoteRequestCommandEnabled Then
-                            Dim idx As Integer = .Items.Add(t)
+                            .Items.Add(t)
                             If t.Equals(Me.DefaultSelection) Then
                                 .SelectedItem = t
                             End If

@@ -30,7 +30,6 @@ Public Class PickTimeSpanHandler
             screenCenter = btn.PointToScreen(New System.Windows.Point(btn.ActualWidth, btn.ActualHeight))
             If btn.ToolTip IsNot Nothing Then pTTText = btn.ToolTip.ToString.Trim
         End If
-        Dim r As New Sfm800DbRules.PickTimeSpanForm.PickerRules(pTTText, screenCenter, precision, minimumValue, maximumValue, currentValue)
-        Return r
+        Return New Sfm800DbRules.PickTimeSpanForm.PickerRules(pTTText, screenCenter, precision, minimumValue, maximumValue, currentValue)
     End Function
 End Class

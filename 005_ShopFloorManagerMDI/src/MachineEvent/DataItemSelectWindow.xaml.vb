@@ -77,7 +77,7 @@ Public Partial Class DataItemSelectWindow
             If Me.DataItems IsNot Nothing Then
                 Me.DataItems.Refresh()
                 For Each n As DataItem In Me.DataItems
-                    Dim index As Integer = .Items.Add(n)
+                    .Items.Add(n)
                     ' Preselecting the default means pressing OK without touching the list returns
                     ' it.
                     If n.Equals(Me.DefaultSelection) Then

@@ -116,8 +116,7 @@ Namespace Membership
       Get
         ' For container table A, member table B and subtype ItemData this gives "ABItemData". With
         ' None it gives "AB".
-        Dim tblName As String = String.Format("{0}{1}{2}", Containers.TableName(), Members.TableName(), SubtypeName())
-        Return tblName
+        Return String.Format("{0}{1}{2}", Containers.TableName(), Members.TableName(), SubtypeName())
       End Get
     End Property
     Private _subtypeId As Membership.SubtypeIdEnum
