@@ -164,11 +164,10 @@ Partial Public Class MEvDataRecords
                     copyField = True
                 End Select
 
-                ' Every field not recalculated above is copied by the helper. The run elapsed
-                ' argument passed is zero, so role-dependent duration columns there get 0 when
-                ' their role matches.
+                ' Every field not recalculated above is copied by the helper. The recalculated
+                ' run span goes with it for the role-dependent duration columns.
                 If copyField Then
-                  allowField = SaveChangedBuildInsertQueryCopyFieldValue(d, i, fieldId, originalRecord, newIdleElapsedTime, TimeSpan.Zero, ud, value)
+                  allowField = SaveChangedBuildInsertQueryCopyFieldValue(d, i, fieldId, originalRecord, newIdleElapsedTime, newRunElapsedTime, ud, value)
                 End If
 
                 ' A False result from the helper drops the column name and its value together.
@@ -454,7 +453,7 @@ Partial Public Class MEvDataRecords
           Select Case originalRecord.Value.RoleId
             Case MEvConstants.EMEvValueRoleId.Start, _
                 MEvConstants.EMEvValueRoleId.SessionClose
-              value = newRunElapsedTime.TotalSeconds.ToString
+              value = newRunElapsedTime.TotalSeconds.ToString(Globalization.CultureInfo.InvariantCulture)
             Case Else
               value = Int32.MinValue.ToString
           End Select
@@ -470,7 +469,7 @@ Partial Public Class MEvDataRecords
                 Case MEvConstants.EMEvIdentifierObjectTypeId.DncFile
                   Select Case originalRecord.Value.RoleId
                     Case MEvConstants.EMEvValueRoleId.SessionClose
-                      value = newRunElapsedTime.TotalSeconds.ToString
+                      value = newRunElapsedTime.TotalSeconds.ToString(Globalization.CultureInfo.InvariantCulture)
                   End Select
               End Select
           End Select
@@ -497,7 +496,7 @@ Partial Public Class MEvDataRecords
                 Case MEvConstants.EMEvIdentifierObjectTypeId.DncFile
                   Select Case originalRecord.Value.RoleId
                     Case MEvConstants.EMEvValueRoleId.SessionClose
-                      value = newRunElapsedTime.TotalSeconds.ToString
+                      value = newRunElapsedTime.TotalSeconds.ToString(Globalization.CultureInfo.InvariantCulture)
                   End Select
               End Select
           End Select
@@ -509,7 +508,7 @@ Partial Public Class MEvDataRecords
                 Case MEvConstants.EMEvIdentifierObjectTypeId.DncFile
                   Select Case originalRecord.Value.RoleId
                     Case MEvConstants.EMEvValueRoleId.SessionClose
-                      value = newRunElapsedTime.TotalSeconds.ToString
+                      value = newRunElapsedTime.TotalSeconds.ToString(Globalization.CultureInfo.InvariantCulture)
                   End Select
               End Select
           End Select
@@ -521,7 +520,7 @@ Partial Public Class MEvDataRecords
                 Case MEvConstants.EMEvIdentifierObjectTypeId.DncFile
                   Select Case originalRecord.Value.RoleId
                     Case MEvConstants.EMEvValueRoleId.SessionClose
-                      value = newRunElapsedTime.TotalSeconds.ToString
+                      value = newRunElapsedTime.TotalSeconds.ToString(Globalization.CultureInfo.InvariantCulture)
                   End Select
               End Select
           End Select
@@ -533,7 +532,7 @@ Partial Public Class MEvDataRecords
                 Case MEvConstants.EMEvIdentifierObjectTypeId.DncFile
                   Select Case originalRecord.Value.RoleId
                     Case MEvConstants.EMEvValueRoleId.SessionClose
-                      value = newRunElapsedTime.TotalSeconds.ToString
+                      value = newRunElapsedTime.TotalSeconds.ToString(Globalization.CultureInfo.InvariantCulture)
                   End Select
               End Select
           End Select
@@ -545,7 +544,7 @@ Partial Public Class MEvDataRecords
                 Case MEvConstants.EMEvIdentifierObjectTypeId.DncFile
                   Select Case originalRecord.Value.RoleId
                     Case MEvConstants.EMEvValueRoleId.SessionClose
-                      value = newRunElapsedTime.TotalSeconds.ToString
+                      value = newRunElapsedTime.TotalSeconds.ToString(Globalization.CultureInfo.InvariantCulture)
                   End Select
               End Select
           End Select

@@ -386,7 +386,6 @@ Module modTimeSpanRelativeLimit
                                   ByVal enmStartOfDayTimeStyle As ChartFilterTimeSpan.EReportFilterStartOfDayTimeStyleId _
                                   ) As Date
         Dim dtmTime As Date
-        Dim dtmNow As Date
 
         Select Case enmStartOfDayTimeStyle
             Case ChartFilterTimeSpan.EReportFilterStartOfDayTimeStyleId.ReportStartOfDay
@@ -398,15 +397,8 @@ Module modTimeSpanRelativeLimit
         dtmTime = MyData.Configuration.ReportFilterStartOfDayTime
 
         ' Only the time of day from the configured value is used. Its date part is ignored.
+        ' Each caller steps a boundary back itself when it lies after the time it was given.
         dtmValue = dtmValue + dtmTime.TimeOfDay
-
-        dtmNow = Now()
-        ' Before the configured start time, the reporting day still belongs to the previous
-        ' calendar day. For example, with a 06:00 start, a call at 02:00 moves every boundary back
-        ' one day. This test reads the real clock, not dtmValue.
-        If dtmNow.TimeOfDay < dtmTime.TimeOfDay Then
-            dtmValue = DateAdd(DateInterval.Day, -1, dtmValue)
-        End If
 
         Return dtmValue
     End Function

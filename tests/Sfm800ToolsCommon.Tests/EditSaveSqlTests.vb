@@ -83,6 +83,29 @@ Public Class EditSaveSqlTests
     End Sub
 
     <Fact>
+    Public Sub EditedStartOfAClosedProductionSessionRewritesItsRunAndDuration()
+        Dim t As New DataTable("MachEv2")
+        t.Columns.Add("Id", GetType(Integer))
+        t.Columns.Add("DateTimeStamp", GetType(DateTime))
+        t.Columns.Add("ElapsedTimeStartTime", GetType(DateTime))
+        t.Columns.Add("ValueRoleId", GetType(Integer))
+        t.Columns.Add("UtilizationRoleId", GetType(Integer))
+        t.Columns.Add("IdentifierObjectTypeId", GetType(Integer))
+        t.Columns.Add("RunningElapsedSeconds", GetType(Integer))
+        t.Columns.Add("ProductionDurationInSecondsActual", GetType(Integer))
+        t.Rows.Add(42, #3/12/2025 10:30:00 AM#, #3/12/2025 10:00:00 AM#, CInt(MEvConstants.EMEvValueRoleId.SessionClose),
+                   CInt(MEvConstants.EMEvUtilizationRoleId.Production), CInt(MEvConstants.EMEvIdentifierObjectTypeId.DncFile), 1800, 1800)
+        Dim uv = Edits(PendingChange.CreateEditedTime(PendingChange.EChangeId.EditSessionStartTime, #3/12/2025 10:05:00 AM#, 0))
+        Dim sql As String = Nothing
+        Assert.True(Records.SaveChangedBuildInsertQueryEnd(t.CreateDataReader(), Original(t), uv,
+                                                            MEvDataRecords.EditingUserAndDate.Create(New Editor, EditTime), sql))
+        Assert.EndsWith("[RunningElapsedSeconds], [ProductionDurationInSecondsActual])" & vbCrLf &
+                        "VALUES (#2025-03-12 10:30:00#, #2025-03-12 10:05:00#, " & CInt(MEvConstants.EMEvValueRoleId.SessionClose) & ", " &
+                        CInt(MEvConstants.EMEvUtilizationRoleId.Production) & ", " & CInt(MEvConstants.EMEvIdentifierObjectTypeId.DncFile) & ", 1500, 1500)",
+                        sql)
+    End Sub
+
+    <Fact>
     Public Sub NoRowBuildsNoInsert()
         Dim t = SessionEndRow()
         Dim rec = Original(t)

@@ -7,14 +7,16 @@ Public Class TimeSpanChoiceTests
 
     ' The settings are read from the primary database, which OleDb cannot reach here, so every
     ' setting is given its default as if the database held it.
-    Private Shared Sub UseDefaultConfiguration()
+    ' A start of day, when given, replaces the default of midnight.
+    Private Shared Sub UseDefaultConfiguration(Optional startOfDay As Object = Nothing)
         Dim cfg As SfConfiguration = Utility.MyData.Configuration
         Dim fi = GetType(SfConfiguration).GetField("m_afdsFieldDefs", BindingFlags.NonPublic Or BindingFlags.Instance)
         Dim defs = DirectCast(fi.GetValue(cfg), Array)
+        Dim startOfDayId = CInt([Enum].Parse(GetType(SfConfiguration).GetNestedType("EPropertyId", BindingFlags.NonPublic), "ReportFilterStartOfDayTime"))
         For i = 0 To defs.Length - 1
             Dim d = DirectCast(defs.GetValue(i), ValueType)
             Dim t = d.GetType()
-            t.GetField("Value").SetValue(d, t.GetField("DefaultValue").GetValue(d))
+            t.GetField("Value").SetValue(d, If(i = startOfDayId AndAlso startOfDay IsNot Nothing, startOfDay, t.GetField("DefaultValue").GetValue(d)))
             t.GetField("Setup").SetValue(d, True)
             defs.SetValue(d, i)
         Next
@@ -52,6 +54,27 @@ Public Class TimeSpanChoiceTests
         Assert.Equal(Date.Parse(startDate), f.TimeSpanStartDate)
         Assert.Equal(endDate IsNot Nothing, f.EnabledTimeSpanEndDate)
         If endDate IsNot Nothing Then Assert.Equal(Date.Parse(endDate), f.TimeSpanEndDate)
+    End Sub
+
+    ' The report day starts at the last tick of the calendar day, so the real clock is always
+    ' before it; the period starts must follow the given time alone.
+    <Theory>
+    <InlineData("Today", "2025-03-12")>
+    <InlineData("ThisWeek", "2025-03-09")>
+    Public Sub ReportStartOfDayPeriodsHoldTheGivenTime(choice As String, startDate As String)
+        Dim lastTick = New TimeSpan(TimeSpan.TicksPerDay - 1)
+        UseDefaultConfiguration(Date.MinValue.Add(lastTick))
+        Dim f = ChartFilter.FromXmlElement("",
+            <Report3Filter>
+                <TimeSpan>
+                    <Choice><%= choice %></Choice>
+                    <StartOfDayTimeStyle>ReportStartOfDay</StartOfDayTimeStyle>
+                    <YearQuarterMonthStyle>Calendar</YearQuarterMonthStyle>
+                </TimeSpan>
+            </Report3Filter>)
+        Dim at = New Date(2025, 3, 12).Add(lastTick)
+        f.RefreshTimeSpan(at, at)
+        Assert.Equal(Date.Parse(startDate), f.TimeSpanStartDate)
     End Sub
 
     <Fact>
